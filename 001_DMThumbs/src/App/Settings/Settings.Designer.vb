@@ -1,0 +1,68 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace App.Settings
+    
+<Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),  _
+ Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "8.0.0.0"),  _
+ Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
+    Friend NotInheritable Class AppSettings
+        Inherits Global.System.Configuration.ApplicationSettingsBase
+        
+        Private Shared defaultInstance As AppSettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New AppSettings), AppSettings)
+        
+#Region "My.Settings Auto-Save Functionality"
+    Private Shared addedHandler As Boolean
+
+    Private Shared addedHandlerLockObject As New Object
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+    Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
+        If AppHost.O.SaveMySettingsOnExit Then
+            MySettings.Settings.Save()
+        End If
+    End Sub
+#End Region
+        
+        Public Shared ReadOnly Property [Default]() As AppSettings
+            Get
+                
+               If Not addedHandler Then
+                    SyncLock addedHandlerLockObject
+                        If Not addedHandler Then
+                            AddHandler AppHost.O.Shutdown, AddressOf AutoSaveSettings
+                            addedHandler = True
+                        End If
+                    End SyncLock
+                End If
+                Return defaultInstance
+            End Get
+        End Property
+        
+<Global.System.Configuration.UserScopedSettingAttribute(),  _
+ Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+ Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property UserSetting() As String
+            Get
+                Return CType(Me(Global.App.Viewer.Helpers.XXX("Zm""#tzt")),String)
+            End Get
+            Set
+                Me(Global.App.Viewer.Helpers.XXX("Zm""#tzt")) = CType(value,String)
+            End Set
+        End Property
+    End Class
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+    Friend Module MySettings
+        
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As AppSettings
+            Get
+                Return AppSettings.[Default]
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -1,0 +1,613 @@
+Option Strict Off
+Option Explicit On
+Imports System.IO
+
+Namespace DMThumbs
+Partial Public Class frmMain
+	Inherits System.Windows.Forms.Form
+
+#Region " Windows Forms Designer generated code "
+
+#End Region
+
+	Private bfu As Boolean
+	Private bfv As Boolean
+	Private bga As Boolean
+	Private bgb As Boolean
+	Private bge As Boolean
+	Private bgf As Boolean
+	Private bgg As Boolean
+	Private bgh As Integer
+	Private bgi As Boolean
+	Private bgn As Integer
+
+	Private Sub rl(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRotateRight.Click
+		If picThumb.Image Is Nothing = True Then
+			btnRotateLeft.Enabled = False
+			btnRotateRight.Enabled = False
+			Exit Sub
+		End If
+		
+		If bfv = False Then
+			
+			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
+			picThumb.Visible = False
+			picThumb.Image = va
+			
+			If bfq <> 1 Then qn()
+			
+			picThumb.Visible = True
+		Else
+			
+			Dim overflow As Integer
+			Dim previousLeft As Integer = picThumb.Left
+			If hs1.Visible = True Then
+				overflow = (picThumb.Image.Height + picThumb.Top) - (picPanel.Height - 18)
+			Else
+				overflow = (picThumb.Image.Height + picThumb.Top) - picPanel.Height
+			End If
+			
+			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
+			picThumb.Visible = False
+			picThumb.Image = va
+			
+			If bfq <> 1 Then qn()
+			
+			picThumb.Left = 0 - overflow
+			picThumb.Top = previousLeft
+			
+			qo()
+			
+			picThumb.Visible = True
+		End If
+	End Sub
+	Private Sub rm(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomIn.Click
+		qr(sender, e)
+	End Sub
+	Private Sub rn(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomOut.Click
+		qs(sender, e)
+	End Sub
+	Private Sub ro(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateLeft.Click
+		rk(sender, e)
+	End Sub
+	Private Sub rp(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateRight.Click
+		rl(sender, e)
+	End Sub
+	Private Sub rq(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSaveThumb.Click
+		
+	End Sub
+	Private Sub rr(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCached.Click
+		Dim outFile As FileStream
+		Dim slashPos As Integer
+		Dim FileString As String
+		
+		If lvwCacheThumbs.SelectedItems(0).Text <> "" Then
+			slashPos = lvwCacheThumbs.SelectedItems(0).Text.LastIndexOf("\")
+			If slashPos >= 0 Then
+				FileString = lvwCacheThumbs.SelectedItems(0).Text.Substring(slashPos + 1)
+			Else
+				FileString = lvwCacheThumbs.SelectedItems(0).Text
+			End If
+		Else
+			bgn = bgn + 1
+			FileString = alz("Sru yyj$2+!.""+/#") & bgn
+		End If
+		
+		Dim filter As String
+		If uz(0) = 255 And uz(1) = 216 Then						'JPEG
+			filter = "JPEG Files (*.jpg)|*.jpg|All files|*.*"
+		ElseIf uz(0) = 66 And uz(1) = 77 Then						'BMP
+			filter = alz("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
+			If FileString.EndsWith(alz("equ")) = False Then
+				If FileString.LastIndexOf(".") > 0 Then
+					FileString = FileString.Substring(0, FileString.LastIndexOf("."))
+					FileString = FileString & alz("2gsw")
+				End If
+			End If
+		ElseIf uz(0) = 137 And uz(1) = 80 Then					'PNG
+			filter = alz("g+%:d.#*)@ILQ982P|SX@?9")
+		ElseIf uz(0) = 215 And uz(1) = 205 Then				'WMF
+			filter = alz("n*$:d.#*)@ILQ@71P|SXG>8")
+		ElseIf uz(0) = 71 And uz(1) = 73 Then					'GIF
+			filter = alz("^&$:d.#*)@ILQ031P|SX7:8")
+		Else
+			filter = alz("T%&6]&*$3<EHMJJ|MRO")
+		End If
+		
+		With SFD1
+			.Title = ""
+			.FileName = FileString
+			.Filter = filter
+			If wk = 1 Then										'my pics
+				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
+			ElseIf wk = 2 Then									'my docs
+				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+			ElseIf wk = 3 Then									'specific folder
+				If My.Computer.FileSystem.DirectoryExists(wl) = True Then
+					.InitialDirectory = wl
+				Else
+					.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
+				End If
+			End If
+			If .ShowDialog = Windows.Forms.DialogResult.OK Then
+				wl = System.IO.Path.GetDirectoryName(.FileName)
+				txtLastSavePath.Text = wl
+				FileString = .FileName
+				Try
+					outFile = New FileStream(FileString, FileMode.Create)
+					outFile.Write(uz, 0, uz.Length)
+					outFile.Close()
+				Catch
+					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+				End Try
+			End If
+		End With
+		
+	End Sub
+	Private Sub rs(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCurrent.Click
+		Dim outFile As FileStream
+		Dim slashPos As Integer
+		Dim FileString As String
+		
+		If lvwCacheThumbs.SelectedItems(0).Text <> "" Then
+			slashPos = lvwCacheThumbs.SelectedItems(0).Text.LastIndexOf("\")
+			If slashPos >= 0 Then
+				FileString = lvwCacheThumbs.SelectedItems(0).Text.Substring(slashPos + 1)
+			Else
+				FileString = lvwCacheThumbs.SelectedItems(0).Text
+			End If
+			
+			If FileString.LastIndexOf(".") > 0 Then
+				FileString = FileString.Substring(0, FileString.LastIndexOf("."))
+			End If
+		Else
+			bgn = bgn + 1
+			FileString = alz("_t' qY#szyt") & bgn
+		End If
+		FileString = FileString & alz("2gsw")
+		Dim filter As String = alz("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
+		
+		With SFD1
+			.Title = alz("p$:*Ae=;<0:AI%96INC;Q E:A@WyQ")
+			.FileName = FileString
+			.Filter = filter
+			If wk = 1 Then										'my pics
+				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
+			ElseIf wk = 2 Then									'my docs
+				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+			ElseIf wk = 3 Then									'specific folder
+				If My.Computer.FileSystem.DirectoryExists(wl) = True Then
+					.InitialDirectory = wl
+				Else
+					.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
+				End If
+			End If
+			If .ShowDialog = Windows.Forms.DialogResult.OK Then
+				wl = System.IO.Path.GetDirectoryName(.FileName)
+				txtLastSavePath.Text = wl
+				FileString = .FileName
+				Try
+					Dim imageStream As MemoryStream = amg(picThumb.Image)
+					If imageStream Is Nothing = False Then
+						outFile = New FileStream(FileString, FileMode.Create)
+						Dim buffer(imageStream.Length - 1) As Byte
+						imageStream.Seek(0, SeekOrigin.Begin)
+						imageStream.Read(buffer, 0, imageStream.Length)
+						outFile.Seek(0, SeekOrigin.Begin)
+						outFile.Write(buffer, 0, imageStream.Length)
+						imageStream.Close()
+						outFile.Close()
+						imageStream.Dispose()
+					Else
+						alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+					End If
+				Catch
+					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+				End Try
+			End If
+		End With
+	End Sub
+	Private Sub rt(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
+		rs(sender, e)
+	End Sub
+	
+	Private Sub ru(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
+		If bfa = True Then
+			If bfb = x.lk Then
+				If vd < bfn Then
+					oo(vd + 1)
+				Else
+					btnNextPage.Enabled = False
+				End If
+			Else
+				If vd < bfo Then
+					oo(vd + 1)
+				Else
+					btnNextPage.Enabled = False
+				End If
+			End If
+		Else
+			If vd < bfp Then
+				oo(vd + 1)
+			Else
+				btnNextPage.Enabled = False
+			End If
+		End If
+	End Sub
+	Private Sub rv(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPreviousPage.Click
+		If vd > 1 Then
+			oo(vd - 1)
+		Else
+			btnPreviousPage.Enabled = False
+		End If
+	End Sub
+
+	Private Sub rw(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwCacheDetails.MouseDown
+		Dim heightAdjust As Integer
+		
+		If lvwCacheDetails.Cursor Is Cursors.Help Then
+			heightAdjust = 0
+			With frmToolTip
+				.TextLabel.Text = alz("{47yxqsJ303:!3>=EPT@L2;34\>[QCRA;O;3<?>>;`") & vbCrLf & vbCrLf & alz("G\^ir\Zn\wj_x jpfpzjl(""rp,qo(u1s&x5/%*#:/'=(2980-<E4:HB75L547=;R9G>VBFJDNBOHWn") & vbCrLf & vbCrLf & alz("") & vbCrLf & vbCrLf & alz("Uhpji qwq+m .x)v$3""(6$""0$;8+/0@9,4.-?GA64K4AEF:IGGG>DJDYHMBIH_NTb\QOf`Uc\R_S\`pZ`kif\ux`dlpy1")
+	
+				If wm = False Then
+					.TextLabel.Text = .TextLabel.Text & vbCrLf & vbCrLf & ye
+				Else
+					heightAdjust = -30
+				End If
+				.Left = e.X + lvwCacheDetails.Left + Me.Left + TabC.Left
+				.Top = e.Y + lvwCacheDetails.Top + Me.Top + TabC.Top
+				.Height = 200 + heightAdjust
+				
+				ug()
+				
+				.ShowDialog()
+				
+			End With
+		End If
+	End Sub
+	Private Sub rx(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwCacheDetails.SelectedIndexChanged
+		Dim index As Integer
+		Dim page As Integer
+		Dim pageStart As Integer
+		
+		If lvwCacheDetails.SelectedItems.Count > 0 Then
+			index = lvwCacheDetails.SelectedIndices(0)
+			'get page
+			page = CInt(Int(index / yg)) + 1
+			ve = index
+			If vd <> page Then
+				oo(page)
+			Else
+				'get index
+				pageStart = (page - 1) * yg
+				index = ve - pageStart
+				If index < yg Then
+					If bga = False Then									'prevents going into an inf loop from lvwcache
+						If lvwCacheThumbs.Items(index).Selected = False Then
+							bgb = True									'prevent event from unselecting this listview
+							lvwCacheThumbs.Items(index).Selected = True
+							lvwCacheThumbs.Select()
+							bgb = False
+						End If
+					End If
+				End If
+			End If
+			If bga = True Then
+				lvwCacheDetails.Items(ve).EnsureVisible()
+			Else
+				lvwCacheDetails.Select()
+			End If
+			
+		Else
+			If bga = False Then
+				bfu = False
+				Timer1.Enabled = True
+				qd()
+				pe()
+			End If
+		End If
+	End Sub
+	Private Sub ry() Handles TS1.Btn1CloseClick
+		qf()
+		TS1.Btn1Close.Enabled = False
+		sj()
+	End Sub
+	Private Sub rz() Handles TS1.Btn1ExitClick
+		qf()
+		Me.Close()
+	End Sub
+	
+	Friend Function sa(ByVal source As String) As String
+		Dim result As String = ""
+		
+		If source.Length > 0 Then
+			Dim i As Integer
+			For i = 0 To source.Length - 1
+				result = source.Substring(i, 1) & result
+			Next
+		End If
+		
+		Return result
+	End Function
+	Private Sub sb(ByVal forReports As Boolean)
+		Dim reportText As String = alz("")
+		Dim entryText As String
+		entryText = alz("")
+		
+		If forReports = True Then
+			mnuDeleteReport.Text = reportText
+			mnuDeleteComment.Enabled = False
+			mnuDeleteComment.Visible = False
+			mnuAddComment.Enabled = False
+			mnuAddComment.Visible = False
+			mnuSep.Visible = False
+			If lvwReports.Items.Count = 0 Then
+				mnuDeleteReport.Enabled = False
+			Else
+				If lvwReports.SelectedItems.Count = 0 Then
+					mnuDeleteReport.Enabled = False
+				Else
+					mnuDeleteReport.Enabled = True
+				End If
+			End If
+		Else
+			mnuDeleteReport.Text = entryText
+			mnuDeleteComment.Visible = True
+			mnuAddComment.Visible = True
+			mnuAddComment.Text = alz("dqrzueY!ep!az")
+			mnuSep.Visible = True
+			
+			If dgv1.Rows.Count = 0 Then
+				mnuDeleteReport.Enabled = False
+				mnuDeleteComment.Enabled = False
+				mnuAddComment.Enabled = False
+			Else
+				If dgv1.SelectedRows.Count = 0 Then
+					mnuDeleteReport.Enabled = False
+					mnuDeleteComment.Enabled = False
+					mnuAddComment.Enabled = False
+				Else
+					mnuDeleteReport.Enabled = True
+					If CStr(dgv1.SelectedRows(0).Cells(9).Value) = "" Then
+						mnuDeleteComment.Enabled = False
+						mnuAddComment.Enabled = True
+					Else
+						mnuAddComment.Text = alz("")
+						mnuAddComment.Enabled = True
+						mnuDeleteComment.Enabled = True
+					End If
+				End If
+			End If
+		End If
+	End Sub
+	Private Sub sc(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseDown
+		Dim heightAdjust As Integer
+		
+		If lvwReports.Cursor Is Cursors.Help Then
+			heightAdjust = 0
+			With frmToolTip
+				.TextLabel.Text = alz("7YUYMMe=Q]]addmW]hfcYrmv]xjhsu""rj%gst)!p!!%((10'.5#x3#:#3'$8**P") & vbCrLf & vbCrLf & alz("s/6=&%3A*:.+?1H/JB6BBFIQ=GKU<JVYBADJH_\NLVdS_gVaj\`SWYYqgjhpd`bbzticw$f&ymyy""%-r#u)2&(.6x)0$!%;>)=/:<D0:>HB71EM658><a") & vbCrLf & vbCrLf & alz(",LBE\C^VJVVZ]eSM`iQUV`nWg[Xl^^vulszaef#xm tjwktx%.($1+ y5-!--14<$<?7/.0=E.861:9?9NH=;RAF;BAXMM[UJH_9N\UKXLUYaj4Zec`VorYg^v_emnsjpj$,Gkl)#z,_s$$(+:B") & vbCrLf & vbCrLf & alz("qsykGbIp?CM)=HJ8S<;>DBQZTIG^XM[TJWKTXhOSTVVnhdqk`^umammqt!ylpq&im)#sm&.'y0w30""$z%9(3<%867+5<5CF?2:43E77O>DRLA?V,OCUIFY^;NTKW`s")
+		
+				If wm = False Then
+					.TextLabel.Text = .TextLabel.Text & vbCrLf & vbCrLf & ye
+				Else
+					heightAdjust = -30
+				End If
+				.Left = Me.Left + TabC.Left + lvwReports.Left + e.X
+				.Top = Me.Top + TabC.Top + lvwReports.Top + e.Y
+				.Height = 240 + heightAdjust
+				
+				ug()
+				
+				.ShowDialog()
+				
+			End With
+		End If
+	End Sub
+	Private Sub sd(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseUp
+		If My.Computer.Mouse.ButtonsSwapped = False Then
+			If e.Button = MouseButtons.Right Then
+				sb(True)
+				reportsPopup.Show(lvwReports, e.Location)
+			End If
+		Else
+			If e.Button = MouseButtons.Left Then
+				sb(True)
+				reportsPopup.Show(lvwReports, e.Location)
+			End If
+		End If
+	End Sub
+	Private Sub se(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwReports.SelectedIndexChanged
+		Dim loadFailed As Boolean
+		Dim success As Boolean
+		Dim reports As cq
+		Dim message As String
+		
+		reports = New cq
+		LockWindowUpdate(lvwReports.Handle.ToInt32)
+		bge = True												'stop multiple calls whilst processing this subroutine
+		
+		If lvwReports.SelectedItems.Count > 0 Then				'====================== REPORT SELECTED
+			
+			If bgg = True Then
+				bgi = True
+				message = alz("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & alz("")
+				If uv = False Then
+					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
+						sp(sender, New System.EventArgs())
+					End If
+				Else															'modern form
+					If anh(Handle, "RENRITIA Thumbs", "", message, bo.abf, bn.abd) = bp.abi Then
+						sp(sender, New System.EventArgs())
+					End If
+				End If
+			End If
+			
+			message = om()
+			message = sa(message)
+			
+			success = reports.arl(message)
+			If success = False Then
+				bgf = True
+				sf()
+				sj()
+				bge = False
+				LockWindowUpdate(0)
+				bgh = lvwReports.SelectedItems(0).Index
+				Me.Cursor = Cursors.Default
+				Exit Sub
+			End If
+			If bgf = True Then
+				bgf = False
+				sg()
+			End If
+			
+			Dim reportId As Integer = lvwReports.SelectedItems(0).Tag
+			
+			bgd = True
+			Me.Cursor = Cursors.WaitCursor
+			
+			success = reports.ara("", reportId, True, vf)
+			
+			Me.Cursor = Cursors.Default
+			bgd = False
+			
+			If success = False Then
+				If reports.InternalError <> cq.cs.aiw Then
+					bgf = True
+					sf()
+					reports.arn()
+					sj()
+					bge = False
+					LockWindowUpdate(0)
+					bgh = lvwReports.SelectedItems(0).Index
+					Me.Cursor = Cursors.Default
+					Exit Sub
+				End If
+			End If
+			
+			If vf.aja <> Nothing Then
+				DTPicker1.Text = vf.aja.ToShortDateString
+			End If
+			txtSubject.Text = vf.ajc
+			txtPreparedBy.Text = vf.ajb
+			
+			txtRef1.Text = vf.ajd							'report header
+			txtRef2.Text = vf.aje							'report header
+			
+			If vf.ajf <> "" Then
+				lblRepRef1.Text = vf.ajf
+			Else
+				If vw <> "" Then
+					lblRepRef1.Text = vw
+				Else
+					lblRepRef1.Text = alz("")
+				End If
+			End If
+			lblRepRef1.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef1.Width
+			
+			If vf.ajg <> "" Then
+				lblRepRef2.Text = vf.ajg
+			Else
+				If vx <> "" Then
+					lblRepRef2.Text = vx
+				Else
+					lblRepRef2.Text = alz("")
+				End If
+			End If
+			lblRepRef2.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef2.Width
+			txtFilename.Text = vf.ajh
+			If vf.ajl = cq.x.lk Then						  '1	  cache index
+				txtFileType.Text = alz("^s&zprqtzx") & "_idx.db"
+			ElseIf vf.ajl = cq.x.ll Then			'2		  thumbs32
+				txtFileType.Text = alz("^s&zprqtzx") & "_32.db"
+			ElseIf vf.ajl = cq.x.lm Then			'3		  thumbs96
+				txtFileType.Text = alz("^s&zprqtzx") & "_96.db"
+			ElseIf vf.ajl = cq.x.ln Then			'4		  thumbs256
+				txtFileType.Text = alz("^s&zprqtzx") & "_256.db"
+			ElseIf vf.ajl = cq.x.lo Then			'5		  thumbs1024
+				txtFileType.Text = alz("^s&zprqtzx") & "_1024.db"
+			ElseIf vf.ajl = cq.x.lp Then			'6		  cache list
+				txtFileType.Text = alz("5Ls 1238&+6""U&8<@")
+			Else
+				txtFileType.Text = ""
+			End If
+			
+			If vf.ajn > 0 Then								'7	  count
+				txtThumbCount.Text = vf.ajn
+			Else
+				txtThumbCount.Text = ""
+			End If
+			
+			If vf.ajk <> Nothing Then						'8
+				txtCreationDate.Text = vf.ajk.ToShortDateString & " " & vf.ajk.ToShortTimeString
+			Else
+				txtCreationDate.Text = ""
+			End If
+			
+			txtHash.Text = vf.aji						  '9		  hash
+			txtComments.Text = vf.ajm						'10		comments
+			
+			reports.aqv(vf.aiy, loadFailed, dgv1)
+			If loadFailed = True Then
+				message = alz("1NMF]RJ`ZOMd^SaZPbkU[Woceksei\`xnqoqgup#&mw *$tv&/'v''+.D") & vbCrLf & vbCrLf & alz("s-+B<1?8.H48<6ENA6OR:>UHEPQHNHk")
+				alt(message, "RENRITIA Thumbs", Me.Handle, "")
+			End If
+			
+			reports.arn()
+			sj()
+			
+			bgh = lvwReports.SelectedItems(0).Index
+			
+		Else			'======================================================= NO REPORT SELECTED
+			
+			If bgg = True Then
+				bgi = True
+				message = alz("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & alz("")
+				If uv = False Then
+					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
+						sp(sender, New System.EventArgs())
+					End If
+				Else							'modern form
+					If anh(Handle, "RENRITIA Thumbs", "", message, bo.abf, bn.abd) = bp.abi Then
+						sp(sender, New System.EventArgs())
+					End If
+				End If
+			End If
+			
+			sg()
+			sj()
+			bgh = -1
+			
+		End If
+		
+		pf()
+		bge = False
+		LockWindowUpdate(0)
+		
+	End Sub
+	Private Sub sf()
+		DTPicker1.Text = Now.ToShortDateString
+		DTPicker1.Enabled = False
+		lvwReports.Items.Clear()
+		dgv1.Rows.Clear()
+		txtSubject.Text = alz("")
+		txtSubject.ReadOnly = True
+		txtPreparedBy.Text = alz("")
+		txtPreparedBy.ReadOnly = True
+		txtRef1.Text = alz("")
+		txtRef1.ReadOnly = True
+		txtRef2.Text = alz("")
+		txtRef2.ReadOnly = True
+		txtFilename.Text = alz("")
+		txtFileType.Text = alz("")
+		txtThumbCount.Text = alz("")
+		txtComments.Text = alz("")
+		txtComments.ReadOnly = True
+		txtHash.Text = alz("")
+		txtCreationDate.Text = alz("")
+	End Sub
+
+End Class
+End Namespace

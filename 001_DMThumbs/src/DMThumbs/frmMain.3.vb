@@ -1,0 +1,734 @@
+Imports System.Threading
+Imports System.Math
+Imports System.Text.Encoding
+Imports System.Security.Cryptography
+Imports System.IO
+
+Namespace DMThumbs
+
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Private bg As System.ComponentModel.IContainer
+
+    Private p As String
+
+    Private bfa As Boolean
+
+    Private bfb As x
+
+    Private bfn As Integer
+    Private bfo As Integer
+    Private bfp As Integer
+
+    Private bgd As Boolean
+
+    Private bgo As Boolean
+    Private bgp As Boolean
+    Private bgq As Boolean
+    Private bgr As String
+    Private bgw As Integer
+    Private bgx As Integer
+
+    Private Sub oi(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        '*
+        ' Handles frmMain.Load
+        ' Purpose: Initialise procedure for program's main form
+        '*
+        Dim arg As String
+
+        Dim thHashCheck As New Thread(AddressOf ok)
+
+        ' Set program icon bitmap
+        MyBase.Icon = My.Resources.cube32h
+        ' Initialise startup form title
+        If bi.vj = False Then
+            If bgp <> bi.vc Then
+                bgp = False
+                bi.vc = False
+            End If
+            If bgp = False Then
+                MyBase.Text = MyBase.Text & bi.alz("")
+            End If
+        Else
+            qv()
+        End If
+
+        If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & bi.alz("")) Then
+            bi.uw = My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & bi.alz("")
+        Else
+            bi.uw = ""
+        End If
+        ' Initialise thumbnail pane labels
+        Me.lblPicThumb.Text = bi.alz("")
+        Me.lblThumbPreview.Text = bi.alz("")
+        ' Update Colour scheme
+        ti()
+        If bi.uv = False Then
+            Me.lblThumbPreview.BackColor = Color.FromArgb(229, 240, 255)
+            TS1.ColorScheme = GSToolStrip.bg.qw
+            PB1.ColorScheme = ah.ai.qw
+            Me.dgv1.RowsDefaultCellStyle.SelectionBackColor = Color.FromArgb(229, 240, 255)
+            Me.dgv1.RowsDefaultCellStyle.SelectionForeColor = Color.Blue
+            Me.txtLastPath.BackColor = Color.FromArgb(229, 240, 255)
+            Me.txtLastSavePath.BackColor = Color.FromArgb(229, 240, 255)
+        Else
+            Me.lblThumbPreview.BackColor = Color.FromArgb(229, 255, 240)
+            TS1.ColorScheme = GSToolStrip.bg.qv
+            PB1.ColorScheme = ah.ai.qv
+            DTPicker1.CalendarTitleBackColor = Color.FromArgb(15, 100, 100)
+            Me.dgv1.RowsDefaultCellStyle.SelectionBackColor = Color.FromArgb(229, 255, 240)
+            Me.dgv1.RowsDefaultCellStyle.SelectionForeColor = Color.FromArgb(15, 100, 100)
+            Me.txtLastPath.BackColor = Color.FromArgb(229, 255, 240)
+            Me.txtLastSavePath.BackColor = Color.FromArgb(229, 255, 240)
+            py()
+        End If
+
+        ' Initialise file progress bar
+        With PB1
+            .Minimum = 0
+            .Maximum = 100
+            .Visible = False
+        End With
+
+        ' Assign bitmaps to image buttons
+        Me.btnZoomIn.Image = Me.ILGen.Images(0)
+        Me.btnZoomOut.Image = Me.ILGen.Images(1)
+        Me.btnSave.Image = Me.ILGen.Images(2)
+        Me.btnRotateRight.Image = Me.ILGen.Images(3)
+        Me.btnRotateLeft.Image = Me.ILGen.Images(4)
+        Me.btnNextPage.Image = Me.ILGen16.Images(0)
+        Me.btnPreviousPage.Image = Me.ILGen16.Images(1)
+
+        ' Initialise thumbnail page display size (max thumbnails on page)
+        bi.yg = 15
+        pi()
+        [on]()
+        ' Select the first program tab
+        Me.TabPage1.Select()
+        qf()
+
+        If bi.vj = True Then Return
+
+        My.Application.DoEvents()
+
+        ' Start background thread that loads the reports list
+        thHashCheck.IsBackground = True
+        thHashCheck.Start()
+
+        ' Check command line arguments
+        For Each arg In My.Application.CommandLineArgs
+
+            If My.Computer.FileSystem.FileExists(arg) Then
+                bgr = arg
+                bgq = True
+            End If
+        Next
+
+        ' Store document view initial size for later comparison 
+        bgw = Me.Width
+        bgx = Me.Height
+
+        If bi.uv = True Then
+            If bi.zf = True Then
+                TS1.btn1copy.Text = bi.alz("")
+                TS1.btn1copy.Enabled = True
+                TS1.btn1copy.Visible = True
+                TS1.btn1sep.Visible = True
+            Else
+                TS1.btn1copy.Text = bi.alz("i;=GJ$9G@687:@>MV_KCDDT]DHROUQ\^]Ma]at")
+                TS1.btn1copy.Enabled = False     ' Disable the toolstrip item
+                TS1.btn1copy.Visible = True
+                TS1.btn1sep.Visible = True
+
+            End If
+        Else
+            TS1.btn1sep.Visible = False
+            TS1.btn1copy.Enabled = False     ' Disable the toolstrip item
+            TS1.btn1copy.Visible = False
+
+        End If
+
+    End Sub
+
+    Private Sub oj(ByVal reports() As cq.cw)
+        '*
+        ' Subroutine oj
+        ' Purpose: Adds the given reports to the Reports listview
+        '*
+        Dim i As Integer
+
+        ' Cycle thru available reports to add line to Reports listview
+        Try
+
+            For i = 0 To reports.Length - 1
+                Dim itm As New ListViewItem(reports(i).aja.ToShortDateString)
+                itm.SubItems.Add(reports(i).ajc)
+                itm.SubItems.Add(reports(i).ajb)
+                itm.SubItems.Add(CStr(reports(i).ajn))
+                itm.Tag = reports(i).aiy      ' Store report key value
+                lvwReports.Items.Add(itm)
+            Next
+        Catch
+        End Try
+
+    End Sub
+
+    Private Sub ok()
+        ' Purpose: Background thread that may import thumbnails from an earlier database and then loads the list of reports
+
+        Dim asr() As cq.cw
+        Dim lngReportNewKey As Integer
+        Dim LastPageNo As Integer
+        Dim prr As Boolean
+        Dim RegistryKey_Name_Page As Microsoft.Win32.RegistryKey
+
+        Dim hi1 As New cq
+
+        prr = False
+        Dim RegistryKey_Name_Thumbs As Microsoft.Win32.RegistryKey
+        Dim KeyName As String
+
+        ' Get document path for current user
+        Dim documentsPath As String = om()
+        documentsPath = sa(documentsPath)
+
+        bgo = True
+
+        '-------------------------------------------------------------------------
+        ' Check registry value indicating whether to check for a thumbnail import
+        '-------------------------------------------------------------------------
+        Dim LastPage As String
+
+        Dim RegistryKey_Path As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser
+        RegistryKey_Name_Thumbs = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True) ' True to Open registry with right to read/write
+        RegistryKey_Name_Page = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olo"), True)
+
+        If Not RegistryKey_Name_Thumbs Is Nothing Then
+            LastPage = CStr(RegistryKey_Name_Thumbs.GetValue(bi.alz("Xp(V!')r#$"), ""))
+            If LastPage = "True" Then
+                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(bi.alz(""), 6))
+                Dim checkImport As Boolean = False
+                If LastPageNo = 6 Then
+                    RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 0, Microsoft.Win32.RegistryValueKind.DWord)
+                    checkImport = True
+                ElseIf LastPageNo = 0 Then
+                    checkImport = True
+                End If
+
+                Dim ghi As Boolean = False
+                Dim pgHistDbName As String = ""
+                Dim root As String = bi.ux.Substring(0, bi.ux.Length - 1)
+                Dim tempFileName_DBTransit As String
+
+                ' Look for an earlier database file
+                tempFileName_DBTransit = root & bi.alz("")
+
+                If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
+                    ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                Else
+                    tempFileName_DBTransit = root & bi.alz("")
+                    If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
+                        ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                    Else
+                        tempFileName_DBTransit = root & bi.alz("")
+                        If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
+                            ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                        End If
+                    End If
+                End If
+
+                If ghi = True And checkImport = True Then
+
+                    Dim dbTemp As New cq
+                    ' Retrieve the current user's documents folder path and store in variable
+                    documentsPath = om()
+                    documentsPath = sa(documentsPath)
+                    prr = dbTemp.arm(tempFileName_DBTransit, documentsPath)
+                    If prr = True Then
+                        ' Get the no of thumbnails stored in this database
+                        Dim thCount As Integer = dbTemp.aqo()
+                        If thCount > 0 Then
+
+                            Dim performImportTranit As Boolean = False, cancelImportTransit As Boolean = False
+                            ' Ask the user if he wants to import thumbs from this file
+                            Dim msg As String = bi.alz(""), msgboxmsg As String = bi.alz("") & vbNewLine & vbNewLine & bi.alz(":fsripwt_mt!vr$yxhv!pp#-'wu1)xw)- 09(.<6+%9A+)=+--@3JD@MG<:QE=PU-AMMQTT]'EYGII\O*")
+
+                            If bi.uv = False Then
+                                Dim tempResult As MsgBoxResult = MsgBox(msgboxmsg, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, "RENRITIA Thumbs")
+                                If tempResult = MsgBoxResult.Yes Then
+                                    performImportTranit = True
+                                ElseIf tempResult = MsgBoxResult.Cancel Then
+                                    cancelImportTransit = True
+                                End If
+                            Else
+                                Dim result As bi.bp = bi.anh(Me.Handle, "RENRITIA Thumbs", msg, msgboxmsg, bi.bo.ano, bi.bn.abd)
+                                If result = bi.bp.abi Then
+                                    performImportTranit = True
+                                ElseIf result = bi.bp.abk Then
+                                    cancelImportTransit = True
+                                End If
+                            End If
+                            If performImportTranit = True Then
+                                RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 2, Microsoft.Win32.RegistryValueKind.DWord)
+                                Dim transitConversionOK As Boolean = False
+
+                                KeyName = bi.ux & bi.alz("")
+
+                                ' If the reports database does not exist, then create it
+                                If My.Computer.FileSystem.FileExists(KeyName) = False Then
+                                    prr = hi1.aqk(documentsPath)
+                                    If prr = False Then
+                                        ' Failed to create new Reports database
+                                        transitConversionOK = False
+                                    Else
+                                        transitConversionOK = True
+                                        lngReportNewKey = 1
+
+                                        prr = hi1.arl(documentsPath)
+                                        If prr = False Then
+                                            ' Failed to connect to the new Reports database
+                                            transitConversionOK = False
+                                        End If
+                                    End If
+
+                                Else
+                                    transitConversionOK = True
+                                    ' Attempt to connect to the Reports database
+                                    prr = hi1.arl(documentsPath)
+                                    If prr = False Then
+                                        transitConversionOK = False
+                                    Else
+                                        ' Database is now open for connection
+                                        lngReportNewKey = hi1.aqo() + 1
+                                    End If
+
+                                End If
+
+                                If transitConversionOK = True Then
+                                    Dim thcounter As Integer
+                                    Dim maxCount As Integer = thCount
+                                    Dim rp As New cq.ct
+                                    Dim lastRecordNo As Integer
+                                    Dim progressForm As New ae()
+
+                                    Try
+                                        With progressForm
+                                            .Text = bi.alz("")
+                                            .gspb.Minimum = 0
+                                            .gspb.Maximum = maxCount
+                                            .StartPosition = FormStartPosition.CenterScreen
+                                            .btnCancel.Text = bi.alz("")
+                                            .btnCancel.Enabled = False
+                                            .Show()
+                                        End With
+
+                                        For thcounter = 1 To maxCount
+                                            progressForm.gspb.Value += 1
+                                            progressForm.BringToFront()
+                                            progressForm.Refresh()
+
+                                            sh(rp)
+                                            prr = dbTemp.arc(thcounter, True, rp)
+                                            ' Store the retrieved record in the current database with a new key value
+                                            If prr = True Then
+                                                rp.aiy = lngReportNewKey
+                                                prr = hi1.arh(rp)
+                                                If prr = True Then
+                                                    lngReportNewKey += 1
+
+                                                    ' Retrieve the thumbnail keys associated with the record
+                                                    Dim arrThumbKeyHost(0) As Integer
+                                                    prr = dbTemp.aqu(rp.aiy, arrThumbKeyHost)
+                                                    If prr = True Then
+                                                        Dim xrf As New cq.cx
+                                                        Dim tk As String
+                                                        Dim tempFilePath As String
+                                                        Dim tempCopyToPath As String
+
+                                                        For lastRecordNo = 0 To arrThumbKeyHost.Length - 1
+                                                            si(xrf)
+                                                            If arrThumbKeyHost(lastRecordNo) > 0 Then
+                                                                tk = ""
+                                                                prr = dbTemp.aqx(arrThumbKeyHost(lastRecordNo), rp.ajo, True, xrf)
+
+                                                                If prr = True Then
+                                                                    Dim performIfFileThumbsCopy As Boolean = False
+                                                                    tempFilePath = ""
+                                                                    tempCopyToPath = ""
+                                                                    If rp.ajo = False AndAlso xrf.akf <> "" Then
+                                                                        tempFilePath = pgHistDbName & bi.alz("") & xrf.akf
+                                                                        If My.Computer.FileSystem.FileExists(tempFilePath) = True Then
+                                                                            performIfFileThumbsCopy = True
+                                                                        End If
+                                                                    End If
+                                                                    xrf.ajx = rp.aiy
+                                                                    ' Save the retrieved thumbnail in the new database
+                                                                    prr = hi1.aqs(xrf, rp)
+                                                                    If performIfFileThumbsCopy = True Then
+                                                                        tempCopyToPath = bi.ux & bi.alz("") & xrf.akf
+                                                                        If My.Computer.FileSystem.DirectoryExists(bi.ux & "\Thumbs") = False Then
+                                                                            My.Computer.FileSystem.CreateDirectory(bi.ux & "\Thumbs")
+                                                                            My.Application.DoEvents()
+                                                                        End If
+                                                                        My.Computer.FileSystem.CopyFile(tempFilePath, tempCopyToPath, True)
+                                                                    End If
+                                                                End If
+                                                            End If
+
+                                                        Next
+                                                    End If
+
+                                                End If
+
+                                            End If
+
+                                        Next
+                                        ' Enable the progressform's cancel button
+                                        progressForm.btnCancel.Text = bi.alz("")
+                                        progressForm.btnCancel.Enabled = True
+                                        progressForm.Close()
+                                        progressForm.Dispose()
+
+                                        ' Flush the new reports
+                                        hi1.arn()
+                                        ' Instantiate a new DB instance
+                                        hi1 = New cq
+                                    Catch
+                                        Try
+                                            progressForm.Close()
+                                            progressForm.Dispose()
+                                        Catch ex As Exception
+                                        End Try
+
+                                        hi1.arn()
+                                        ' Instantiate a new DB instance
+                                        hi1 = New cq
+                                        bi.alw()
+                                    End Try
+                                End If
+                            Else
+                                ' Unless cancelled, ask again on the next run
+                                If cancelImportTransit = False Then
+                                    RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 1, Microsoft.Win32.RegistryValueKind.DWord)
+                                End If
+                            End If
+                        End If
+
+                        ' Flush database just connected to 
+                        dbTemp.arn()
+                    End If
+
+                End If
+                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(bi.alz(""), 6))
+
+                If LastPageNo <> 0 Then
+                    RegistryKey_Name_Thumbs.DeleteValue(bi.alz("Xp(V!')r#$"))
+                End If
+
+            End If
+            RegistryKey_Name_Thumbs.Close()
+
+        End If
+        '-------------------------------------------------------------------------
+
+        KeyName = bi.ux & bi.alz("")
+
+        prr = True
+        If My.Computer.FileSystem.FileExists(KeyName) = False Then
+
+            My.Application.DoEvents()
+
+            ' Create the reports database
+            prr = hi1.aqk(documentsPath)
+            If prr = False Then
+                bgo = False
+                ol()
+                If hi1.InternalError = cq.cs.air Then
+                    bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                Else
+                    bi.alw()
+                End If
+            End If
+        End If
+
+        If prr = True Then
+            bgd = True
+
+            ' Attempt to create a connection to the reports table
+            prr = hi1.arl(documentsPath)
+            If prr = False Then
+                bgo = False
+                ol()
+                If hi1.InternalError = cq.cs.air Then
+                    Try
+                        bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                    Catch
+                        bi.alw()
+                    End Try
+                Else
+                    bi.alw()
+                End If
+            Else
+                prr = hi1.aqt(asr)
+                If prr = False Then
+                    bgo = False
+                    ol()
+                    If hi1.InternalError = cq.cs.air Then
+                        bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                    Else
+                        bi.alw()
+                    End If
+                ElseIf asr IsNot Nothing AndAlso asr.Length <> 0 Then
+                    If Me.lvwReports.InvokeRequired Then
+                        Dim updater As New y(AddressOf oj)
+                        Me.lvwReports.Invoke(updater, New Object() {asr})
+                    Else
+                        oj(asr)
+                    End If
+                End If
+            End If
+        End If
+
+        If bi.vc = True Then
+            dynTimer = New System.Timers.Timer
+            Dim interval As Integer = bi.ang(4, 12)
+            interval = interval * 1000
+            dynTimer.Interval = interval
+            dynTimer.Start()
+        End If
+
+
+        If hi1.IsOpen = True Then hi1.arn()
+        hi1 = Nothing
+
+        If Me.lvwReports.InvokeRequired Then
+            Dim e1 As New aa(AddressOf sj)
+            Me.lvwReports.Invoke(e1)
+        Else
+            sj()
+        End If
+
+        bgd = False
+
+    End Sub
+    Private Sub ol()
+        ' Subroutine Name: ol
+        ' Purpose: Clears the list of reports and the report details
+        '*
+        Me.btnCreateReport.Enabled = False
+        Me.btnDeleteReport.Enabled = False
+        Me.btnUpdateReport.Enabled = False
+        Me.lvwReports.Items.Clear()
+        ' Reset Tab 6 controls
+        DTPicker1.Enabled = False
+        dgv1.Rows.Clear()
+        txtPreparedBy.Text = ""
+        txtSubject.Text = ""
+        txtRef1.Text = ""
+        txtRef2.Text = ""
+        txtComments.Text = ""
+        DTPicker1.Value = Now
+        txtFilename.Text = ""
+        txtCreationDate.Text = ""
+        txtFileType.Text = ""
+        txtHash.Text = ""
+        txtThumbCount.Text = ""
+        ' Disable command buttons
+        btnUpdateReferences.Enabled = False
+        txtPrefRef1.Text = ""
+        txtPrefRef2.Text = ""
+
+    End Sub
+    Friend Function om() As String
+        Return bi.alz("")
+    End Function
+
+    Private Sub [on]()
+        Dim i As Integer
+
+        ' Reports listview columns
+        With Me.lvwReports.Columns
+            .Add(bi.alz("Hfzl"), 90, HorizontalAlignment.Left)
+            .Add(bi.alz("Z""ktpo&"), 160, HorizontalAlignment.Left)
+            .Add(bi.alz(""), 80, HorizontalAlignment.Left)
+            .Add(bi.alz("Zo""vl#"), 60, HorizontalAlignment.Center)
+        End With
+
+        If bi.uv = False Then
+            Me.txtFilename.BackColor = Color.FromArgb(229, 240, 255)
+            Me.txtFileType.BackColor = Color.FromArgb(229, 240, 255)
+            Me.txtThumbCount.BackColor = Color.FromArgb(229, 240, 255)
+            Me.txtCreationDate.BackColor = Color.FromArgb(229, 240, 255)
+            Me.txtHash.BackColor = Color.FromArgb(229, 240, 255)
+        Else
+            Me.txtFilename.BackColor = Color.FromArgb(229, 255, 240)
+            Me.txtFileType.BackColor = Color.FromArgb(229, 255, 240)
+            Me.txtThumbCount.BackColor = Color.FromArgb(229, 255, 240)
+            Me.txtCreationDate.BackColor = Color.FromArgb(229, 255, 240)
+            Me.txtHash.BackColor = Color.FromArgb(229, 255, 240)
+        End If
+        ' Make the first ten grid columns read-only
+        For i = 0 To 9
+            Me.dgv1.Columns(i).ReadOnly = True
+        Next
+
+        sg()
+        sj()
+
+    End Sub
+    Private Sub oo(ByVal pageNo As Integer)
+
+        '*
+        ' Subroutine oo
+        ' Purpose: Controls the page navigation of the document thumbnails
+        '*
+        Dim prr As Boolean
+
+        If bfa And bfb = x.lk Then
+            prr = po(pageNo)
+            If prr = False Then
+                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                qf()
+                Return
+            Else
+                bi.vd = pageNo
+                op()
+                lblPage.Text = bi.alz("Wipo+F-") & pageNo & " of " & bfn
+            End If
+        ElseIf bfa Then
+            prr = pm(pageNo)
+            If prr = False Then
+                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                qf()
+                Return
+            Else
+                bi.vd = pageNo
+                ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
+                op()
+                lblPage.Text = bi.alz("Wipo+F-") & pageNo & bi.alz("$tl'") & bfo
+            End If
+        Else
+            prr = pn(pageNo)
+            If prr = False Then
+                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                qf()
+                Return
+            Else
+                bi.vd = pageNo
+                ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
+                op()
+                lblPage.Text = bi.alz("Wipo+F-") & pageNo & bi.alz("$tl'") & bfp
+            End If
+        End If
+
+        If bi.ve = -1 Then
+            qd()
+            pe()
+        Else
+            Dim newFinish As Integer
+            Dim tempindex As Integer
+
+            Dim newRolover As Integer
+            ' Get the range of thumbnail indexes shown on the new page
+            newFinish = (pageNo - 1) * bi.yg
+            newRolover = newFinish + lvwCacheThumbs.Items.Count - 1
+
+            ' Keep the selected thumbnail selected if it is on this page
+            If bi.ve <= newRolover And bi.ve >= newFinish Then
+                tempindex = bi.ve - newFinish
+                lvwCacheThumbs.Items.Item(tempindex).Selected = True
+                lvwCacheThumbs.Select()
+                Return
+            Else
+                bi.ve = -1
+                qd()
+                pe()
+            End If
+        End If
+    End Sub
+
+    Private Sub op()
+        ' Disables and enables the Go next and Go previous page depending on user's current position in
+        ' the document's thumbnail pages
+
+        If bfa And bfb = x.lk Then
+            If lvwCacheThumbs.Items.Count > 0 Then
+                If bi.vd = 1 Then
+                    btnPreviousPage.Enabled = False
+                    If bfn > 1 Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                ElseIf bi.vd > 1 Then
+                    btnPreviousPage.Enabled = True
+                    If bfn > bi.vd Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                Else
+                    btnPreviousPage.Enabled = False
+                    btnNextPage.Enabled = False
+                End If
+            Else
+                btnPreviousPage.Enabled = False
+                btnNextPage.Enabled = False
+            End If
+        ElseIf bfa Then
+            If lvwCacheThumbs.Items.Count > 0 Then
+                If bi.vd = 1 Then
+                    btnPreviousPage.Enabled = False
+                    If bfo > 1 Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                ElseIf bi.vd > 1 Then
+                    btnPreviousPage.Enabled = True
+                    If bfo > bi.vd Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                Else
+                    btnPreviousPage.Enabled = False
+                    btnNextPage.Enabled = False
+                End If
+            Else
+                btnPreviousPage.Enabled = False
+                btnNextPage.Enabled = False
+            End If
+        Else
+            If lvwCacheThumbs.Items.Count > 0 Then
+                If bi.vd = 1 Then
+                    btnPreviousPage.Enabled = False
+                    If bfp > 1 Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                ElseIf bi.vd > 1 Then
+                    btnPreviousPage.Enabled = True
+                    If bfp > bi.vd Then
+                        btnNextPage.Enabled = True
+                    Else
+                        btnNextPage.Enabled = False
+                    End If
+                Else
+                    btnPreviousPage.Enabled = False
+                    btnNextPage.Enabled = False
+                End If
+            Else
+                btnPreviousPage.Enabled = False
+                btnNextPage.Enabled = False
+            End If
+        End If
+
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,481 @@
+Option Strict On
+Option Explicit On
+
+Imports System.IO
+
+Namespace DMThumbs
+Partial Public Class frmMain
+    Inherits Form
+
+    Dim _StreamCacheFile As FileStream
+    Dim _CacheThumbType As enuDbThumbType
+    Dim _NextSearchByteLoc As Integer
+    Dim _SelectedDirs() As stuCacheDirs
+    Dim _nTotalDirs As Integer
+    Dim _AllVidSongs() As stuCacheVidOrSongs
+    Dim _ntVideos As Integer
+
+    Dim _MaxThumbsPageNumber As Integer
+    Dim _MaxVidPageNumber As Integer
+    Dim _LocPageNumber As Double
+    Dim _ntFoundSubDirs As Integer
+    Dim _ntNoThumb As Integer
+
+
+    Private Sub ClearSelectedCacheThumbs()
+        'clear highlight of selected thumbnails
+        Dim Lvi As ListViewItem
+        For Each Lvi In lvwCacheThumbs.SelectedItems
+            Lvi.Selected = False
+        Next
+        For Each Lvi In lvwCacheDetails.SelectedItems
+            Lvi.Selected = False
+        Next Lvi
+    End Sub
+
+
+    Private Sub ClearSelectedExifs()
+        'clear highlight from any selected exifs
+        Dim dgvRow As DataGridViewRow
+
+        For Each dgvRow In dgv1.Rows
+            dgvRow.Selected = False
+        Next
+    End Sub
+
+    Private Sub ClearSelectedReportThumbs()
+        'clear highlight of selected report thumbs
+        Dim lvi As ListViewItem
+        For Each lvi In lvwReports.SelectedItems
+            If lvi.Selected Then
+                lvi.Selected = False
+            End If
+        Next lvi
+    End Sub
+
+    Private Sub ClrThumbLV()
+        lvwCacheThumbs.Items.Clear()
+        lvwCacheThumbs.LargeImageList = Nothing
+        IL1.Images.Clear()
+        pShowSelectedInfo()
+    End Sub
+
+    Private Sub ClrDetailLV()
+        Dim mColl As ListView.ColumnHeaderCollection
+        mColl = lvwCacheDetails.Columns
+        mColl.Clear()
+        mColl.Add(alz("Mquo+UQ"), 120, HorizontalAlignment.Left)
+        mColl.Add(alz(""), 74, HorizontalAlignment.Center)
+        mColl.Add(alz("Hfzl"), 76, HorizontalAlignment.Center)
+        mColl.Add(alz("Xnsl"), 60, HorizontalAlignment.Center)
+        mColl.Add(alz(""), 64, HorizontalAlignment.Right)
+        mColl.Add(alz(""), 64, HorizontalAlignment.Right)
+        mColl.Add(alz("]r%yo.AEG"), 70, HorizontalAlignment.Right)
+        mColl.Add(alz("^s&zp/AADG"), 74, HorizontalAlignment.Right)
+        mColl = Nothing
+    End Sub
+
+    Private Sub ClrDetailLIM3LV()
+        Dim mColl As ListView.ColumnHeaderCollection
+        mColl = lvwCacheDetails.Columns
+        mColl.Clear()
+        mColl.Add(alz("Mquo+UQ"), 140, HorizontalAlignment.Left)
+        mColl.Add(alz(""), 80, HorizontalAlignment.Center)
+        mColl.Add(alz(""), 180, HorizontalAlignment.Left)
+        mColl.Add(alz("`u(!r1ayz- 0"), 100, HorizontalAlignment.Right)
+        mColl = Nothing
+    End Sub
+
+    Private Sub ClrDirLV()
+        Dim mColl As ListView.ColumnHeaderCollection
+        mColl = lvwCacheDetails.Columns
+        mColl.Clear()
+        mColl.Add(alz(""), 60, HorizontalAlignment.Left)
+        mColl.Add(alz(""), 190, HorizontalAlignment.Left)
+        mColl.Add(alz(""), 160, HorizontalAlignment.Left)
+        mColl.Add(alz(""), 110, HorizontalAlignment.Right)
+        mColl = Nothing
+    End Sub
+
+    Private Sub RdCacheInf()
+        ' get basic info from cache file: number of thumbs, number of dirs, etc
+        Dim blRepeatRead As Boolean
+        Dim blIsBigTable As Boolean
+        Dim blReadOk As Boolean
+        Dim ntTransferArraySize As Integer
+        Dim ntHdrLen As Integer
+        Dim ntThisIndexLen As Integer
+        Dim nxtAdd As Integer
+        Dim nPctDone As Integer
+
+        _ntFoundSubDirs = 0
+        _ntNoThumb = 0
+        _NextSearchByteLoc = 0
+        _StreamCacheFile.Seek(_NextSearchByteLoc, SeekOrigin.Begin)
+        ReDim TransferArray(65535)
+        ntTransferArraySize = _StreamCacheFile.Read(TransferArray, 0, 65536)
+        If ntTransferArraySize < 65536 Then
+            ReDim Preserve TransferArray(ntTransferArraySize - 1)
+        End If
+        If (TransferArray(0) <> 67 Or TransferArray(1) <> 77 Or _
+            TransferArray(2) <> 77 Or TransferArray(3) <> 77) _
+            Then
+            'doesn't start with header, bag out
+            FileReadError()
+            Exit Sub
+        End If
+        If TransferArray(8) = 0 Then
+            _CacheThumbType = enuDbThumbType.DbThumb32X32
+        ElseIf TransferArray(8) = 1 Then
+            _CacheThumbType = enuDbThumbType.DbThumb96X96
+        ElseIf TransferArray(8) = 2 Then
+            _CacheThumbType = enuDbThumbType.DbThumb256X256
+        ElseIf TransferArray(8) = 3 Then
+            _CacheThumbType = enuDbThumbType.DbThumb1024X1024
+        Else
+            _CacheThumbType = enuDbThumbType.NoThumbType
+        End If
+
+        nxtAdd = 4
+        ntHdrLen = TransferArray(nxtAdd) + TransferArray(nxtAdd + 1) * 256 +
+            TransferArray(nxtAdd + 2) * 256 * 256 +
+            (TransferArray(nxtAdd + 3) And &H7F) * 256 * 256 * 256
+        _nTotalDirs = TransferArray(nxtAdd + 16) + TransferArray(nxtAdd + 17) * 256 +
+            TransferArray(nxtAdd + 18) * 256 * 256 +
+            (TransferArray(nxtAdd + 19) And &H7F) * 256 * 256 * 256
+        nxtAdd = nxtAdd + ntHdrLen
+        If _nTotalDirs = 0 Then Exit Sub
+        If _nTotalDirs >= 200 Then
+            blIsBigTable = True
+            lblLoadIndex.Text = alz("")
+            lblLoadIndex.Left = 178
+            lblLoadIndex.Top = 18
+            lblLoadIndex.Visible = True
+            DoDelay(1)
+            PB1.Value = 0
+            PB1.Visible = True
+        End If
+        ReDim _SelectedDirs(63)
+        lvwCacheDetails.BeginUpdate()
+        Dim lvi As ListViewItem
+        Dim ntArraySizeOld As Integer
+        Dim nextAddRebased As Integer
+        nextAddRebased = 0
+        nPctDone = 0
+        Do While (_NextSearchByteLoc + nxtAdd < (_StreamCacheFile.Length - 56))
+            If TransferArray(nxtAdd) <> 67 Or TransferArray(nxtAdd + 1) <> 77 Or _
+            TransferArray(nxtAdd + 2) <> 77 Or TransferArray(nxtAdd + 3) _
+            <> 77 Then
+                If nextAddRebased <> 0 Then
+                    Exit Do
+                End If
+                FileReadError()
+                Exit Sub
+            End If
+            ntThisIndexLen = TransferArray(nxtAdd + 4) + TransferArray(nxtAdd + 5) * 256 +
+                TransferArray(nxtAdd + 6) * 256 * 256 +
+                (TransferArray(nxtAdd + 7) And &H7F) * 256 * 256 * 256
+            If nextAddRebased > _SelectedDirs.Length - 1 Then
+                ReDim Preserve _SelectedDirs(_SelectedDirs.Length - 1 + 64)
+            End If
+            Do
+                blReadOk = RdCacheDirInf(TransferArray, nxtAdd, _NextSearchByteLoc, _SelectedDirs(nextAddRebased))
+                If blReadOk Then
+                    Exit Do
+                End If
+                If blRepeatRead Then
+                    Exit Do
+                End If
+                _NextSearchByteLoc = _NextSearchByteLoc + nxtAdd
+                If _NextSearchByteLoc >= (_StreamCacheFile.Length - 1) Then
+                    Exit Do
+                End If
+                If (_StreamCacheFile.Length - _NextSearchByteLoc) < 65536 Then
+                    ntArraySizeOld = CInt((_StreamCacheFile.Length - _NextSearchByteLoc - 1))
+                Else
+                    ntArraySizeOld = 65535
+                End If
+                nxtAdd = 0
+                ReDim TransferArray(ntArraySizeOld)
+                _StreamCacheFile.Seek(_NextSearchByteLoc, SeekOrigin.Begin)
+                _StreamCacheFile.Read(TransferArray, 0, ntArraySizeOld + 1)
+                blRepeatRead = True
+            Loop
+            If Not blReadOk Then
+                Exit Do
+            End If
+
+            lvi = New ListViewItem
+            If _SelectedDirs(nextAddRebased).dps <> 0 Then
+                lvi = lvwCacheDetails.Items.Add(Hex(_SelectedDirs(nextAddRebased).dps), _
+                    "K" & nextAddRebased)
+            Else
+                lvi = lvwCacheDetails.Items.Add("0000000000000000", _
+                    "K" & nextAddRebased)
+            End If
+            If _SelectedDirs(nextAddRebased).pdps > 0 Then
+                lvi.SubItems.Add(alz("\ix"))
+                _ntFoundSubDirs = _ntFoundSubDirs + 1
+            Else
+                lvi.SubItems.Add(alz("Pr"))
+            End If
+            If Not (gRegistered) Then
+                If _ntNoThumb = 0 Then
+                    If _ntFoundSubDirs >= (5) Then
+                        _ntNoThumb = nextAddRebased
+                    End If
+                End If
+            End If
+            If _SelectedDirs(nextAddRebased).Dirn <> "" Then
+                lvi.SubItems.Add(_SelectedDirs(nextAddRebased).Dirn)
+            Else
+                lvi.SubItems.Add("-")
+            End If
+            If _SelectedDirs(nextAddRebased).pdt > 0 Then
+                lvi.SubItems.Add("0x" & Hex(_SelectedDirs(nextAddRebased).pdt))
+            Else
+                lvi.SubItems.Add(alz("q3f"))
+            End If
+            nextAddRebased = nextAddRebased + 1
+            nxtAdd = nxtAdd + ntThisIndexLen
+            If blIsBigTable Then
+                If (Int((_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length) > nPctDone) Then
+                    nPctDone = CInt(Int((_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length))
+                    If nPctDone < PB1.Maximum Then
+                        PB1.Value = nPctDone
+                    Else
+                        PB1.Value = PB1.Maximum
+                    End If
+                End If
+            End If
+
+            If (nxtAdd + 56) > (TransferArray.Length - 1) Then
+                _NextSearchByteLoc = _NextSearchByteLoc + nxtAdd
+                If _NextSearchByteLoc >= (_StreamCacheFile.Length - 1) Then
+                    Exit Do
+                End If
+                If (_StreamCacheFile.Length - _NextSearchByteLoc) < 65536 Then
+                    ntArraySizeOld = CInt((_StreamCacheFile.Length - _NextSearchByteLoc - 1))
+                Else
+                    ntArraySizeOld = 65535
+                End If
+                nxtAdd = 0
+                ReDim TransferArray(ntArraySizeOld)
+                _StreamCacheFile.Seek(_NextSearchByteLoc, SeekOrigin.Begin)
+                _StreamCacheFile.Read(TransferArray, 0, ntArraySizeOld + 1)
+            End If
+        Loop
+
+        lvwCacheDetails.EndUpdate()
+        If _nTotalDirs <> nextAddRebased Then _nTotalDirs = nextAddRebased
+        ReDim Preserve _SelectedDirs(nextAddRebased)
+        SortDetailLV()
+        LastSelectedIndex = -1
+        ShowPrevPage(1)
+        _LocPageNumber = 1
+        ShowCurrPage()
+        CkCmds()
+        ShowCacheStats()
+
+        If blIsBigTable Then
+            lblLoadIndex.Visible = False
+            PB1.Visible = False
+        End If
+    End Sub
+
+    Private Function RdCacheThumbInfo(ByVal atq As Integer) As Boolean
+        Dim ntThumbResultSq As Integer
+        Dim iRowCtr As Integer
+
+        If _SelectedDirs(0).dps = 0 Then
+            Return False
+        End If
+        ClrThumbLV()
+        lvwCacheThumbs.LargeImageList = IL1
+
+
+        If atq > _MaxThumbsPageNumber Then atq = _MaxThumbsPageNumber
+        Dim IndexFrom As Integer
+        Dim IndexTo As Integer
+        IndexFrom = ((atq - 1) * ThumbsPerPage)
+        IndexTo = IndexFrom + ThumbsPerPage - 1
+        If atq = _MaxThumbsPageNumber Then
+            If _nTotalDirs Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _nTotalDirs Mod ThumbsPerPage - 1
+        End If
+
+        Dim Img As Image
+        Dim Img32 As Image
+        Dim lvi As ListViewItem
+        Dim nTempnum As Integer
+        If Not (gRegistered) Then
+            If _ntNoThumb = 0 Then _ntNoThumb = 4
+        End If
+        For iRowCtr = IndexFrom To IndexTo
+            If (Not (gRegistered) And iRowCtr > _ntNoThumb) Then
+                lvi = New ListViewItem
+                lvi.Text = _SelectedDirs(iRowCtr).Dirn
+                lvi.ImageKey = "need"
+                lvi.Tag = "NEED"
+                lvwCacheThumbs.Items.Add(lvi)
+                lvi = Nothing
+            ElseIf _SelectedDirs(iRowCtr).pdps > 0 Then
+                Img = RdCacheDirImg("", _SelectedDirs(iRowCtr).pdt,
+                                                  _SelectedDirs(iRowCtr).pdps,
+                                                  _StreamCacheFile)
+                Img32 = cropped(Img, 64, 64, Color.White)
+                IL1.Images.Add("th" & iRowCtr, Img32)
+                Img32.Dispose()
+
+                'Add a New Item to The ListView
+                lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
+                    _SelectedDirs(iRowCtr).Dirn, ("th" & iRowCtr))
+
+                If _CacheThumbType = enuDbThumbType.DbThumb32X32 Then
+                    lvi.Tag = "32"
+                ElseIf _CacheThumbType = enuDbThumbType.DbThumb96X96 Then
+                    lvi.Tag = "96"
+                ElseIf _CacheThumbType = enuDbThumbType.DbThumb256X256 Then
+                    lvi.Tag = "256"
+                ElseIf _CacheThumbType = enuDbThumbType.DbThumb1024X1024 Then
+                    lvi.Tag = "1024"
+                End If
+
+                If gOptions.LibDbPath <> "" Then
+                    If Not (btnCreateReport.Enabled) Then
+                        Dim bTemp As Boolean
+                        Dim cdb As New clsDatabase
+                        Dim sTestPath As String
+                        Dim tempArt As clsDatabase.TypeArtist = Nothing
+
+                        sTestPath = ForExistingPath()
+                        sTestPath = GetPathTrimSlash(sTestPath)
+
+                        bTemp = cdb.bOpenMDBconnect(sTestPath)
+                        If bTemp Then
+                            bTemp = cdb.FoundSong(Hex(_SelectedDirs(iRowCtr).dps), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
+                            If bTemp Then
+                                lvi.ForeColor = Color.Red
+                            End If
+                        End If
+                        cdb.CloseMDBFile()
+                    End If
+                End If
+                Img.Dispose()
+                lvi = Nothing
+
+            Else
+                lvi = New ListViewItem
+                lvi.Text = _SelectedDirs(iRowCtr).Dirn
+                lvi.ImageKey = alz("")
+                lvi.Tag = "NO"
+                lvwCacheThumbs.Items.Add(lvi)
+                lvi = Nothing
+
+            End If
+        Next iRowCtr
+        If LastSelectedIndex <> -1 Then
+            ntThumbResultSq = GetIndexDirListView()
+            If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
+                lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
+                lvwCacheThumbs.Select()
+            End If
+        End If
+        Return True
+    End Function
+
+    Private Function RdCacheThumbVidInfo(ByVal atq As Integer) As Boolean
+        Dim ntThumbResultSq As Integer
+        Dim iRowCtr As Integer
+
+        ClrThumbLV()
+        lvwCacheThumbs.LargeImageList = IL1
+
+
+        If atq > _MaxVidPageNumber Then atq = _MaxVidPageNumber
+        Dim IndexFrom As Integer
+        Dim IndexTo As Integer
+        IndexFrom = ((atq - 1) * ThumbsPerPage)
+        IndexTo = IndexFrom + ThumbsPerPage - 1
+        If atq = _MaxVidPageNumber Then
+            If _ntVideos Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _ntVideos Mod ThumbsPerPage - 1
+        End If
+
+        Dim Img As Image
+        Dim Img32 As Image
+        Dim lvi As ListViewItem
+        Dim nTempnum As Integer
+        _ntNoThumb = 5
+        For iRowCtr = IndexFrom To IndexTo
+            If _AllVidSongs(iRowCtr).dt > 0 Then
+                If Not (gRegistered) And (atq > 1 Or iRowCtr > _ntNoThumb) Then
+                    lvi = New ListViewItem
+                    lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
+                    lvi.ImageKey = alz("rjkk")
+                    lvi.Tag = alz("RJKK")
+                    lvwCacheThumbs.Items.Add(lvi)
+                    lvi = Nothing
+                Else
+                    Img = RdCacheVidImg(iRowCtr + 1)
+                    If Img Is Nothing Then
+                        lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
+                            _AllVidSongs(iRowCtr).sNameInTag, alz(""))
+                        lvi.Tag = "XX"
+                    Else
+                        Img32 = cropped(Img, 64, 64, Color.White)
+                        IL1.Images.Add("th" & iRowCtr, Img32)
+
+                        'Add a New Item to The ListView
+                        lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
+                            _AllVidSongs(iRowCtr).sNameInTag, ("th" & iRowCtr))
+
+                        If gOptions.LibDbPath <> "" Then
+                            If Not (btnCreateReport.Enabled) Then
+                                Dim bTemp As Boolean
+                                Dim cdb As New clsDatabase
+                                Dim sTestPath As String
+                                Dim tempArt As clsDatabase.TypeArtist = Nothing
+
+                                sTestPath = ForExistingPath()
+                                sTestPath = GetPathTrimSlash(sTestPath)
+
+                                bTemp = cdb.bOpenMDBconnect(sTestPath)
+                                If bTemp Then
+                                    bTemp = cdb.FoundSong(CStr(iRowCtr), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
+                                    If bTemp Then
+                                        lvi.ForeColor = Color.Red
+                                    End If
+                                End If
+                                cdb.CloseMDBFile()
+                            End If
+                        End If
+                        Img.Dispose()
+                        Img32.Dispose()
+                    End If
+                End If
+            Else
+                lvi = New ListViewItem
+                lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
+                lvi.ImageKey = alz("")
+                lvi.Tag = "NO"
+                lvwCacheThumbs.Items.Add(lvi)
+                lvi = Nothing
+                If Not (gRegistered) Then
+                    _ntNoThumb = _ntNoThumb + 1
+                End If
+            End If
+            If _StreamCacheFile.Length > 7340032 AndAlso (gRegistered Or Not (gRegistered) And atq = 1 And iRowCtr <= _ntNoThumb) Then
+                lvwCacheThumbs.Refresh()
+            End If
+        Next iRowCtr
+        If LastSelectedIndex <> -1 Then
+            ntThumbResultSq = GetIndexDirListView()
+            If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
+                lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
+                lvwCacheThumbs.Select()
+            End If
+        End If
+        Return True
+    End Function
+
+End Class
+End Namespace
