@@ -71,12 +71,12 @@ Partial Public Class frmMain
     Friend WithEvents mnuDeleteComment As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents chkShowComments As System.Windows.Forms.CheckBox
     Friend WithEvents Thumb As System.Windows.Forms.DataGridViewImageColumn
-    Friend WithEvents FileID As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents FileRef As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ThumbDate As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents FileType As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents FileIDCol As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents FileRefCol As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ThumbDateCol As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents FileTypeCol As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents ThumbSize As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ThumbOffset As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ThumbOffsetCol As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents TData1Col As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents TData2Col As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents CommentsCol As System.Windows.Forms.DataGridViewTextBoxColumn
