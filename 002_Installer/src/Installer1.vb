@@ -205,7 +205,7 @@ Imports Microsoft.Win32
             End If
         End If
         If fLaunch Then
-            Dim oFile As System.IO.FileStream = New System.IO.FileStream(szLaunch, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite)
+            Dim oFile As System.IO.FileStream = New System.IO.FileStream(szLaunch, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite)
             Dim OutStream As System.IO.StreamWriter = New System.IO.StreamWriter(oFile)
             ' The launch marker holds the install path on one line.
             OutStream.WriteLine(sztargp)
@@ -295,7 +295,7 @@ Imports Microsoft.Win32
                             If My.Computer.FileSystem.DirectoryExists(CheckPath) Then
                                 My.Computer.FileSystem.DeleteDirectory(CheckPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                             End If
-                            My.Computer.FileSystem.DeleteFile(szTarget, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                            FileIO.FileSystem.DeleteFile(szTarget, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
                             szTarget = sSA + "Tortetro\DM Thumbs\2.3"
                             If My.Computer.FileSystem.DirectoryExists(szTarget) Then
                                 My.Computer.FileSystem.DeleteDirectory(szTarget, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -324,7 +324,7 @@ Imports Microsoft.Win32
                             If My.Computer.FileSystem.DirectoryExists(CheckPath) Then
                                 My.Computer.FileSystem.DeleteDirectory(CheckPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                             End If
-                            My.Computer.FileSystem.DeleteFile(szTarget, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                            FileIO.FileSystem.DeleteFile(szTarget, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
                             szTarget = sSA + "Tortetro\DM Thumbs\2.3"
                             If My.Computer.FileSystem.DirectoryExists(szTarget) Then
                                 My.Computer.FileSystem.DeleteDirectory(szTarget, FileIO.DeleteDirectoryOption.DeleteAllContents)
