@@ -6,24 +6,15 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private CacheFS As FileStream
-    Private CacheFile As String
     Private CurrentImagePath As String
-    Private FolderMatch As Boolean
-    Private SourceCacheLoadState As enuSourceCache
     Private CacheFileIndex() As udtCacheFileIndex
-    Private CacheFileIndexLen As Integer
     Private CacheFileItems() As clsCacheFileItem
     Private CacheFileItemsLoad() As clsCacheFileItemLoad
-    Private ImageRes As Double
-    Friend SelectAllResults As Boolean
     Private SourceCacheShowDate As Date
     Private PlaybackActive As Boolean
-    Private SourceCacheInitialLoadActive As Boolean
     Private IsSelectingItem As Boolean
     Private IsPlaybackLoading As Boolean
     Private IsSelectingListView As Boolean
-    Private ExportMetadataEnabled As Boolean
 
     Private Sub PictureImageInit()
         If Not (g_Image Is Nothing) Then

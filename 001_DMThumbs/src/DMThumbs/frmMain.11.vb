@@ -2,17 +2,6 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' Scale factor applied to the source size. For example, 0.5 on an 800x600 source gives a
-    ''' 400x300 preview bitmap.
-    ''' </summary>
-    Private dZoomLevel As Double
-    ''' <summary>
-    ''' True while the last update found the image larger than the panel and left picThumb in
-    ''' AutoSize mode. False once it was reset to fill the panel. The first oversized update after
-    ''' False centres the view.
-    ''' </summary>
-    Private blLastZoom As Boolean
 
     Private Sub frmMainImages()
         ' Without a source there is nothing to scale, so frmClear and ThumbDraw run and no bitmap

@@ -6,15 +6,10 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Dim FSVista As FileStream
-    Dim OpenFilePath As String
-    Dim OpenedFile As Boolean
-    Dim ThumbType As CacheFileType
     Dim SdbIndex32() As VistaIndexEntry
     Dim SdbIndex() As VistaEntry
     Dim zoomValue As Double
     Dim scrollbarsNeeded As Boolean
-    Dim ExportData As Boolean
     Dim licenseCheckActive As Boolean
 
     Private Sub ZoomThumb()

@@ -11,21 +11,13 @@ Partial Public Class frmMain
 
 #Region " Variables "
 
-    Private subThumbDb As IO.FileStream
-    Private strCacheFilePath As String
-    Private chrFilePath As String
-    Private bolIsCacheFolder As Boolean
-    Private udtReadingMode As enuReadingMode
     Private arrCacheList() As udtCacheList
     Private arrIndexPath() As udtCacheThumbInfo
-    Private dblZoom As Double
-    Private bolInternalZoom As Boolean
     Private bolMouseDownH As Boolean                  ' flag for horiz scrollbar drag
     Private bolMouseDownV As Boolean                  ' flag for vert scrollbar drag
     Private curXh As Integer                          ' X coordinate of the mouse when pressed
     Private curYv As Integer                          ' Y coordinate of the mouse when pressed
     Private bolIsViewing As Boolean
-    Private bolCaseOpen As Boolean
 
 #End Region
 
@@ -89,7 +81,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Read thumbnail to picturebox
-                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataSize, udtThumbHead.intDataOffset, subThumb)
+                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataOffset, udtThumbHead.intDataSize, subThumb)
 
                         If modGlobals.bmpThumb Is Nothing Then
                             If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -174,7 +166,7 @@ Partial Public Class frmMain
 
             ElseIf Me.bolIsCacheFolder = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -268,7 +260,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Read thumbnail to picturebox
-                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataSize, udtThumbHead.intDataOffset, subThumb)
+                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataOffset, udtThumbHead.intDataSize, subThumb)
 
                         If modGlobals.bmpThumb Is Nothing Then
                             If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -352,7 +344,7 @@ Partial Public Class frmMain
 
             ElseIf Me.bolIsCacheFolder = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -769,7 +761,7 @@ Partial Public Class frmMain
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
             If dblZoom <> 1 Then
-                ZoomThumb()
+                frmMainImages()
             End If
             Me.picThumb.Visible = True
         Else
@@ -786,7 +778,7 @@ Partial Public Class frmMain
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
             If dblZoom <> 1 Then
-                ZoomThumb()
+                frmMainImages()
             End If
             Me.picThumb.Left = intNewLeft
             Me.picThumb.Top = -intNewTop

@@ -11,12 +11,9 @@ Partial Public Class frmMain
 #End Region
 
 	Private bfu As Boolean
-	Private bfv As Boolean
-	Private bga As Boolean
 	Private bgb As Boolean
 	Private bge As Boolean
 	Private bgf As Boolean
-	Private bgg As Boolean
 	Private bgh As Integer
 	Private bgi As Boolean
 	Private bgn As Integer
@@ -499,8 +496,8 @@ Partial Public Class frmMain
 			If vf.ajf <> "" Then
 				lblRepRef1.Text = vf.ajf
 			Else
-				If vw <> "" Then
-					lblRepRef1.Text = vw
+				If PrefRef1 <> "" Then
+					lblRepRef1.Text = PrefRef1
 				Else
 					lblRepRef1.Text = alz("")
 				End If
@@ -510,8 +507,8 @@ Partial Public Class frmMain
 			If vf.ajg <> "" Then
 				lblRepRef2.Text = vf.ajg
 			Else
-				If vx <> "" Then
-					lblRepRef2.Text = vx
+				If PrefRef2 <> "" Then
+					lblRepRef2.Text = PrefRef2
 				Else
 					lblRepRef2.Text = alz("")
 				End If

@@ -10,21 +10,14 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private FullRepFilename As String
-    Private R_ReportCurrentLocation As String
     Private R_ReportDestinationID As ReportLocation
     Private R_ReportThumbCount As Integer
     Private R_ReportDestinationCount As Integer
     Private R_ReportRecurseThumbCount As Integer
     Private LCOnce As Boolean
-    Private CacheInUse As Boolean
-    Private R_Restoring As Boolean
     Private R_FileWasUpdated As Boolean
-    Private R_LastSelectedReportRow As Integer
-    Private R_StartingReport As Boolean
     Private R_CreatedDemo As Boolean
     Private StartingDemo As Boolean
-    Private DatabaseIsOpen As Boolean
 
 #Region "Sub Routines"
     Private Sub SetDefaultReportValues()

@@ -6,16 +6,11 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Dim dbPath As String
 
-    Dim listOfIDX As ListSource
     Dim listOfIDXEntries() As IDXEntry 'idx头
     Dim listOfDBEntries() As DBEntry
     Dim listOfThumbsDBEntries() As ThumbsDBEntry
 
-    Dim Abort_Add As Boolean
-    Dim Abort_Load As Boolean
-    Dim funclist_is_wait As Boolean
 
 
     Private Sub mnuAddToReport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAddToReport.Click
@@ -271,8 +266,8 @@ Partial Public Class frmMain
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
             presentImg = GetImagefromThumbsDBnum(ftdmodFulls,
-                                                 currthumbsDBEntry2.Filesize,
                                                  currthumbsDBEntry2.offsetofFile,
+                                                 currthumbsDBEntry2.Filesize,
                                                  jpegFileData,
                                                  Nothing)
 
@@ -343,8 +338,8 @@ Partial Public Class frmMain
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
-                                                 listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
+            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).offsetofFile, _
+                                                 listOfDBEntries(actualThumbNumberInList).Filesize, jpegFileData, _
                                                  fs)
             If presentImg Is Nothing Then
                 actualThumbInfos.pWidth = 0
@@ -492,8 +487,8 @@ Partial Public Class frmMain
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
             presentImg = GetImagefromThumbsDBnum(ftdmodFulls, _
-                                                 currthumbsDBEntry2.Filesize, _
-                                                 currthumbsDBEntry2.offsetofFile, jpegFileData, _
+                                                 currthumbsDBEntry2.offsetofFile, _
+                                                 currthumbsDBEntry2.Filesize, jpegFileData, _
                                                  Nothing)
 
 
@@ -564,8 +559,8 @@ Partial Public Class frmMain
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
-                                                 listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
+            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).offsetofFile, _
+                                                 listOfDBEntries(actualThumbNumberInList).Filesize, jpegFileData, _
                                                  fs)
             If presentImg Is Nothing Then
                 actualThumbInfos.pWidth = 0

@@ -12,15 +12,9 @@ Partial Public Class frmMain
 
     Private bg As System.ComponentModel.IContainer
 
-    Private p As String
 
-    Private bfa As Boolean
 
-    Private bfb As x
 
-    Private bfn As Integer
-    Private bfo As Integer
-    Private bfp As Integer
 
     Private bgd As Boolean
 
@@ -67,16 +61,16 @@ Partial Public Class frmMain
         ti()
         If bi.uv = False Then
             Me.lblThumbPreview.BackColor = Color.FromArgb(229, 240, 255)
-            TS1.ColorScheme = GSToolStrip.bg.qw
-            PB1.ColorScheme = ah.ai.qw
+            TS1.ColorScheme = GSToolStrip.ColorSchemes.Blue
+            PB1.ColorScheme = GSProgressBar.ColorSchemes.Blue
             Me.dgv1.RowsDefaultCellStyle.SelectionBackColor = Color.FromArgb(229, 240, 255)
             Me.dgv1.RowsDefaultCellStyle.SelectionForeColor = Color.Blue
             Me.txtLastPath.BackColor = Color.FromArgb(229, 240, 255)
             Me.txtLastSavePath.BackColor = Color.FromArgb(229, 240, 255)
         Else
             Me.lblThumbPreview.BackColor = Color.FromArgb(229, 255, 240)
-            TS1.ColorScheme = GSToolStrip.bg.qv
-            PB1.ColorScheme = ah.ai.qv
+            TS1.ColorScheme = GSToolStrip.ColorSchemes.Green
+            PB1.ColorScheme = GSProgressBar.ColorSchemes.Green
             DTPicker1.CalendarTitleBackColor = Color.FromArgb(15, 100, 100)
             Me.dgv1.RowsDefaultCellStyle.SelectionBackColor = Color.FromArgb(229, 255, 240)
             Me.dgv1.RowsDefaultCellStyle.SelectionForeColor = Color.FromArgb(15, 100, 100)

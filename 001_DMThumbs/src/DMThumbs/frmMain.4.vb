@@ -11,14 +11,9 @@ Partial Public Class frmMain
     Private p_Ver4 As Boolean
     Private p_MyPicHeader As MyPicHeader
     Private DataOut() As ThumbEntry
-    Private p_NumDataOutRecords As Integer
     Private p_AryDEV() As DelimEntry
-    Private p_NumDelimetedRecords As Integer
-    Friend cdtb As Boolean
     Private tb_Is_Cache As Boolean
     Private p_ThumbLoadYes As Boolean
-    Private p_cmdCancel As Boolean
-    Private b_Compare_Mode As Boolean
     Private p_SetTxtLastPathTemp As String
     Private p_SetTxtLastPath As Boolean
 

@@ -8,27 +8,22 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private bey As FileStream
-    Private bez As String
 
     Private bfc As Integer
     Private bfd() As u
     Private bfe As Integer
-    Private bfg As Integer
     Private bfh() As w
     Private bfi As Integer
     Private bfj As Boolean
     Private bfk As Boolean
     Private bfl As Boolean
     Private bfm As Boolean
-    Private bfq As Double
     Friend bfr As Boolean
     Private bfs As Boolean
     Private bft As Date
     Private bgc As Boolean
     Private bgm As Boolean
     Private bgt As Integer
-    Private bgu As Integer
 
 #Region "Index"
     Private Sub oy()

@@ -7,17 +7,11 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits Form
 
-    Dim _StreamCacheFile As FileStream
-    Dim _CacheThumbType As enuDbThumbType
     Dim _NextSearchByteLoc As Integer
     Dim _SelectedDirs() As stuCacheDirs
     Dim _nTotalDirs As Integer
     Dim _AllVidSongs() As stuCacheVidOrSongs
-    Dim _ntVideos As Integer
 
-    Dim _MaxThumbsPageNumber As Integer
-    Dim _MaxVidPageNumber As Integer
-    Dim _LocPageNumber As Double
     Dim _ntFoundSubDirs As Integer
     Dim _ntNoThumb As Integer
 

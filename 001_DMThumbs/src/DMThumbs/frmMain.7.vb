@@ -6,23 +6,11 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits Form
 
-    Private piFilePath As String
-    Private pbCacheLoaded As Boolean
 
-    Private ptoAddInfo As frmMain.udtOpenInfo
     Private patCacheThumbs() As frmMain.udtAddress
-    Private pnTotalCacheThumbs As Integer
     Private patDatabaseThumbs() As frmMain.udtCacheHeader
-    Private pnTotalDatabaseThumbs As Integer
 
-    Private pnTotalFromTF As Integer
 
-    Private pbLoadFromT32 As Boolean
-    Private pbLoadFromT96 As Boolean
-    Private pbLoadFromT256 As Boolean
-    Private pbLoadFromT1024 As Boolean
-    Private pnNumOfSavePics As Integer
-    Private pnPadding As Integer
 
     Private Function LoadCache_256_96_32(ByVal ipPageNum As Integer) As Boolean
         'fixed: the problem with loading of the 256px 96px and 32px

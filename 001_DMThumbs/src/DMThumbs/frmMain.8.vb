@@ -5,9 +5,7 @@ Imports System.IO
 Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
-    Private siCacheFile As FileStream
     Private siMainImages() As sImageInfo
-    Friend bCompressBMPS As Boolean
 
     ''' <summary>
     ''' Rebuilds the entry's image from its chain of cache blocks. It returns Nothing when the

@@ -6,18 +6,13 @@ Partial Public Class frmMain
 
 #Region "Private Declarations"
 
-    Private m_fsThumbs As System.IO.FileStream
 
     'report
-    Private m_ReportsCount As Integer
-    Private m_ReportsFilteredCount As Integer
-    Private m_CacheThumbsCount As Integer
     Private m_PageCount As Integer
     Private m_PageCount2 As Integer
     Private m_CachePageCount As Integer
 
     'modes
-    Friend m_25ReportMode As Boolean
 
 #End Region
 

@@ -125,10 +125,6 @@ Partial Public Class frmMain
     Friend Const FILE_FLAG_BACKUP_SEMANTICS As Integer = &H2000000
 
 #Region "File Parsing Variables"
-    ''' <summary>
-    ''' This stream belongs to the form and is not closed by Dispose above.
-    ''' </summary>
-    Dim fs As IO.FileStream
 
     Dim strFilename As String
     Dim strOutputChars As String

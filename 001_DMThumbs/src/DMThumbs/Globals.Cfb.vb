@@ -1,0 +1,387 @@
+Namespace DMThumbs
+
+''' <summary>Compound-file (Thumbs.db) header values: sector and mini-sector sizes, mini-stream cutoff, table positions.</summary>
+Public Structure CompoundHeader
+    Public lThumbSize As Integer
+    Public lMiniBlockSize As Integer
+    Public lMaxCacheIndex As Integer
+    Public lFatSectors As Integer
+    Public lDirStart As Integer
+    Public lMiniFatStart As Integer
+    Public lExtStart As Integer
+    Public lExtSectors As Integer
+
+    Public ReadOnly Property aco As Integer
+        Get
+            Return lThumbSize
+        End Get
+    End Property
+End Structure
+
+''' <summary>Compound-file directory entry (acx name, ada type: 0 empty, 2 stream, 5 root; adb unused slot).</summary>
+Public Structure clsExportImage1
+    Public acx As String
+    Public ada As Integer
+    Public adb As Boolean
+    Public lSeekIndex As Integer
+    Public lSeekVal As Integer
+    Public acy As Date
+    Public acz As Date
+
+    Public ReadOnly Property lg As Integer
+        Get
+            Return lSeekIndex
+        End Get
+    End Property
+
+    Public ReadOnly Property OBN As Integer
+        Get
+            Return lSeekIndex
+        End Get
+    End Property
+
+    Public ReadOnly Property lh As Integer
+        Get
+            Return lSeekVal
+        End Get
+    End Property
+
+    Public ReadOnly Property Last As Integer
+        Get
+            Return lSeekVal
+        End Get
+    End Property
+End Structure
+
+''' <summary>Thumbs.db catalog row: item number, file name, time.</summary>
+Public Structure clsFilterItem1
+    Public add As Integer
+    Public adc As String
+    Public ade As Date
+End Structure
+
+Partial Module bi
+
+    Public gCacheHeader As CompoundHeader
+    ''' <summary>Sector allocation table (FAT).</summary>
+    Public vl() As Integer
+    ''' <summary>Directory entries in directory order; slot 0 is the root.</summary>
+    Public siImageInfo() As clsExportImage1
+    ''' <summary>Number of directory slots read.</summary>
+    Public vp As Integer
+    ''' <summary>Catalog rows and their number.</summary>
+    Public vs() As clsFilterItem1
+    Public vr As Integer
+    ''' <summary>Master allocation table: the sectors that hold the FAT.</summary>
+    Public g_ZoomPercentage() As Integer
+    ''' <summary>Mini-sector allocation table.</summary>
+    Public g_ZoomLeft() As Integer
+    ''' <summary>Sectors of the extended master table.</summary>
+    Public g_ZoomTop() As Integer
+
+    Public ReadOnly Property vk As CompoundHeader
+        Get
+            Return gCacheHeader
+        End Get
+    End Property
+
+    Public Property vo As clsExportImage1()
+        Get
+            Return siImageInfo
+        End Get
+        Set(ByVal value As clsExportImage1())
+            siImageInfo = value
+        End Set
+    End Property
+
+    Public ReadOnly Property g_uDB As clsExportImage1()
+        Get
+            Return siImageInfo
+        End Get
+    End Property
+
+    Public Property g_Export As clsExportImage1()
+        Get
+            Return siImageInfo
+        End Get
+        Set(ByVal value As clsExportImage1())
+            siImageInfo = value
+        End Set
+    End Property
+
+    Public Property g_FilterItems As clsFilterItem1()
+        Get
+            Return vs
+        End Get
+        Set(ByVal value As clsFilterItem1())
+            vs = value
+        End Set
+    End Property
+
+    ''' <summary>Reads the header into gCacheHeader and its 109 master-table entries into g_ZoomPercentage.</summary>
+    Public Function amb(ByVal fs As System.IO.Stream) As Boolean
+        Dim h(511) As Byte
+        If Not CfRead(fs, 0, h, 0, 512) Then Return False
+        If BitConverter.ToUInt64(h, 0) <> &HE11AB1A1E011CFD0UL Then Return False
+        Dim shift As Integer = BitConverter.ToUInt16(h, 30)
+        Dim miniShift As Integer = BitConverter.ToUInt16(h, 32)
+        If shift < 7 OrElse shift > 16 OrElse miniShift >= shift Then Return False
+
+        With gCacheHeader
+            .lThumbSize = 1 << shift
+            .lMiniBlockSize = 1 << miniShift
+            .lFatSectors = BitConverter.ToInt32(h, 44)
+            .lDirStart = BitConverter.ToInt32(h, 48)
+            .lMaxCacheIndex = BitConverter.ToInt32(h, 56)
+            .lMiniFatStart = BitConverter.ToInt32(h, 60)
+            .lExtStart = BitConverter.ToInt32(h, 68)
+            .lExtSectors = BitConverter.ToInt32(h, 72)
+        End With
+        If gCacheHeader.lFatSectors < 1 Then Return False
+
+        ReDim g_ZoomPercentage(Math.Min(gCacheHeader.lFatSectors, 109) - 1)
+        For i As Integer = 0 To UBound(g_ZoomPercentage)
+            g_ZoomPercentage(i) = BitConverter.ToInt32(h, 76 + 4 * i)
+        Next
+        g_ZoomTop = New Integer(-1) {}
+        Return True
+    End Function
+
+    ''' <summary>Reads the FAT sectors that the header lists into vl.</summary>
+    Public Function amm(ByVal fs As System.IO.Stream) As Boolean
+        vl = New Integer(-1) {}
+        If g_ZoomPercentage Is Nothing OrElse g_ZoomPercentage.Length = 0 Then Return False
+        Return CfReadFat(fs, 0)
+    End Function
+
+    ''' <summary>Follows the extended master table and appends the FAT sectors it lists to vl.</summary>
+    Public Function amn(ByVal fs As System.IO.Stream) As Boolean
+        Dim first As Integer = g_ZoomPercentage.Length
+        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim buf(size - 1) As Byte
+        Dim master As New List(Of Integer)(g_ZoomPercentage)
+        Dim ext As New List(Of Integer)
+        Dim sector As Integer = gCacheHeader.lExtStart
+
+        Do While sector >= 0 AndAlso ext.Count < gCacheHeader.lExtSectors AndAlso master.Count < gCacheHeader.lFatSectors
+            If Not CfReadSector(fs, sector, buf) Then Return False
+            ext.Add(sector)
+            For i As Integer = 0 To size \ 4 - 2
+                If master.Count >= gCacheHeader.lFatSectors Then Exit For
+                master.Add(BitConverter.ToInt32(buf, 4 * i))
+            Next
+            sector = BitConverter.ToInt32(buf, size - 4)
+        Loop
+
+        g_ZoomTop = ext.ToArray()
+        g_ZoomPercentage = master.ToArray()
+        Return CfReadFat(fs, first)
+    End Function
+
+    ''' <summary>Reads the mini-sector allocation table into g_ZoomLeft.</summary>
+    Public Function amx(ByVal fs As System.IO.Stream) As Boolean
+        Dim chain() As Integer = Nothing
+        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim buf(size - 1) As Byte
+
+        GetCacheIndex(gCacheHeader.lMiniFatStart, False, chain)
+        ReDim g_ZoomLeft(chain.Length * (size \ 4) - 1)
+        For i As Integer = 0 To chain.Length - 1
+            If Not CfReadSector(fs, chain(i), buf) Then Return False
+            System.Buffer.BlockCopy(buf, 0, g_ZoomLeft, i * size, size)
+        Next
+        Return True
+    End Function
+
+    ''' <summary>Reads every directory slot, in order, into siImageInfo; vp is their number.</summary>
+    Public Function amy(ByVal fs As System.IO.Stream) As Boolean
+        Dim chain() As Integer = Nothing
+        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim perSector As Integer = size \ 128
+        Dim buf(size - 1) As Byte
+
+        GetCacheIndex(gCacheHeader.lDirStart, False, chain)
+        If chain.Length = 0 Then Return False
+        ReDim siImageInfo(chain.Length * perSector - 1)
+        For i As Integer = 0 To chain.Length - 1
+            If Not CfReadSector(fs, chain(i), buf) Then Return False
+            For j As Integer = 0 To perSector - 1
+                siImageInfo(i * perSector + j) = CfDirEntry(buf, j * 128)
+            Next
+        Next
+        vp = siImageInfo.Length
+        Return True
+    End Function
+
+    ''' <summary>Reads the Catalog stream into vs/vr and marks its directory slot unused, so that only thumbnails are listed.</summary>
+    Public Function ana(ByVal fs As System.IO.Stream) As Boolean
+        vr = 0
+        ReDim vs(0)
+        Dim index As Integer
+        For index = 0 To UBound(siImageInfo)
+            If siImageInfo(index).ada = 2 AndAlso String.Compare(siImageInfo(index).acx, "Catalog", True) = 0 Then Exit For
+        Next
+        If index > UBound(siImageInfo) Then Return False
+        siImageInfo(index).adb = True
+
+        Dim data() As Byte = CfReadStream(fs, siImageInfo(index))
+        If data Is Nothing OrElse data.Length < 16 Then Return False
+        Dim pos As Integer = BitConverter.ToUInt16(data, 0)
+        Dim count As Integer = BitConverter.ToInt32(data, 4)
+        Dim rows As New List(Of clsFilterItem1)
+        Dim row As clsFilterItem1
+
+        Do While rows.Count < count AndAlso pos + 16 <= data.Length
+            Dim length As Integer = BitConverter.ToInt32(data, pos)
+            If length < 16 OrElse length > data.Length - pos Then Exit Do
+            Dim nameEnd As Integer = pos + 16
+            Do While nameEnd + 1 < pos + length AndAlso (data(nameEnd) <> 0 OrElse data(nameEnd + 1) <> 0)
+                nameEnd += 2
+            Loop
+            row.add = BitConverter.ToInt32(data, pos + 4)
+            row.ade = CfDate(BitConverter.ToInt64(data, pos + 8))
+            row.adc = System.Text.Encoding.Unicode.GetString(data, pos + 16, nameEnd - pos - 16)
+            rows.Add(row)
+            pos += length
+        Loop
+
+        vr = rows.Count
+        If vr = 0 Then Return False
+        vs = rows.ToArray()
+        Return True
+    End Function
+
+    ''' <summary>Sector chain (FAT, mini = False) or mini-sector chain (mini FAT) from start; empty when start is no sector.</summary>
+    Public Sub GetCacheIndex(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
+        Dim table() As Integer = If(mini, g_ZoomLeft, vl)
+        Dim sectors As New List(Of Integer)
+        If table IsNot Nothing Then
+            Dim sector As Integer = start
+            Do While sector >= 0 AndAlso sector < table.Length AndAlso sectors.Count < table.Length
+                sectors.Add(sector)
+                sector = table(sector)
+            Loop
+        End If
+        chain = sectors.ToArray()
+    End Sub
+
+    Public Sub anc(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
+        GetCacheIndex(start, mini, chain)
+    End Sub
+
+    Public Sub GetActualData(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
+        GetCacheIndex(start, mini, chain)
+    End Sub
+
+    Private Function CfReadFat(ByVal fs As System.IO.Stream, ByVal first As Integer) As Boolean
+        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim buf(size - 1) As Byte
+        Dim start As Integer = vl.Length
+        ReDim Preserve vl(start + (g_ZoomPercentage.Length - first) * (size \ 4) - 1)
+        For i As Integer = first To g_ZoomPercentage.Length - 1
+            If Not CfReadSector(fs, g_ZoomPercentage(i), buf) Then Return False
+            System.Buffer.BlockCopy(buf, 0, vl, start * 4 + (i - first) * size, size)
+        Next
+        Return True
+    End Function
+
+    Private Function CfDirEntry(ByVal b() As Byte, ByVal p As Integer) As clsExportImage1
+        Dim entry As clsExportImage1
+        Dim nameChars As Integer = Math.Min(CInt(BitConverter.ToUInt16(b, p + 64)), 64) \ 2 - 1
+        entry.acx = If(nameChars > 0, System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2), "")
+        entry.ada = b(p + 66)
+        entry.adb = (entry.ada = 0)
+        entry.acy = CfDate(BitConverter.ToInt64(b, p + 100))
+        entry.acz = CfDate(BitConverter.ToInt64(b, p + 108))
+        entry.lSeekIndex = BitConverter.ToInt32(b, p + 116)
+        entry.lSeekVal = BitConverter.ToInt32(b, p + 120)
+        Return entry
+    End Function
+
+    ''' <summary>Whole stream of a directory entry: big sectors from its chain, or mini sectors inside the root's stream (slot 0).</summary>
+    Private Function CfReadStream(ByVal fs As System.IO.Stream, ByVal entry As clsExportImage1) As Byte()
+        If entry.lSeekVal <= 0 OrElse entry.lSeekVal > fs.Length Then Return Nothing
+        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim mini As Boolean = entry.lSeekVal < gCacheHeader.lMaxCacheIndex
+        Dim unit As Integer = If(mini, gCacheHeader.lMiniBlockSize, size)
+        Dim chain() As Integer = Nothing
+        Dim rootChain() As Integer = Nothing
+        Dim data(entry.lSeekVal - 1) As Byte
+        Dim pos, count As Integer
+        Dim offset As Long
+
+        GetCacheIndex(entry.lSeekIndex, mini, chain)
+        If mini Then GetCacheIndex(siImageInfo(0).lSeekIndex, False, rootChain)
+        For i As Integer = 0 To chain.Length - 1
+            count = Math.Min(unit, data.Length - pos)
+            If count <= 0 Then Exit For
+            If mini Then
+                offset = CLng(chain(i)) * unit
+                If offset \ size >= rootChain.Length Then Return Nothing
+                offset = 512L + CLng(rootChain(CInt(offset \ size))) * size + offset Mod size
+            Else
+                offset = 512L + CLng(chain(i)) * size
+            End If
+            If Not CfRead(fs, offset, data, pos, count) Then Return Nothing
+            pos += count
+        Next
+        If pos < data.Length Then Return Nothing
+        Return data
+    End Function
+
+    Private Function CfReadSector(ByVal fs As System.IO.Stream, ByVal sector As Integer, ByVal buf() As Byte) As Boolean
+        If sector < 0 Then Return False
+        Return CfRead(fs, 512L + CLng(sector) * gCacheHeader.lThumbSize, buf, 0, buf.Length)
+    End Function
+
+    Private Function CfRead(ByVal fs As System.IO.Stream, ByVal offset As Long, ByVal buf() As Byte, ByVal start As Integer, ByVal count As Integer) As Boolean
+        If offset < 0 OrElse offset + count > fs.Length Then Return False
+        fs.Seek(offset, System.IO.SeekOrigin.Begin)
+        Dim done, n As Integer
+        Do While done < count
+            n = fs.Read(buf, start + done, count - done)
+            If n <= 0 Then Return False
+            done += n
+        Loop
+        Return True
+    End Function
+
+    Private Function CfDate(ByVal fileTime As Long) As Date
+        If fileTime > 0 AndAlso fileTime <= DateTime.MaxValue.ToFileTimeUtc() Then Return Date.FromFileTime(fileTime)
+        Return Nothing
+    End Function
+
+End Module
+
+Partial Module CACHE
+    Public ReadOnly Property gBlockSize As Integer
+        Get
+            Return gCacheHeader.lThumbSize
+        End Get
+    End Property
+
+    Public ReadOnly Property gBlockThumb As Integer
+        Get
+            Return gCacheHeader.lMiniBlockSize
+        End Get
+    End Property
+
+    Public ReadOnly Property gMiniCutoff As Integer
+        Get
+            Return gCacheHeader.lMaxCacheIndex
+        End Get
+    End Property
+End Module
+
+Partial Module AppCore
+    ''' <summary>Checks HeaderBytes as a compound file: -1 not one, 0 a version whose sectors are not 512 bytes, 1 readable.</summary>
+    Public Function GetDuplicateFiles() As Integer
+        If HeaderBytes Is Nothing OrElse HeaderBytes.Length < 512 Then Return -1
+        If BitConverter.ToUInt64(HeaderBytes, 0) <> &HE11AB1A1E011CFD0UL Then Return -1
+        If BitConverter.ToUInt16(HeaderBytes, 28) <> &HFFFE Then Return -1
+        If BitConverter.ToUInt16(HeaderBytes, 30) <> 9 Then Return 0
+        Return 1
+    End Function
+End Module
+
+End Namespace

@@ -1,0 +1,236 @@
+Namespace DMThumbs
+
+''' <summary>The global module under the name the open and copy jobs use.</summary>
+Partial Module AppCore
+    ''' <summary>Default folder of the system cache files ("" when missing); set in Load.</summary>
+    Public WorkingDir As String = ""
+    ''' <summary>First 512 bytes of the opened file.</summary>
+    Public HeaderBytes() As Byte
+    ''' <summary>Permission to copy the system cache files; never granted in the code.</summary>
+    Public ReportsEnabled As Boolean
+    ''' <summary>Caption code of the progress form's Cancel button; none is in the code.</summary>
+    Public CancelTextCode As String = ""
+
+    Public Enum MsgButtons
+        OkOnly = MsgBoxStyle.OkOnly
+        YesNo = MsgBoxStyle.YesNo
+        YesNoCancel = MsgBoxStyle.YesNoCancel
+    End Enum
+
+    Public Enum MsgIcon
+        Critical = MsgBoxStyle.Critical
+        Question = MsgBoxStyle.Question
+        Information = MsgBoxStyle.Information
+    End Enum
+
+    Public Enum MsgResult
+        OK = MsgBoxResult.Ok
+        Yes = MsgBoxResult.Yes
+        No = MsgBoxResult.No
+        Cancel = MsgBoxResult.Cancel
+    End Enum
+
+    Public Function DecodeStr(ByVal s As String) As String
+        Return bi.DecodeString(s)
+    End Function
+
+    ''' <summary>Task-dialog box (owner, title, instruction, message, buttons, icon), shown as a MsgBox.</summary>
+    Public Function ShowMessageBox(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As MsgButtons, ByVal icon As MsgIcon) As MsgResult
+        Return CType(bi.ShowBox(bi.TaskPrompt(instruction, message), CType(buttons, MsgBoxStyle) Or CType(icon, MsgBoxStyle), title), MsgResult)
+    End Function
+
+    Public Sub ShowMessageBox(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
+        bi.ShowMessage(message, title, owner, caption)
+    End Sub
+
+    Public Sub ShowMessageBox()
+        bi.ShowErrorMessage()
+    End Sub
+
+    Public Sub ShowAlert(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
+        bi.ShowMessage(message, title, owner, caption)
+    End Sub
+
+    ''' <summary>
+    ''' Copies source to target in chunks while dlg's bar shows the progress; Cancel (dlg.CancelledOp) stops it.
+    ''' False when the copy failed or was cancelled (the caller deletes the target).
+    ''' </summary>
+    Public Function ExportReportDatabase(ByVal source As String, ByVal target As String, ByVal dlg As frmProgress) As Boolean
+        Const Chunk As Integer = 65536
+        Dim buf(Chunk - 1) As Byte
+        Dim done As Long = 0
+        Dim n As Integer
+        Try
+            Using src As New IO.FileStream(source, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite),
+                  dst As New IO.FileStream(target, IO.FileMode.Create, IO.FileAccess.Write)
+                dlg.gspb.Minimum = 0
+                dlg.gspb.Maximum = 100
+                dlg.gspb.Value = 0
+                Do
+                    n = src.Read(buf, 0, Chunk)
+                    If n <= 0 Then Exit Do
+                    dst.Write(buf, 0, n)
+                    done += n
+                    dlg.gspb.Value = CInt(done * 100 \ Math.Max(1, src.Length))
+                    Application.DoEvents()
+                    If dlg.CancelledOp Then Return False
+                Loop
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    Public ReadOnly Property Registered As Boolean
+        Get
+            Return bi.UseCustomMsgBox
+        End Get
+    End Property
+
+    Public Property CurrentReport As cq.ct
+        Get
+            Return bi.vf
+        End Get
+        Set(ByVal value As cq.ct)
+            bi.vf = value
+        End Set
+    End Property
+
+    Public Property LastOpenDir As String
+        Get
+            Return bi.PrefLastPath
+        End Get
+        Set(ByVal value As String)
+            bi.PrefLastPath = value
+        End Set
+    End Property
+
+    Public ReadOnly Property OpenDirMode As Integer
+        Get
+            Return bi.PrefOpenLocation
+        End Get
+    End Property
+End Module
+
+''' <summary>The global module under the name the 256/1024-pixel viewer uses.</summary>
+Partial Module modGlobals
+    ''' <summary>Registered: when False every help popup appends the registration notice. Never set in the code.</summary>
+    Public bolRegistered As Boolean
+    ''' <summary>Registration notice under the help texts; none is in the code.</summary>
+    Public strRegistrationNotice As String = ""
+
+    ''' <summary>Called with plain English texts; hands them back.</summary>
+    Public Function Translate(ByVal s As String) As String
+        Return s
+    End Function
+
+    ''' <summary>Shows an exception of the reports store.</summary>
+    Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
+        bi.ShowBox(bi.TaskPrompt(If(ex Is Nothing, "", ex.Message), caption), MsgBoxStyle.Critical, bi.BoxTitle)
+    End Sub
+
+    Public Sub ShowDatabaseError()
+        bi.ShowErrorMessage()
+    End Sub
+
+    Public ReadOnly Property udtReportEntry As ExportRecord
+        Get
+            Return bi.g_ExportMetadata
+        End Get
+    End Property
+
+    Public Property bmpThumb As Image
+        Get
+            Return bi.g_Image
+        End Get
+        Set(ByVal value As Image)
+            bi.g_Image = value
+        End Set
+    End Property
+
+    Public Property bytThumbData As Byte()
+        Get
+            Return bi.g_ImageBytes
+        End Get
+        Set(ByVal value As Byte())
+            bi.g_ImageBytes = value
+        End Set
+    End Property
+
+    Public Property intSelectedIndex As Integer
+        Get
+            Return bi.g_SelectedImageIndex
+        End Get
+        Set(ByVal value As Integer)
+            bi.g_SelectedImageIndex = value
+        End Set
+    End Property
+
+    Public ReadOnly Property udtCurrentCase As cq.ct
+        Get
+            Return bi.vf
+        End Get
+    End Property
+End Module
+
+''' <summary>The preview image under the name the zoom painter uses.</summary>
+Module biThumb
+    Public ReadOnly Property gSourceImg As Image
+        Get
+            Return bi.g_Image
+        End Get
+    End Property
+End Module
+
+''' <summary>Member names the other copies use for the active report (bi.vf).</summary>
+Module ReportNames
+    <Runtime.CompilerServices.Extension()>
+    Public Function ReportID(ByVal r As cq.ct) As Integer
+        Return r.aiy
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function intCaseId(ByVal r As cq.ct) As Integer
+        Return r.aiy
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function dsType(ByVal r As cq.ct) As Integer
+        Return r.aiy
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function MatchDirCol(ByVal r As cq.ct) As Integer
+        Return r.aiy
+    End Function
+
+    ''' <summary>Source file name of the report; set when a report is selected.</summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function dsFrom(ByVal r As cq.ct) As String
+        Return r.ajh
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function LibDbPath(ByVal r As cq.ct) As String
+        Return r.ajh
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function ReportName(ByVal r As cq.ct) As String
+        Return r.ajh
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function MetaDatatypeDate(ByVal r As cq.ct) As String
+        Return r.ajh
+    End Function
+
+    ''' <summary>MD5 of the report's source file.</summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function ReportTitle(ByVal r As cq.ct) As String
+        Return r.aji
+    End Function
+End Module
+
+End Namespace

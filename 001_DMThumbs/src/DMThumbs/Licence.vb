@@ -1,0 +1,65 @@
+Namespace DMThumbs
+''' <summary>
+''' The licence block file (licence.dat in the data folder) and the small routines of the licence
+''' re-check. Offsets the re-check reads: 5-29 user, 30-33 install day (hex), 41-55 code ended by
+''' "0", 62-64 expiry marker, 65-72 volume serial (hex, 8), 73-76 state, 86-89 last day (hex).
+''' </summary>
+Public Module Licence
+
+    ''' <summary>Bytes a licence block holds at least (offsets 0 to 89 are read).</summary>
+    Private Const RegBlockSize As Integer = 90
+
+    Private ReadOnly Property RegBlockPath As String
+        Get
+            Return System.IO.Path.Combine(bi.ux, "licence.dat")
+        End Get
+    End Property
+
+    ''' <summary>Reads the licence block into buf; False when the file is missing or too short to be one.</summary>
+    Public Function ReadRegBlock(ByRef buf() As Byte) As Boolean
+        If String.IsNullOrEmpty(bi.ux) OrElse Not System.IO.File.Exists(RegBlockPath) Then Return False
+        Dim data() As Byte = System.IO.File.ReadAllBytes(RegBlockPath)
+        If data.Length < RegBlockSize Then Return False
+        buf = data
+        Return True
+    End Function
+
+    ''' <summary>Writes buf as the licence block.</summary>
+    Public Sub WriteRegBlock(ByVal buf() As Byte)
+        System.IO.File.WriteAllBytes(RegBlockPath, buf)
+    End Sub
+
+    ''' <summary>Left-pads s with pad up to width characters.</summary>
+    Public Sub PadString(ByRef s As String, ByVal pad As String, ByVal width As Integer)
+        s = s.PadLeft(width, pad.Chars(0))
+    End Sub
+
+    ''' <summary>Hex text to Integer ("AFC8" gives 45000).</summary>
+    Public Function HexToInt(ByVal s As String) As Integer
+        Return Convert.ToInt32(s, 16)
+    End Function
+
+    ''' <summary>MD5 of the text (UTF-8) as 32 upper-case hex digits.</summary>
+    Public Function BuildCode(ByVal s As String) As String
+        Using md5 As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
+            Dim hash() As Byte = md5.ComputeHash(System.Text.Encoding.UTF8.GetBytes(s))
+            Dim sb As New System.Text.StringBuilder(hash.Length * 2)
+            For Each b As Byte In hash
+                sb.Append(b.ToString("X2"))
+            Next
+            Return sb.ToString()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Volume serial of the system drive. Stand-in: Windows gives it (GetFileInformationByHandle);
+    ''' nothing provides it here, so it is 0.
+    ''' </summary>
+    Public ReadOnly Property actFlagToUse As Integer
+        Get
+            Return 0
+        End Get
+    End Property
+
+End Module
+End Namespace

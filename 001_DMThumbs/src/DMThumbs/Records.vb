@@ -1,0 +1,606 @@
+Namespace DMThumbs
+
+#Region "Thumbcache index records (IMMM)"
+''' <summary>FILETIME halves (low, high) of an index record; each copy of the reader names the halves its own way.</summary>
+Public Structure t
+    Public kn As UInteger
+    Public ko As UInteger
+
+    Public Property dwLowDateTime As UInteger
+        Get
+            Return kn
+        End Get
+        Set(ByVal value As UInteger)
+            kn = value
+        End Set
+    End Property
+
+    Public Property dwHighDateTime As UInteger
+        Get
+            Return ko
+        End Get
+        Set(ByVal value As UInteger)
+            ko = value
+        End Set
+    End Property
+
+    Public Property LowDateTime As UInteger
+        Get
+            Return kn
+        End Get
+        Set(ByVal value As UInteger)
+            kn = value
+        End Set
+    End Property
+
+    Public Property HighDateTime As UInteger
+        Get
+            Return ko
+        End Get
+        Set(ByVal value As UInteger)
+            ko = value
+        End Set
+    End Property
+
+    Public Property lastModifiedLow As UInteger
+        Get
+            Return kn
+        End Get
+        Set(ByVal value As UInteger)
+            kn = value
+        End Set
+    End Property
+
+    Public Property lastModifiedHigh As UInteger
+        Get
+            Return ko
+        End Get
+        Set(ByVal value As UInteger)
+            ko = value
+        End Set
+    End Property
+End Structure
+
+''' <summary>Index file record: hash, FILETIME, flags, offsets into the 32/96/256/1024 files (&amp;H7FFFFFFF = none).</summary>
+Public Structure u
+    Public kp As ULong
+    Public kq As t
+    Public kr As Integer
+    Public ks As Integer
+    Public kt As Integer
+    Public ku As Integer
+    Public kv As Integer
+End Structure
+
+''' <summary>Index file record as the 96-pixel viewer reads it.</summary>
+Public Structure udtCacheFileIndex
+    Public itemIndex As ULong
+    Public MSTimestamp As t
+    Public Dat32Offset As Integer
+    Public Dat96Offset As Integer
+    Public Dat256Offset As Integer
+    Public Dat1024Offset As Integer
+End Structure
+
+''' <summary>Index file record as the 32-pixel viewer reads it.</summary>
+Public Structure VistaIndexEntry
+    Public EntryHash As ULong
+    Public LastModified As t
+    Public CacheOffset As Integer
+End Structure
+
+''' <summary>Index file record as the 256/1024-pixel viewer reads it.</summary>
+Public Structure udtCacheList
+    Public intKeyDataSize As ULong
+    Public udtFileWriteTime As t
+    Public intCache256Offset As Integer
+    Public intCache1024Offset As Integer
+End Structure
+
+''' <summary>Index file record as the report list reads it.</summary>
+Public Structure IDXEntry
+    Public thumbFilePathHashVal As ULong
+    Public lastModified As t
+    Public thumbs32offset As Integer
+    Public thumbs96offset As Integer
+    Public thumbs256offset As Integer
+    Public thumbs1024offset As Integer
+End Structure
+
+''' <summary>Index entry key of the report colouring.</summary>
+Public Structure ThumbEntry
+    Public CachePlacement As ULong
+End Structure
+#End Region
+
+#Region "Size cache entry headers (CMMM)"
+''' <summary>Size cache entry: hash, identifier, data size (&gt; 0: has an image) and data offset.</summary>
+Public Structure stuCacheDirs
+    Public dps As ULong
+    Public pdps As Integer
+    Public Dirn As String
+    Public pdt As Integer
+End Structure
+
+''' <summary>Size cache entry of the 32-pixel viewer.</summary>
+Public Structure VistaEntry
+    Public FileName As String
+    Public Extension As String
+    Public DataOffset As Integer
+    Public DataSize As Integer
+    Public DataChecksum As ULong
+    Public HeaderChecksum As ULong
+End Structure
+
+''' <summary>Size cache entry of the 96-pixel viewer.</summary>
+Public Structure clsCacheFileItem
+    Public itemIndex As ULong
+    Public Filetype As String
+    Public ParentPath As String
+    Public PictureIndexHigh As ULong
+    Public PictureIndexLow As ULong
+    Public ThumbOffset As Integer
+    Public ThumbSize As Integer
+End Structure
+
+''' <summary>Loaded image file row of the 96-pixel viewer.</summary>
+Public Structure clsCacheFileItemLoad
+    Public FileName As String
+    Public FileDate As Date
+    Public DateCreated As Date
+    Public DateModified As Date
+End Structure
+
+''' <summary>Size cache entry of the 256/1024-pixel viewer (type, identifier, size, offset, the two checksums).</summary>
+Public Structure udtCacheThumbInfo
+    Public chrDataType As String
+    Public chrDataLength As String
+    Public intDataSize As Integer
+    Public intDataOffset As Integer
+    Public intWidth As ULong
+    Public intHeight As ULong
+End Structure
+
+''' <summary>Size cache entry of the report list.</summary>
+Public Structure DBEntry
+    Public PathHashKey As ULong
+    Public aFileName As String
+    Public aExtension As String
+    Public Filesize As Integer
+    Public offsetofFile As Integer
+    Public WoWID As ULong
+    Public PageID As ULong
+End Structure
+
+''' <summary>Size cache entry as GetNewCacheInfo fills it.</summary>
+Public Structure CacheThumbsInfo
+    Public fileMD5Hash As ULong
+    Public strFilename As String
+    Public strPath As String
+    Public lngExifSize As Integer
+    Public lngIPTCSize As Integer
+    Public lngExifOffset As Integer
+    Public lngUpdateDateTime As ULong
+    Public lngModifiedDateTime As ULong
+End Structure
+
+''' <summary>Size cache entry key of the report colouring.</summary>
+Public Structure DelimEntry
+    Public CachePlacement As ULong
+End Structure
+
+''' <summary>Size cache entry of the thumbnail list: name and data size.</summary>
+Public Structure stuCacheVidOrSongs
+    Public dt As Integer
+    Public sNameInTag As String
+End Structure
+#End Region
+
+#Region "Thumbs.db listing rows"
+''' <summary>Thumbs.db row: name, catalog time, start sector, size, created, modified.</summary>
+Public Structure w
+    Public le As String
+    Public lf As Date
+    Public lg As Integer
+    Public lh As Integer
+    Public li As Date
+    Public lj As Date
+End Structure
+
+''' <summary>Thumbs.db image row.</summary>
+Public Structure sImageInfo
+    Public dLastWrite As Date
+End Structure
+
+''' <summary>Thumbs.db row of the report list.</summary>
+Public Structure ThumbsDBEntry
+    Public ThumbName As String
+    Public ThumbDateTime As Date
+End Structure
+#End Region
+
+#Region "Enums"
+Public Enum enuSourceCache
+    slCacheFile = 1
+    slImageFiles
+End Enum
+
+Public Enum CacheFileType
+    VistaIndex = 1
+End Enum
+
+Public Enum enuReadingMode
+    Details = 1
+    Thumbnail
+    Recovered
+End Enum
+
+Public Enum ReportLocation
+    NoLocation = 0
+    ThumbsFile
+    RecursiveSearch
+End Enum
+
+Public Enum ListSource
+    ThumbCache = 1
+    ThumbsDB
+End Enum
+
+''' <summary>Size of a size cache file, from byte 8 of its CMMM header (0..3).</summary>
+Public Enum enuDbThumbType
+    DbThumb32X32 = 1
+    DbThumb96X96
+    DbThumb256X256
+    DbThumb1024X1024
+    NoThumbType
+End Enum
+
+''' <summary>Kind of the opened file: mp 32, mp1 256, mp2 compound file, mp3 size cache, mp4 index, mp5 96, mp7 1024.</summary>
+Public Enum MyPicHeader
+    mp = 1
+    mp1
+    mp2
+    mp3
+    mp4
+    mp5
+    mp6
+    mp7
+End Enum
+
+Public Enum SdbEntryType
+    Vista = 1
+End Enum
+#End Region
+
+#Region "Records of global variables"
+''' <summary>
+''' Metadata of the shown thumbnail for Add to Report. The viewers fill it under their own member names;
+''' the fields carry the 32-pixel viewer's names, the others forward.
+''' </summary>
+Public Class ExportRecord
+    Public EntryType As SdbEntryType
+    Public SourceFile As String
+    Public ModifiedDate As Date
+    Public ModifiedOADate As Double
+    Public EntryHash As String
+    Public FileName As String
+    Public Extension As String
+    Public ThumbWidth As Short
+    Public ThumbHeight As Short
+    Public ThumbData() As Byte
+    Public DataSize As Integer
+    Public DataOffset As Integer
+    Public DataChecksum As String
+    Public HeaderChecksum As String
+    Public ThumbFileName As String
+    Public CaseId As Integer
+    Public ReportId As Integer
+
+    Public Property ImportStringDateNew As String
+        Get
+            Return SourceFile
+        End Get
+        Set(ByVal value As String)
+            SourceFile = value
+        End Set
+    End Property
+
+    Public Property ImportDateLong As Date
+        Get
+            Return ModifiedDate
+        End Get
+        Set(ByVal value As Date)
+            ModifiedDate = value
+        End Set
+    End Property
+
+    Public Property dtFileWriteTime As Date
+        Get
+            Return ModifiedDate
+        End Get
+        Set(ByVal value As Date)
+            ModifiedDate = value
+        End Set
+    End Property
+
+    Public Property ImportDateValue As Double
+        Get
+            Return ModifiedOADate
+        End Get
+        Set(ByVal value As Double)
+            ModifiedOADate = value
+        End Set
+    End Property
+
+    Public Property dblFileWriteTime As Double
+        Get
+            Return ModifiedOADate
+        End Get
+        Set(ByVal value As Double)
+            ModifiedOADate = value
+        End Set
+    End Property
+
+    Public Property ImportCacheFileIndex As String
+        Get
+            Return EntryHash
+        End Get
+        Set(ByVal value As String)
+            EntryHash = value
+        End Set
+    End Property
+
+    Public Property chrKeyDataSize As String
+        Get
+            Return EntryHash
+        End Get
+        Set(ByVal value As String)
+            EntryHash = value
+        End Set
+    End Property
+
+    Public Property ImportPath As String
+        Get
+            Return FileName
+        End Get
+        Set(ByVal value As String)
+            FileName = value
+        End Set
+    End Property
+
+    Public Property chrThumbDataLength As String
+        Get
+            Return FileName
+        End Get
+        Set(ByVal value As String)
+            FileName = value
+        End Set
+    End Property
+
+    Public Property ImportFileType As String
+        Get
+            Return Extension
+        End Get
+        Set(ByVal value As String)
+            Extension = value
+        End Set
+    End Property
+
+    Public Property chrThumbType As String
+        Get
+            Return Extension
+        End Get
+        Set(ByVal value As String)
+            Extension = value
+        End Set
+    End Property
+
+    Public Property ImportPictureChunkWidth As Short
+        Get
+            Return ThumbWidth
+        End Get
+        Set(ByVal value As Short)
+            ThumbWidth = value
+        End Set
+    End Property
+
+    Public Property shtThumbWidth As Short
+        Get
+            Return ThumbWidth
+        End Get
+        Set(ByVal value As Short)
+            ThumbWidth = value
+        End Set
+    End Property
+
+    Public Property ImportPictureChunkHeight As Short
+        Get
+            Return ThumbHeight
+        End Get
+        Set(ByVal value As Short)
+            ThumbHeight = value
+        End Set
+    End Property
+
+    Public Property shtThumbHeight As Short
+        Get
+            Return ThumbHeight
+        End Get
+        Set(ByVal value As Short)
+            ThumbHeight = value
+        End Set
+    End Property
+
+    Public Property ImportPictureChunkBytes As Byte()
+        Get
+            Return ThumbData
+        End Get
+        Set(ByVal value As Byte())
+            ThumbData = value
+        End Set
+    End Property
+
+    Public Property bytThumbData As Byte()
+        Get
+            Return ThumbData
+        End Get
+        Set(ByVal value As Byte())
+            ThumbData = value
+        End Set
+    End Property
+
+    Public Property ImportThumbOffset As Integer
+        Get
+            Return DataOffset
+        End Get
+        Set(ByVal value As Integer)
+            DataOffset = value
+        End Set
+    End Property
+
+    Public Property intThumbDataSize As Integer
+        Get
+            Return DataSize
+        End Get
+        Set(ByVal value As Integer)
+            DataSize = value
+        End Set
+    End Property
+
+    Public Property PictureIndexHigh As String
+        Get
+            Return DataChecksum
+        End Get
+        Set(ByVal value As String)
+            DataChecksum = value
+        End Set
+    End Property
+
+    Public Property chrWidthHex As String
+        Get
+            Return DataChecksum
+        End Get
+        Set(ByVal value As String)
+            DataChecksum = value
+        End Set
+    End Property
+
+    Public Property PictureIndexLow As String
+        Get
+            Return HeaderChecksum
+        End Get
+        Set(ByVal value As String)
+            HeaderChecksum = value
+        End Set
+    End Property
+
+    Public Property chrHeightHex As String
+        Get
+            Return HeaderChecksum
+        End Get
+        Set(ByVal value As String)
+            HeaderChecksum = value
+        End Set
+    End Property
+
+    Public Property ImportHashData As String
+        Get
+            Return ThumbFileName
+        End Get
+        Set(ByVal value As String)
+            ThumbFileName = value
+        End Set
+    End Property
+
+    Public Property chrCacheFileName As String
+        Get
+            Return ThumbFileName
+        End Get
+        Set(ByVal value As String)
+            ThumbFileName = value
+        End Set
+    End Property
+
+    Public Property intCaseId As Integer
+        Get
+            Return CaseId
+        End Get
+        Set(ByVal value As Integer)
+            CaseId = value
+        End Set
+    End Property
+
+    Public Property intReportId As Integer
+        Get
+            Return ReportId
+        End Get
+        Set(ByVal value As Integer)
+            ReportId = value
+        End Set
+    End Property
+End Class
+
+''' <summary>Header record of the current thumbnail (only reset).</summary>
+Public Structure CacheView
+    Public ImageBytes() As Byte
+End Structure
+
+''' <summary>Demo report row.</summary>
+Public Structure DemoReport
+    Public DemoReportRowNumber As Integer
+End Structure
+#End Region
+
+#Region "Delegates"
+Public Delegate Sub y(ByVal reports() As cq.cw)
+Public Delegate Sub aa()
+Public Delegate Sub InvokeDelegate()
+Public Delegate Sub DelegateNoArgs()
+Public Delegate Sub SelectFirstThumb()
+Public Delegate Sub DelegateAddlstParentFilesResults(ByVal s As String)
+#End Region
+
+#Region "frmMain nested types"
+Partial Class frmMain
+    ''' <summary>Kind of the loaded file: lk index, ll 32, lm 96, ln 256, lo 1024, lp Thumbs.db, lq other size cache.</summary>
+    Public Enum x
+        lk = 1
+        ll
+        lm
+        ln
+        lo
+        lp
+        lq
+    End Enum
+
+    Public Enum udtOpenInfo
+        FromIndex = 1
+        From32
+        From96
+        From256
+        From1024
+    End Enum
+
+    ''' <summary>Index record of the 256-pixel list: key and positions in the four size files.</summary>
+    Public Structure udtAddress
+        Public lKey As ULong
+        Public lT032Pos As Integer
+        Public lT096Pos As Integer
+        Public lT256Pos As Integer
+        Public lT1024Pos As Integer
+    End Structure
+
+    ''' <summary>Size cache entry of the 256-pixel list.</summary>
+    Public Structure udtCacheHeader
+        Public lKey As ULong
+        Public lDataAddress As Integer
+        Public lDataLen As Integer
+        Public sFilename As String
+        Public sStatusCode As String
+        Public lLatitude As ULong
+        Public lLongitude As ULong
+    End Structure
+End Class
+#End Region
+
+End Namespace

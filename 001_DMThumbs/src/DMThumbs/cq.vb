@@ -1,0 +1,989 @@
+Namespace DMThumbs
+''' <summary>
+''' The reports store: reports, their thumbnails and the file-name mappings of cache files, held in one
+''' DataSet that is read from and written to bi.ux\dmthreps.gdb (XML with its schema). The pieces also
+''' name it ReportDB, cDirectoryInfo, clsDatabase, clsReportsDB and FileListExif (project import aliases).
+''' Changes are written when the store is closed. Thumbnail images are kept in the store, or as files
+''' under bi.ux\Thumbs when the report says so (ct.ajo False).
+''' </summary>
+Public Class cq
+
+#Region " Types "
+
+    ''' <summary>Kind of the report's source file.</summary>
+    Public Enum x
+        lk = 1      ' cache index
+        ll = 2      ' thumbs32
+        lm = 3      ' thumbs96
+        ln = 4      ' thumbs256
+        lo = 5      ' thumbs1024
+        lp = 6      ' cache list (Thumbs.db)
+        lq = 7      ' other size cache file
+    End Enum
+
+    ''' <summary>State of the last call: aiw none or not found, air exception (InternalException), ais no store open / no store file.</summary>
+    Public Enum cs
+        aiw = 0
+        air = 1
+        ais = 2
+    End Enum
+
+    Public Enum ErrorCode
+        Database_Error = cs.air
+        Table_Does_Not_Exist = cs.ais
+    End Enum
+
+    Public Enum ErrorNumbers
+        ERR_NUM_CLEAN_DIR_VAL = cs.aiw
+        ERR_NUM_CLEAN_DIR_CRITICAL_VAL = cs.air
+    End Enum
+
+    ''' <summary>AlreadyOpen is never set: opening an open store succeeds.</summary>
+    Public Enum enuDbError
+        RecordNotFound = cs.aiw
+        ExceptionThrown = cs.air
+        AlreadyOpen = 3
+    End Enum
+
+    Public Enum LocationType
+        NoLocation = 0
+    End Enum
+
+    ''' <summary>Report header (≡ ReportInfo).</summary>
+    Public Structure ct
+        Public aiy As Integer       ' report id
+        Public aja As Date          ' report date
+        Public ajb As String        ' prepared by
+        Public ajc As String        ' subject
+        Public ajd As String        ' reference 1
+        Public aje As String        ' reference 2
+        Public ajf As String        ' reference 1 caption
+        Public ajg As String        ' reference 2 caption
+        Public ajh As String        ' source file name
+        Public aji As String        ' source file MD5
+        Public ajk As Date          ' source file creation date
+        Public ajl As x             ' source file kind
+        Public ajm As String        ' comments
+        Public ajn As Integer       ' thumbnail count of the source
+        Public ajo As Boolean       ' thumbnails kept in the store (False: as files under bi.ux\Thumbs)
+    End Structure
+
+    ''' <summary>Report header under the names of ReportDB (≡ ct; converts both ways).</summary>
+    Public Structure ReportInfo
+        Public ReportRowID As Integer
+        Public ReportCreatedDate As Date
+        Public ReportCreatedOADate As Double
+        Public PreparedBy As String
+        Public Subject As String
+        Public Ref1 As String
+        Public Ref2 As String
+        Public Ref1Title As String
+        Public Ref2Title As String
+        Public ShortReportFilename As String
+        Public WorkingFolder As String              ' the source file's MD5 (ct.aji)
+        Public ReportOriginalCreationDate As Date
+        Public ReportOriginalCreationOADate As Double
+        Public ReportSourceFileTypeLength As Integer ' the source file kind (ct.ajl)
+        Public ReportHasSourceFileType As Boolean
+        Public Comments As String
+        Public ReportThumbCount As Integer
+        Public IncludePathInFilename As Boolean      ' thumbnails kept in the store (ct.ajo)
+        Public ReportLocationType As LocationType    ' not kept by the store
+
+        Public Shared Widening Operator CType(ByVal r As ReportInfo) As ct
+            Return New ct With {.aiy = r.ReportRowID, .aja = r.ReportCreatedDate, .ajb = r.PreparedBy, .ajc = r.Subject,
+                .ajd = r.Ref1, .aje = r.Ref2, .ajf = r.Ref1Title, .ajg = r.Ref2Title, .ajh = r.ShortReportFilename,
+                .aji = r.WorkingFolder, .ajk = r.ReportOriginalCreationDate, .ajl = CType(r.ReportSourceFileTypeLength, x),
+                .ajm = r.Comments, .ajn = r.ReportThumbCount, .ajo = r.IncludePathInFilename}
+        End Operator
+
+        Public Shared Widening Operator CType(ByVal h As ct) As ReportInfo
+            Return New ReportInfo With {.ReportRowID = h.aiy, .ReportCreatedDate = h.aja, .ReportCreatedOADate = h.aja.ToOADate,
+                .PreparedBy = h.ajb, .Subject = h.ajc, .Ref1 = h.ajd, .Ref2 = h.aje, .Ref1Title = h.ajf, .Ref2Title = h.ajg,
+                .ShortReportFilename = h.ajh, .WorkingFolder = h.aji, .ReportOriginalCreationDate = h.ajk,
+                .ReportOriginalCreationOADate = h.ajk.ToOADate, .ReportSourceFileTypeLength = h.ajl,
+                .ReportHasSourceFileType = (h.ajl <> 0), .Comments = h.ajm, .ReportThumbCount = h.ajn,
+                .IncludePathInFilename = h.ajo}
+        End Operator
+    End Structure
+
+    ''' <summary>Report found by CoreGetReportRow: the source file kind.</summary>
+    Public Structure ReportRow
+        Public ReportParentFileTypeLength As Integer
+    End Structure
+
+    ''' <summary>One line of the reports list.</summary>
+    Public Structure cw
+        Public aiy As Integer       ' report id
+        Public aja As Date          ' report date
+        Public ajb As String        ' prepared by
+        Public ajc As String        ' subject
+        Public ajn As Integer       ' thumbnail count
+    End Structure
+
+    ''' <summary>Report thumbnail (≡ ThumbInfo ≡ sThumbInfo); the fields fill the report grid dgv1.</summary>
+    Public Structure cx
+        Public ajx As Integer               ' report id
+        Public ReportEntryID As Integer     ' thumbnail id
+        Public PathFirstLevel As String     ' entry key (File ID)
+        Public LastEntryName As String      ' entry name (File Ref)
+        Public LastEntryExt As String       ' File Type
+        Public LastModified As Date         ' Date
+        Public pWidth As Short              ' Thumb Size
+        Public pHeight As Short
+        Public fileSize As Integer          ' File Offset column
+        Public AsWIDstring As String        ' TData1
+        Public PageID As String             ' TData2
+        Public Comments As String
+        Public VistaFilename As String      ' mapped file name (Vista Filemapping)
+        Public pData As Byte()              ' image bytes
+        Public akf As String                ' image file name under bi.ux\Thumbs when not kept in the store
+    End Structure
+
+    ''' <summary>Report thumbnail under the names of ReportDB (≡ cx; converts both ways).</summary>
+    Public Structure ThumbInfo
+        Public ThumbID As Integer
+        Public ReportRowID As Integer
+        Public FullFilenamePath As String
+        Public NewFilename As String
+        Public NewDescription As String
+        Public NewDateAdded As Date
+        Public ThumbNarrowColX As Integer
+        Public ThumbNarrowColY As Integer
+        Public OrigFileLength As Integer
+        Public NewComments As String
+        Public NewThumb As Byte()
+        Public ShortFilenamePath As String
+        Public NewThumbSizeX As Integer
+        Public NewKeywords As String
+        Public ReportHash As String
+        Public ReportLocationType As String
+
+        Public Shared Widening Operator CType(ByVal t As ThumbInfo) As cx
+            Return New cx With {.ReportEntryID = t.ThumbID, .ajx = t.ReportRowID, .PathFirstLevel = t.FullFilenamePath,
+                .LastEntryName = t.NewFilename, .LastEntryExt = t.NewDescription, .LastModified = t.NewDateAdded,
+                .pWidth = CShort(t.ThumbNarrowColX), .pHeight = CShort(t.ThumbNarrowColY), .fileSize = t.OrigFileLength,
+                .Comments = t.NewComments, .pData = t.NewThumb, .akf = t.ShortFilenamePath}
+        End Operator
+
+        Public Shared Widening Operator CType(ByVal t As cx) As ThumbInfo
+            Return New ThumbInfo With {.ThumbID = t.ReportEntryID, .ReportRowID = t.ajx, .FullFilenamePath = t.PathFirstLevel,
+                .NewFilename = t.LastEntryName, .NewDescription = t.LastEntryExt, .NewDateAdded = t.LastModified,
+                .ThumbNarrowColX = t.pWidth, .ThumbNarrowColY = t.pHeight, .OrigFileLength = t.fileSize,
+                .NewComments = t.Comments, .NewThumb = t.pData, .ShortFilenamePath = t.akf}
+        End Operator
+    End Structure
+
+    ''' <summary>Report thumbnail under the names of cDirectoryInfo (≡ cx; converts both ways).</summary>
+    Public Structure sThumbInfo
+        Public ThumbID As Integer                   ' report id
+        Public ReportEntryID As Integer             ' thumbnail id
+        Public PathFirstLevel As String
+        Public LastEntryName As String
+        Public LastEntryExt As String
+        Public LastModified As Date
+        Public LastModifiedFlt As Double
+        Public pWidth As Short
+        Public pHeight As Short
+        Public fileSize As Integer
+        Public AsWIDstring As String
+        Public PageID As String
+        Public ThumbCopynumberInReport As String    ' shown in the Vista Filemapping column
+        Public pData As Byte()
+
+        Public Shared Widening Operator CType(ByVal s As sThumbInfo) As cx
+            Return New cx With {.ajx = s.ThumbID, .ReportEntryID = s.ReportEntryID, .PathFirstLevel = s.PathFirstLevel,
+                .LastEntryName = s.LastEntryName, .LastEntryExt = s.LastEntryExt, .LastModified = s.LastModified,
+                .pWidth = s.pWidth, .pHeight = s.pHeight, .fileSize = s.fileSize, .AsWIDstring = s.AsWIDstring,
+                .PageID = s.PageID, .VistaFilename = s.ThumbCopynumberInReport, .pData = s.pData}
+        End Operator
+
+        Public Shared Widening Operator CType(ByVal t As cx) As sThumbInfo
+            Return New sThumbInfo With {.ThumbID = t.ajx, .ReportEntryID = t.ReportEntryID, .PathFirstLevel = t.PathFirstLevel,
+                .LastEntryName = t.LastEntryName, .LastEntryExt = t.LastEntryExt, .LastModified = t.LastModified,
+                .LastModifiedFlt = t.LastModified.ToOADate, .pWidth = t.pWidth, .pHeight = t.pHeight, .fileSize = t.fileSize,
+                .AsWIDstring = t.AsWIDstring, .PageID = t.PageID, .ThumbCopynumberInReport = t.VistaFilename, .pData = t.pData}
+        End Operator
+    End Structure
+
+    ''' <summary>File-name mapping header of a cache file.</summary>
+    Public Structure cu
+        Public aji As String        ' cache file MD5
+        Public ajq As Integer       ' header id
+        Public ajr As Date          ' mapping date
+        Public ajs As Double        ' mapping date (OADate)
+        Public ajt As Integer       ' number of mapped entries
+    End Structure
+
+    ''' <summary>One mapped entry: entry key to file name.</summary>
+    Public Structure cv
+        Public ajh As String        ' file name
+        Public ajv As String        ' entry key
+        Public ajq As Integer       ' header id
+        Public aju As Integer       ' row id
+    End Structure
+
+    ''' <summary>Mapping header found by FindParentFiles: the number of mapped entries.</summary>
+    Public Structure ParentResult
+        Public MatchCount As Integer
+    End Structure
+
+    ''' <summary>Mapping header found by GetCacheFileInfo: its id.</summary>
+    Public Structure udtCacheFileInfo
+        Public intCacheFileId As Integer
+    End Structure
+
+    ''' <summary>Out-records of the thumbnail lookups; their callers never read them.</summary>
+    Public Class ThumbResult : End Class
+    Public Class udtReportRecord : End Class
+    Public Class TypeArtist : End Class
+    Public Class mspLocatProperty : End Class
+
+#End Region
+
+    Private Const TReports As String = "Reports"
+    Private Const TThumbs As String = "Thumbs"
+    Private Const TGenerals As String = "Generals"
+    Private Const TMappings As String = "Mappings"
+    Private Shared ReadOnly FileLock As New Object
+
+    Private data As DataSet
+    Private dataPath As String
+    Private changed As Boolean
+
+    ''' <summary>State of the last call.</summary>
+    Public InternalError As cs
+    ''' <summary>Exception of the last call when InternalError is air.</summary>
+    Public InternalException As Exception
+
+    Public ReadOnly Property IsOpen As Boolean
+        Get
+            Return data IsNot Nothing
+        End Get
+    End Property
+
+#Region " Store file "
+
+    Private Shared Function StoreFile() As String
+        Return IO.Path.Combine(bi.ux, "dmthreps.gdb")
+    End Function
+
+    Private Shared Function ThumbsFolder() As String
+        Return IO.Path.Combine(bi.ux, "Thumbs")
+    End Function
+
+    ''' <summary>Opens the store; key is the caller's opaque store argument (sa(om())).</summary>
+    Public Function OpenDatabase(ByVal key As String) As Boolean
+        Return OpenFile(StoreFile())
+    End Function
+
+    ''' <summary>Opens a store of an earlier version kept in file (import, J18).</summary>
+    Public Function arm(ByVal file As String, ByVal key As String) As Boolean
+        Return OpenFile(file)
+    End Function
+
+    Private Function OpenFile(ByVal path As String) As Boolean
+        InternalError = cs.aiw
+        InternalException = Nothing
+        If IsOpen Then Return True
+        Try
+            If Not IO.File.Exists(path) Then
+                InternalError = cs.ais
+                Return False
+            End If
+            Dim ds As New DataSet()
+            SyncLock FileLock
+                ds.ReadXml(path, XmlReadMode.ReadSchema)
+            End SyncLock
+            DefineTables(ds)
+            data = ds
+            dataPath = path
+            changed = False
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Creates the store file with its tables unless it exists; does not open it.</summary>
+    Public Function CoreCreateNewReportTable(ByVal key As String) As Boolean
+        InternalError = cs.aiw
+        InternalException = Nothing
+        Try
+            Dim path As String = StoreFile()
+            If IO.File.Exists(path) Then Return True
+            IO.Directory.CreateDirectory(bi.ux)
+            Dim ds As New DataSet("dmthreps")
+            DefineTables(ds)
+            Save(ds, path)
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Writes the changes and closes the store.</summary>
+    Public Sub CloseDatabase()
+        Try
+            If data IsNot Nothing AndAlso changed Then Save(data, dataPath)
+        Catch ex As Exception
+            Failed(ex)
+        End Try
+        data = Nothing
+        changed = False
+    End Sub
+
+    Private Shared Sub Save(ByVal ds As DataSet, ByVal path As String)
+        SyncLock FileLock
+            Dim temp As String = path & ".tmp"
+            ds.WriteXml(temp, XmlWriteMode.WriteSchema)
+            If IO.File.Exists(path) Then IO.File.Delete(path)
+            IO.File.Move(temp, path)
+        End SyncLock
+    End Sub
+
+    ''' <summary>Adds the tables and columns the store needs that ds lacks.</summary>
+    Private Shared Sub DefineTables(ByVal ds As DataSet)
+        Table(ds, TReports, "Id", GetType(Integer), "ReportDate", GetType(Date), "PreparedBy", GetType(String),
+              "Subject", GetType(String), "Ref1", GetType(String), "Ref2", GetType(String), "Ref1Title", GetType(String),
+              "Ref2Title", GetType(String), "SourceFile", GetType(String), "SourceHash", GetType(String),
+              "SourceCreated", GetType(Date), "SourceKind", GetType(Integer), "Comments", GetType(String),
+              "ThumbCount", GetType(Integer), "ThumbsInStore", GetType(Boolean))
+        Table(ds, TThumbs, "Id", GetType(Integer), "ReportId", GetType(Integer), "EntryKey", GetType(String),
+              "EntryName", GetType(String), "EntryType", GetType(String), "EntryDate", GetType(Date),
+              "Width", GetType(Short), "Height", GetType(Short), "DataSize", GetType(Integer), "TData1", GetType(String),
+              "TData2", GetType(String), "Comments", GetType(String), "VistaFilename", GetType(String),
+              "ThumbFile", GetType(String), "ThumbData", GetType(Byte()))
+        Table(ds, TGenerals, "Id", GetType(Integer), "SourceHash", GetType(String), "MapDate", GetType(Date),
+              "MapOADate", GetType(Double), "EntryCount", GetType(Integer))
+        Table(ds, TMappings, "Id", GetType(Integer), "GeneralId", GetType(Integer), "EntryKey", GetType(String),
+              "FileName", GetType(String))
+    End Sub
+
+    Private Shared Sub Table(ByVal ds As DataSet, ByVal name As String, ByVal ParamArray columns() As Object)
+        If Not ds.Tables.Contains(name) Then ds.Tables.Add(name)
+        Dim t As DataTable = ds.Tables(name)
+        For i As Integer = 0 To columns.Length - 1 Step 2
+            Dim colName As String = CStr(columns(i))
+            If Not t.Columns.Contains(colName) Then
+                Dim c As DataColumn = t.Columns.Add(colName, CType(columns(i + 1), Type))
+                If c.DataType Is GetType(Date) Then c.DateTimeMode = DataSetDateTime.Unspecified
+            End If
+        Next
+        If t.PrimaryKey.Length = 0 Then t.PrimaryKey = New DataColumn() {t.Columns("Id")}
+    End Sub
+
+#End Region
+
+#Region " Helpers "
+
+    Private Function Ready() As Boolean
+        InternalError = cs.aiw
+        InternalException = Nothing
+        If data Is Nothing Then InternalError = cs.ais : Return False
+        Return True
+    End Function
+
+    Private Function Failed(ByVal ex As Exception) As Boolean
+        InternalError = cs.air
+        InternalException = ex
+        Return False
+    End Function
+
+    Private Function NotFound() As Boolean
+        InternalError = cs.aiw
+        Return False
+    End Function
+
+    ''' <summary>Rows of a table in id order.</summary>
+    Private Function Ordered(ByVal table As String) As DataRow()
+        Return data.Tables(table).Rows.Cast(Of DataRow)().OrderBy(Function(r) CInt(r("Id"))).ToArray()
+    End Function
+
+    Private Function LastId(ByVal table As String) As Integer
+        Dim id As Integer = 0
+        For Each r As DataRow In data.Tables(table).Rows
+            If CInt(r("Id")) > id Then id = CInt(r("Id"))
+        Next
+        Return id
+    End Function
+
+    Private Shared Function Txt(ByVal r As DataRow, ByVal col As String) As String
+        If r.IsNull(col) Then Return ""
+        Return CStr(r(col))
+    End Function
+
+    Private Shared Function Num(ByVal r As DataRow, ByVal col As String) As Integer
+        If r.IsNull(col) Then Return 0
+        Return CInt(r(col))
+    End Function
+
+    Private Shared Function Dat(ByVal r As DataRow, ByVal col As String) As Date
+        If r.IsNull(col) Then Return Nothing
+        Return CDate(r(col))
+    End Function
+
+    Private Shared Function SameKey(ByVal a As String, ByVal b As String) As Boolean
+        Return String.Equals(If(a, ""), If(b, ""), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Private Shared Function HasImage(ByVal bytes() As Byte) As Boolean
+        Return bytes IsNot Nothing AndAlso bytes.Length > 1
+    End Function
+
+    Private Shared Function ReadReport(ByVal r As DataRow) As ct
+        Dim h As ct
+        h.aiy = Num(r, "Id")
+        h.aja = Dat(r, "ReportDate")
+        h.ajb = Txt(r, "PreparedBy")
+        h.ajc = Txt(r, "Subject")
+        h.ajd = Txt(r, "Ref1")
+        h.aje = Txt(r, "Ref2")
+        h.ajf = Txt(r, "Ref1Title")
+        h.ajg = Txt(r, "Ref2Title")
+        h.ajh = Txt(r, "SourceFile")
+        h.aji = Txt(r, "SourceHash")
+        h.ajk = Dat(r, "SourceCreated")
+        h.ajl = CType(Num(r, "SourceKind"), x)
+        h.ajm = Txt(r, "Comments")
+        h.ajn = Num(r, "ThumbCount")
+        h.ajo = Not r.IsNull("ThumbsInStore") AndAlso CBool(r("ThumbsInStore"))
+        Return h
+    End Function
+
+    Private Shared Sub WriteReport(ByVal r As DataRow, ByVal h As ct)
+        r("Id") = h.aiy
+        r("ReportDate") = h.aja
+        r("PreparedBy") = If(h.ajb, "")
+        r("Subject") = If(h.ajc, "")
+        r("Ref1") = If(h.ajd, "")
+        r("Ref2") = If(h.aje, "")
+        r("Ref1Title") = If(h.ajf, "")
+        r("Ref2Title") = If(h.ajg, "")
+        r("SourceFile") = If(h.ajh, "")
+        r("SourceHash") = If(h.aji, "")
+        r("SourceCreated") = h.ajk
+        r("SourceKind") = CInt(h.ajl)
+        r("Comments") = If(h.ajm, "")
+        r("ThumbCount") = h.ajn
+        r("ThumbsInStore") = h.ajo
+    End Sub
+
+    Private Shared Function ReadThumb(ByVal r As DataRow, ByVal withImage As Boolean) As cx
+        Dim t As cx
+        t.ReportEntryID = Num(r, "Id")
+        t.ajx = Num(r, "ReportId")
+        t.PathFirstLevel = Txt(r, "EntryKey")
+        t.LastEntryName = Txt(r, "EntryName")
+        t.LastEntryExt = Txt(r, "EntryType")
+        t.LastModified = Dat(r, "EntryDate")
+        t.pWidth = CShort(Num(r, "Width"))
+        t.pHeight = CShort(Num(r, "Height"))
+        t.fileSize = Num(r, "DataSize")
+        t.AsWIDstring = Txt(r, "TData1")
+        t.PageID = Txt(r, "TData2")
+        t.Comments = Txt(r, "Comments")
+        t.VistaFilename = Txt(r, "VistaFilename")
+        t.akf = Txt(r, "ThumbFile")
+        If withImage AndAlso Not r.IsNull("ThumbData") Then t.pData = CType(r("ThumbData"), Byte())
+        Return t
+    End Function
+
+    Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As cx)
+        r("Id") = t.ReportEntryID
+        r("ReportId") = t.ajx
+        r("EntryKey") = If(t.PathFirstLevel, "")
+        r("EntryName") = If(t.LastEntryName, "")
+        r("EntryType") = If(t.LastEntryExt, "")
+        r("EntryDate") = t.LastModified
+        r("Width") = t.pWidth
+        r("Height") = t.pHeight
+        r("DataSize") = t.fileSize
+        r("TData1") = If(t.AsWIDstring, "")
+        r("TData2") = If(t.PageID, "")
+        r("Comments") = If(t.Comments, "")
+        r("VistaFilename") = If(t.VistaFilename, "")
+        r("ThumbFile") = If(t.akf, "")
+        If t.pData IsNot Nothing Then r("ThumbData") = t.pData Else r("ThumbData") = DBNull.Value
+    End Sub
+
+#End Region
+
+#Region " Reports "
+
+    ''' <summary>Highest report id (the number of reports while none was deleted); the next id is one more; -1 on error.</summary>
+    Public Function CoreGetNextReportID() As Integer
+        If Not Ready() Then Return -1
+        Try
+            Return LastId(TReports)
+        Catch ex As Exception
+            Failed(ex)
+            Return -1
+        End Try
+    End Function
+
+    ''' <summary>The reports list, in id order.</summary>
+    Public Function aqt(ByRef reports() As cw) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim list As New List(Of cw)
+            For Each r As DataRow In Ordered(TReports)
+                Dim h As ct = ReadReport(r)
+                list.Add(New cw With {.aiy = h.aiy, .aja = h.aja, .ajb = h.ajb, .ajc = h.ajc, .ajn = h.ajn})
+            Next
+            reports = list.ToArray()
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>The report at position index (1 = first, in id order).</summary>
+    Public Function arc(ByVal index As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim all() As DataRow = Ordered(TReports)
+            If index < 1 OrElse index > all.Length Then Return NotFound()
+            If fill Then report = ReadReport(all(index - 1))
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>The first report of the source file whose MD5 is key, or when key is empty the report with that id.</summary>
+    Public Function FindSession(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+        If Not Ready() Then Return False
+        Try
+            For Each r As DataRow In Ordered(TReports)
+                If If(key = "", Num(r, "Id") = id, SameKey(Txt(r, "SourceHash"), key)) Then
+                    If fill Then report = ReadReport(r)
+                    Return True
+                End If
+            Next
+            Return NotFound()
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    Public Function CoreGetReportRow(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef row As ReportRow) As Boolean
+        Dim h As ct
+        If Not FindSession(key, id, True, h) Then Return False
+        If fill Then row.ReportParentFileTypeLength = h.ajl
+        Return True
+    End Function
+
+    ''' <summary>Adds a report under its id (report.aiy).</summary>
+    Public Function CoreAddNewReportRecord(ByVal report As ct) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TReports).NewRow()
+            WriteReport(r, report)
+            data.Tables(TReports).Rows.Add(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Writes the fields the report panel edits (date, prepared by, subject, references, comments).</summary>
+    Public Function CoreUpdateReportRecord(ByVal report As ct) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TReports).Rows.Find(report.aiy)
+            If r Is Nothing Then Return NotFound()
+            r("ReportDate") = report.aja
+            r("PreparedBy") = If(report.ajb, "")
+            r("Subject") = If(report.ajc, "")
+            r("Ref1") = If(report.ajd, "")
+            r("Ref2") = If(report.aje, "")
+            r("Comments") = If(report.ajm, "")
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Deletes a report with its thumbnails and their image files.</summary>
+    Public Function CoreDeleteReportRecord(ByVal id As Integer) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TReports).Rows.Find(id)
+            If r Is Nothing Then Return NotFound()
+            For Each t As DataRow In Ordered(TThumbs)
+                If Num(t, "ReportId") = id Then
+                    Dim file As String = Txt(t, "ThumbFile")
+                    If file <> "" AndAlso IO.File.Exists(IO.Path.Combine(ThumbsFolder(), file)) Then IO.File.Delete(IO.Path.Combine(ThumbsFolder(), file))
+                    data.Tables(TThumbs).Rows.Remove(t)
+                End If
+            Next
+            data.Tables(TReports).Rows.Remove(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+#End Region
+
+#Region " Thumbnails "
+
+    ''' <summary>Ids of the thumbnails of a report, in id order.</summary>
+    Public Function aqu(ByVal reportId As Integer, ByRef ids() As Integer) As Boolean
+        If Not Ready() Then Return False
+        Try
+            ids = Ordered(TThumbs).Where(Function(t) Num(t, "ReportId") = reportId).Select(Function(t) Num(t, "Id")).ToArray()
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>The thumbnail with that id; withImage brings the image bytes kept in the store.</summary>
+    Public Function aqx(ByVal id As Integer, ByVal withImage As Boolean, ByVal fill As Boolean, ByRef thumb As cx) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
+            If r Is Nothing Then Return NotFound()
+            If fill Then thumb = ReadThumb(r, withImage)
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Adds a thumbnail to the report thumb.ajx; the report decides where its image is kept.</summary>
+    Public Function aqs(ByVal thumb As cx, ByVal report As ct) As Boolean
+        Return AddThumb(thumb, report.ajo)
+    End Function
+
+    ''' <summary>Adds a thumbnail to the report thumb.ajx (its ThumbID), which must exist.</summary>
+    Public Function AddFileToReport(ByVal thumb As cx) As Boolean
+        If Not Ready() Then Return False
+        Dim report As ct
+        If Not FindSession("", thumb.ajx, True, report) Then Return False
+        Return AddThumb(thumb, report.ajo)
+    End Function
+
+    ''' <summary>Stores a thumbnail under the next id; an image not kept in the store goes to bi.ux\Thumbs\&lt;id&gt;.dat
+    ''' unless the thumbnail already names its file.</summary>
+    Private Function AddThumb(ByVal thumb As cx, ByVal inStore As Boolean) As Boolean
+        If Not Ready() Then Return False
+        Try
+            thumb.ReportEntryID = LastId(TThumbs) + 1
+            If Not inStore Then
+                If thumb.akf = "" AndAlso HasImage(thumb.pData) Then
+                    thumb.akf = CStr(thumb.ReportEntryID) & ".dat"
+                    IO.Directory.CreateDirectory(ThumbsFolder())
+                    IO.File.WriteAllBytes(IO.Path.Combine(ThumbsFolder(), thumb.akf), thumb.pData)
+                End If
+                If thumb.akf <> "" Then thumb.pData = Nothing
+            End If
+            Dim r As DataRow = data.Tables(TThumbs).NewRow()
+            WriteThumb(r, thumb)
+            data.Tables(TThumbs).Rows.Add(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Finds the thumbnail of entry key in a report (of that width unless width is 0); thumbId gets its id.</summary>
+    Public Function FindThumb(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                              ByVal fill As Boolean, ByRef result As ThumbResult) As Boolean
+        If Not Ready() Then Return False
+        Try
+            For Each r As DataRow In Ordered(TThumbs)
+                If Num(r, "ReportId") = reportId AndAlso SameKey(Txt(r, "EntryKey"), key) AndAlso (width = 0 OrElse Num(r, "Width") = width) Then
+                    thumbId = Num(r, "Id")
+                    Return True
+                End If
+            Next
+            Return NotFound()
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Fills the report grid (Thumb, File ID, File Ref, Date, File Type, Thumb Size, File Offset, TData1, TData2,
+    ''' Comments, Vista Filemapping) with the thumbnails of a report; loadFailed tells that some image could not be loaded.</summary>
+    Public Function aqv(ByVal reportId As Integer, ByRef loadFailed As Boolean, ByVal grid As DataGridView) As Boolean
+        loadFailed = False
+        If Not Ready() Then Return False
+        Try
+            grid.Rows.Clear()
+            For Each r As DataRow In Ordered(TThumbs)
+                If Num(r, "ReportId") <> reportId Then Continue For
+                Dim t As cx = ReadThumb(r, True)
+                Dim bytes() As Byte = t.pData
+                If Not HasImage(bytes) AndAlso t.akf <> "" Then
+                    Dim file As String = IO.Path.Combine(ThumbsFolder(), t.akf)
+                    If IO.File.Exists(file) Then bytes = IO.File.ReadAllBytes(file) Else loadFailed = True
+                End If
+                Dim picture As Image = GridImage(bytes)
+                If picture Is Nothing Then
+                    picture = My.Resources.noimagew
+                    If HasImage(bytes) Then loadFailed = True
+                End If
+                Dim i As Integer = grid.Rows.Add(picture, t.PathFirstLevel, t.LastEntryName,
+                    If(t.LastModified <> Nothing, CObj(t.LastModified), ""), t.LastEntryExt,
+                    If(t.pWidth > 0 AndAlso t.pHeight > 0, CStr(t.pWidth) & " x " & CStr(t.pHeight), ""),
+                    If(t.fileSize > 0, "0x" & Hex(t.fileSize), ""), t.AsWIDstring, t.PageID, t.Comments, t.VistaFilename)
+                grid.Rows(i).Height = 76
+                grid.Rows(i).Tag = t.ReportEntryID
+            Next
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>The grid picture of image bytes, at most 64 pixels wide and high; the trial marker "need" gives its picture.</summary>
+    Private Shared Function GridImage(ByVal bytes() As Byte) As Image
+        If Not HasImage(bytes) Then Return Nothing
+        If bytes.Length = 4 AndAlso System.Text.Encoding.ASCII.GetString(bytes) = "need" Then Return My.Resources.need
+        Try
+            Using ms As New IO.MemoryStream(bytes), img As Image = Image.FromStream(ms)
+                Dim w As Integer = img.Width, h As Integer = img.Height
+                If w > 64 OrElse h > 64 Then
+                    If w > h Then
+                        h = Math.Max(1, CInt(h / w * 64)) : w = 64
+                    Else
+                        w = Math.Max(1, CInt(w / h * 64)) : h = 64
+                    End If
+                End If
+                Return New Bitmap(img, w, h)
+            End Using
+        Catch
+            Return Nothing
+        End Try
+    End Function
+
+#End Region
+
+#Region " File-name mappings "
+
+    ''' <summary>The mapping header of the cache file whose MD5 is hash, or when hash is empty the header with that id.</summary>
+    Public Function arb(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef header As cu) As Boolean
+        If Not Ready() Then Return False
+        Try
+            For Each r As DataRow In Ordered(TGenerals)
+                If If(hash = "", Num(r, "Id") = id, SameKey(Txt(r, "SourceHash"), hash)) Then
+                    If fill Then
+                        header.ajq = Num(r, "Id")
+                        header.aji = Txt(r, "SourceHash")
+                        header.ajr = Dat(r, "MapDate")
+                        header.ajs = If(r.IsNull("MapOADate"), 0, CDbl(r("MapOADate")))
+                        header.ajt = Num(r, "EntryCount")
+                    End If
+                    Return True
+                End If
+            Next
+            Return NotFound()
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    Public Function FindParentFiles(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef result As ParentResult) As Boolean
+        Dim header As cu
+        If Not arb(hash, id, True, header) Then Return False
+        If fill Then result.MatchCount = header.ajt
+        Return True
+    End Function
+
+    Public Function GetCacheFileInfo(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef info As udtCacheFileInfo) As Boolean
+        Dim header As cu
+        If Not arb(hash, id, True, header) Then Return False
+        If fill Then info.intCacheFileId = header.ajq
+        Return True
+    End Function
+
+    ''' <summary>Highest mapping header id; -1 on error.</summary>
+    Public Function aqp() As Integer
+        If Not Ready() Then Return -1
+        Try
+            Return LastId(TGenerals)
+        Catch ex As Exception
+            Failed(ex)
+            Return -1
+        End Try
+    End Function
+
+    ''' <summary>Highest mapping row id; -1 on error.</summary>
+    Public Function aqr() As Integer
+        If Not Ready() Then Return -1
+        Try
+            Return LastId(TMappings)
+        Catch ex As Exception
+            Failed(ex)
+            Return -1
+        End Try
+    End Function
+
+    ''' <summary>Adds a mapping header under its id (header.ajq).</summary>
+    Public Function ark(ByVal header As cu) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TGenerals).NewRow()
+            r("Id") = header.ajq
+            r("SourceHash") = If(header.aji, "")
+            r("MapDate") = header.ajr
+            r("MapOADate") = header.ajs
+            r("EntryCount") = header.ajt
+            data.Tables(TGenerals).Rows.Add(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Deletes a mapping header and its rows (before the file is mapped again).</summary>
+    Public Function are(ByVal id As Integer) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TGenerals).Rows.Find(id)
+            If r Is Nothing Then Return NotFound()
+            For Each m As DataRow In Ordered(TMappings)
+                If Num(m, "GeneralId") = id Then data.Tables(TMappings).Rows.Remove(m)
+            Next
+            data.Tables(TGenerals).Rows.Remove(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Adds a mapping row under its id (row.aju).</summary>
+    Public Function arj(ByVal row As cv) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TMappings).NewRow()
+            r("Id") = row.aju
+            r("GeneralId") = row.ajq
+            r("EntryKey") = If(row.ajv, "")
+            r("FileName") = If(row.ajh, "")
+            data.Tables(TMappings).Rows.Add(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Gives each thumbnail of the report the file name mapped to its entry key, from entries, or when entries
+    ''' is empty from the stored rows of header headerId.</summary>
+    Public Function arp(ByVal report As ct, ByVal headerId As Integer, ByVal entries() As cv) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim names As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+            If entries IsNot Nothing AndAlso entries.Length > 0 Then
+                For Each m As cv In entries
+                    If m.ajv <> "" AndAlso Not names.ContainsKey(m.ajv) Then names.Add(m.ajv, m.ajh)
+                Next
+            Else
+                For Each m As DataRow In Ordered(TMappings)
+                    If Num(m, "GeneralId") = headerId AndAlso Not names.ContainsKey(Txt(m, "EntryKey")) Then names.Add(Txt(m, "EntryKey"), Txt(m, "FileName"))
+                Next
+            End If
+            For Each t As DataRow In Ordered(TThumbs)
+                If Num(t, "ReportId") = report.aiy AndAlso names.ContainsKey(Txt(t, "EntryKey")) Then
+                    t("VistaFilename") = If(names(Txt(t, "EntryKey")), "")
+                    changed = True
+                End If
+            Next
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>The file name mapped to entry key under mapping header headerId.</summary>
+    Public Function GetThumbFileName(ByVal headerId As Integer, ByVal key As String, ByRef fileName As String) As Boolean
+        If Not Ready() Then Return False
+        Try
+            For Each m As DataRow In Ordered(TMappings)
+                If Num(m, "GeneralId") = headerId AndAlso SameKey(Txt(m, "EntryKey"), key) Then
+                    fileName = Txt(m, "FileName")
+                    Return True
+                End If
+            Next
+            Return NotFound()
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+#End Region
+
+#Region " Other names "
+
+    Public Function arl(ByVal key As String) As Boolean
+        Return OpenDatabase(key)
+    End Function
+    Public Function CoreOpenReportTable(ByVal key As String) As Boolean
+        Return OpenDatabase(key)
+    End Function
+    Public Function AddReportDir(ByVal key As String) As Boolean
+        Return OpenDatabase(key)
+    End Function
+    Public Function bOpenMDBconnect(ByVal key As String) As Boolean
+        Return OpenDatabase(key)
+    End Function
+    Public Function OpenDB(ByVal key As String) As Boolean
+        Return OpenDatabase(key)
+    End Function
+    Public Function aqk(ByVal key As String) As Boolean
+        Return CoreCreateNewReportTable(key)
+    End Function
+    Public Sub arn()
+        CloseDatabase()
+    End Sub
+    Public Sub CoreCloseReportTable()
+        CloseDatabase()
+    End Sub
+    Public Sub ReleaseReportDir()
+        CloseDatabase()
+    End Sub
+    Public Sub CloseMDBFile()
+        CloseDatabase()
+    End Sub
+    Public Sub CloseCon()
+        CloseDatabase()
+    End Sub
+    Public Sub Close()
+        CloseDatabase()
+    End Sub
+    Public Function aqo() As Integer
+        Return CoreGetNextReportID()
+    End Function
+    Public Function ara(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+        Return FindSession(key, id, fill, report)
+    End Function
+    Public Function arh(ByVal report As ct) As Boolean
+        Return CoreAddNewReportRecord(report)
+    End Function
+    Public Function FoundSong(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                              ByVal fill As Boolean, ByRef result As TypeArtist) As Boolean
+        Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
+    End Function
+    Public Function FindReportEntry(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                                    ByVal fill As Boolean, ByRef result As udtReportRecord) As Boolean
+        Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
+    End Function
+    Public Function ReadExifWidthByKey(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                                       ByVal fill As Boolean, ByRef result As mspLocatProperty) As Boolean
+        Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
+    End Function
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,504 @@
+Namespace DMThumbs
+''' <summary>
+''' frmMain's routines under the other names its files call them by. Each forwards to the body that
+''' stands in frmMain; the few with no body anywhere are written from their callers.
+''' </summary>
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+#Region "Start, close, settings"
+    Private Sub pi()
+        ClrDetailLV()
+    End Sub
+    Private Sub ti()
+        LoadSettings()
+    End Sub
+    Private Sub tj()
+        SaveSettings()
+    End Sub
+    Private Sub py()
+        SetFonts()
+    End Sub
+    Private Sub qv()
+        CheckIfRegistered()
+    End Sub
+
+    ''' <summary>First activation: opens the file named on the command line (bgr, set in Load) through
+    ''' OpenImageDatabase's own no-dialog path.</summary>
+    Private Sub tbStart()
+        If bgq Then
+            bgq = False
+            p_SetTxtLastPathTemp = bgr
+            p_SetTxtLastPath = True
+            OpenImageDatabase()
+        End If
+    End Sub
+#End Region
+
+#Region "Open and list"
+    Private Sub UpDate_lblFN()
+        ClrDetailLV()
+    End Sub
+    Private Sub Set_pnlHOverView()
+        pc()
+    End Sub
+    Private Sub UpDate_DEL()
+        ClrDetailLIM3LV()
+    End Sub
+    Private Sub ReDimDelimEntryArray()
+        RdCacheInf()
+    End Sub
+    Private Sub ReadOldFormat()
+        ClrDirLV()
+    End Sub
+    Private Sub LoadOldThumbs()
+        oy()
+    End Sub
+    Private Sub UpdateMenuState()
+        op()
+    End Sub
+    Private Sub AryReset()
+        SetMenuStatus()
+    End Sub
+    Private Sub sj()
+        SetMenuStatus()
+    End Sub
+    Private Sub SetFormCancelBtnTextState()
+        PictureArraysInit()
+    End Sub
+    Private Sub qf()
+        PictureArraysInit()
+    End Sub
+    Private Sub FileReadError()
+        PictureArraysInit()
+    End Sub
+    Private Sub qg(ByVal caller As Integer)
+        PB1Init(caller)
+    End Sub
+    Private Sub DoDelay(ByVal caller As Integer)
+        PB1Init(caller)
+    End Sub
+    Private Sub qa()
+        CalculatePageCount()
+    End Sub
+    Private Sub SortDetailLV()
+        CalculatePageCount2()
+    End Sub
+    Private Sub qc()
+        CalculatePageCount3()
+    End Sub
+    Private Sub ShowPrevPage(ByVal pageNo As Integer)
+        oo(pageNo)
+    End Sub
+    Private Sub ShowCacheStats()
+        pd()
+    End Sub
+    Private Sub PictureTransformPlayback()
+        pd()
+    End Sub
+    Private Function FindIndex(ByVal atv As Integer) As Integer
+        Return oz(atv)
+    End Function
+    Private Function GetIDState(ByVal atv As Integer) As Integer
+        Return oz(atv)
+    End Function
+    Private Sub pShowSelectedInfo()
+        PopulateImagelist()
+    End Sub
+    Private Sub initCacheThumbs()
+        ClrThumbLV()
+    End Sub
+    Private Function GetIndexDirListView() As Integer
+        Return getCacheSelectedIndex()
+    End Function
+#End Region
+
+#Region "Pages"
+    Private Function po(ByVal pageNo As Integer) As Boolean
+        Return LoadCache_256_96_32(pageNo)
+    End Function
+    Private Function pm(ByVal pageNo As Integer) As Boolean
+        Return RdCacheThumbInfo(pageNo)
+    End Function
+    Private Function pn(ByVal pageNo As Integer) As Boolean
+        Return RdCacheThumbVidInfo(pageNo)
+    End Function
+
+    ''' <summary>Selects the first thumbnail when nothing is selected (Timer1, once).</summary>
+    Private Sub SelectFirstItem()
+        If lvwCacheThumbs.SelectedItems.Count = 0 AndAlso lvwCacheThumbs.Items.Count > 0 Then
+            lvwCacheThumbs.Items(0).Selected = True
+            lvwCacheThumbs.Select()
+        End If
+    End Sub
+#End Region
+
+#Region "Selection and preview"
+    Private Sub pe()
+        ClearSelectedCacheThumbs()
+    End Sub
+    Private Sub ThumbSelectDetailsClick()
+        ClearSelectedCacheThumbs()
+    End Sub
+    Private Sub ClearList()
+        ClearSelectedCacheThumbs()
+    End Sub
+    Private Sub pf()
+        ClearSelectedExifs()
+    End Sub
+    Private Function ThumbSelect() As Integer
+        Return getGlobalSelectedIndex()
+    End Function
+    Private Sub SetCacheCount()
+        ShowCurrentCacheThumbProps()
+    End Sub
+    Private Sub PictureSelectInit()
+        ShowCurrentCacheThumbProps()
+    End Sub
+    Private Sub qd()
+        PictureImageInit()
+    End Sub
+    Private Sub ClearThumb()
+        PictureImageInit()
+    End Sub
+    Private Sub EmptyThumb()
+        PictureImageInit()
+    End Sub
+    Private Sub LoadData()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub pq()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub CkCmds()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub PictureTransformScroll()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub ThumbDraw()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub CreateXAndYIsolation()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub ResetThumbPicture()
+        ValidateFunctionButtons()
+    End Sub
+    Private Sub ql()
+        PictureTransformZoom()
+    End Sub
+    Private Sub HorizontalZoom()
+        PictureTransformZoom()
+    End Sub
+    Private Sub ResetTrackBar()
+        PictureTransformZoom()
+    End Sub
+    Private Sub frmClear()
+        PictureTransformZoom()
+    End Sub
+    Private Sub ShowCurrPage()
+        PictureTransformZoom()
+    End Sub
+    Private Sub ZoomReset()
+        PictureResetPanZoom()
+    End Sub
+    Private Sub ResetWandH()
+        PictureResetPanZoom()
+    End Sub
+    Private Sub SetInternalZoomFalse()
+        PictureResetPanZoom()
+    End Sub
+    Private Sub ProgressBar1()
+        PictureTransformPan()
+    End Sub
+    Private Sub qn()
+        frmMainImages()
+    End Sub
+    Private Sub qo()
+        PosNoneBig()
+    End Sub
+    Private Sub SetScrollBars()
+        PosNoneBig()
+    End Sub
+    Private Sub UpDateThumbPos()
+        ZoomThumb()
+    End Sub
+    Private Sub ShowContent()
+        ZoomThumb()
+    End Sub
+    Private Sub qr(ByVal sender As Object, ByVal e As System.EventArgs)
+        btnZoomIn_Click(sender, e)
+    End Sub
+    Private Sub qs(ByVal sender As Object, ByVal e As System.EventArgs)
+        btnZoomOut_Click(sender, e)
+    End Sub
+    Private Sub rk(ByVal sender As Object, ByVal e As System.EventArgs)
+        btnRotateLeft_Click(sender, e)
+    End Sub
+    Private Sub ThumbListContextMenu2()
+        SetReportMenuState()
+    End Sub
+    Private Function HashStringPP(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
+        Return ReadCacheFileName(intItem, bolShowResults)
+    End Function
+    Private Function GetNextFreeFileName(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
+        Return ReadCacheFileName(intItem, bolShowResults)
+    End Function
+    Private Function ImageUnavailableURL(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
+        Return ReadCacheFileName(intItem, bolShowResults)
+    End Function
+
+    ''' <summary>Resets the metadata record of the shown thumbnail.</summary>
+    Private Sub ClearImageDetail(Of T)(ByRef detail As T)
+        detail = Nothing
+    End Sub
+
+    ''' <summary>Resets the record of the active report.</summary>
+    Private Sub ClearTypeIndex(Of T)(ByRef report As T)
+        report = Nothing
+    End Sub
+#End Region
+
+#Region "Image readers (file, offset, length, stream)"
+    Private Function ThumbRead(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+    End Function
+    Private Function ReturnImage(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+    End Function
+    Private Function GetThumbnailFromCache(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+    End Function
+    Private Function pcReadThumbnail(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+    End Function
+    Private Function RdCacheDirImg(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+    End Function
+    Private Function GetImagefromThumbsDBnum(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+        Return GetThumbFromFile(Filename, thumboffset, thumblength, arThumb, fsSource)
+    End Function
+    Private Function ThumbReadOther(ByVal ThumbNum As Integer) As Image
+        Return CreateThumbnail(ThumbNum)
+    End Function
+    Private Function RdCacheVidImg(ByVal ThumbNum As Integer) As Image
+        Return CreateThumbnail(ThumbNum)
+    End Function
+    Private Function GetImagefromThumbsDB(ByVal ThumbID As Integer, ByRef OutputBuffer() As Byte) As Image
+        Return GetThumb(ThumbID, OutputBuffer)
+    End Function
+#End Region
+
+#Region "Size cache entry headers (GetNewCacheInfo into each caller's record)"
+    Private Function RdCacheDirInf(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As stuCacheDirs) As Boolean
+        Dim info As CacheThumbsInfo
+        RdCacheDirInf = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.dps = info.fileMD5Hash
+        Entry.Dirn = info.strPath
+        Entry.pdps = info.lngExifSize
+        Entry.pdt = info.lngExifOffset
+    End Function
+
+    Private Function ReadCacheHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheHeader) As Boolean
+        Dim info As CacheThumbsInfo
+        ReadCacheHeader = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.lKey = info.fileMD5Hash
+        Entry.sStatusCode = info.strFilename
+        Entry.sFilename = info.strPath
+        Entry.lDataLen = info.lngExifSize
+        Entry.lDataAddress = info.lngExifOffset
+        Entry.lLatitude = info.lngUpdateDateTime
+        Entry.lLongitude = info.lngModifiedDateTime
+    End Function
+
+    Private Function ReadThumbInfooff(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As clsCacheFileItem) As Boolean
+        Dim info As CacheThumbsInfo
+        ReadThumbInfooff = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.itemIndex = info.fileMD5Hash
+        Entry.Filetype = info.strFilename
+        Entry.ParentPath = info.strPath
+        Entry.ThumbSize = info.lngExifSize
+        Entry.ThumbOffset = info.lngExifOffset
+        Entry.PictureIndexHigh = info.lngUpdateDateTime
+        Entry.PictureIndexLow = info.lngModifiedDateTime
+    End Function
+
+    Private Function ReadVistaHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As VistaEntry) As Boolean
+        Dim info As CacheThumbsInfo
+        ReadVistaHeader = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.Extension = info.strFilename
+        Entry.FileName = info.strPath
+        Entry.DataSize = info.lngExifSize
+        Entry.DataOffset = info.lngExifOffset
+        Entry.DataChecksum = info.lngUpdateDateTime
+        Entry.HeaderChecksum = info.lngModifiedDateTime
+    End Function
+
+    Private Function GetCacheThumbInfo(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheThumbInfo) As Boolean
+        Dim info As CacheThumbsInfo
+        GetCacheThumbInfo = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.chrDataType = info.strFilename
+        Entry.chrDataLength = info.strPath
+        Entry.intDataSize = info.lngExifSize
+        Entry.intDataOffset = info.lngExifOffset
+        Entry.intWidth = info.lngUpdateDateTime
+        Entry.intHeight = info.lngModifiedDateTime
+    End Function
+
+    Private Function ReadEntry(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As DBEntry) As Boolean
+        Dim info As CacheThumbsInfo
+        ReadEntry = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
+        Entry.PathHashKey = info.fileMD5Hash
+        Entry.aExtension = info.strFilename
+        Entry.aFileName = info.strPath
+        Entry.Filesize = info.lngExifSize
+        Entry.offsetofFile = info.lngExifOffset
+        Entry.WoWID = info.lngUpdateDateTime
+        Entry.PageID = info.lngModifiedDateTime
+    End Function
+#End Region
+
+#Region "Reports"
+    Private Sub sg()
+        SetDefaultReportValues()
+    End Sub
+    Private Sub sh(ByRef report As ReportDB.ReportInfo)
+        SetBlankVariableReport(report)
+    End Sub
+    Private Sub si(ByRef thumb As ReportDB.ThumbInfo)
+        SetBlankCurrentThumb(thumb)
+    End Sub
+    Private Sub sp(ByVal sender As Object, ByVal e As System.EventArgs)
+        btnUpdateReport_Click(sender, e)
+    End Sub
+    Private Sub mnuSavePreset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        btnUpdateReport_Click(sender, e)
+    End Sub
+    Private Sub RecentFileOpen()
+        ry()
+    End Sub
+    Private Sub ChangeColorState()
+        ol()
+    End Sub
+    Private Sub UpdateCaseControls()
+        ol()
+    End Sub
+    Private Function BuildReportsPath() As String
+        Return om()
+    End Function
+    Private Function GetCaseFolder() As String
+        Return om()
+    End Function
+    Private Function GetDatasetID() As String
+        Return om()
+    End Function
+    Private Function GetReportTableName() As String
+        Return om()
+    End Function
+    Private Function ForExistingPath() As String
+        Return om()
+    End Function
+    Private Function SetReportDir() As String
+        Return om()
+    End Function
+    Private Function VerifyReportPath(ByVal source As String) As String
+        Return sa(source)
+    End Function
+    Private Function GetDatabasePath(ByVal source As String) As String
+        Return sa(source)
+    End Function
+    Private Function NewName(ByVal source As String) As String
+        Return sa(source)
+    End Function
+    Private Function FixToFilenameViewable(ByVal source As String) As String
+        Return sa(source)
+    End Function
+    Private Function GetPathTrimSlash(ByVal source As String) As String
+        Return sa(source)
+    End Function
+    Private Function AssignWorkDir(ByVal source As String) As String
+        Return sa(source)
+    End Function
+
+    ''' <summary>The reports store failed: marks it unusable and clears the reports panel, as the
+    ''' start-up thread does (ok).</summary>
+    Private Sub CloseDatabaseNow()
+        bgo = False
+        ol()
+    End Sub
+
+    ''' <summary>Reloads the list of reports from the reports store.</summary>
+    Private Sub ReportListDisplay()
+        Dim store As New cq
+        Dim reports() As cq.cw = Nothing
+        lvwReports.Items.Clear()
+        If store.arl(sa(om())) AndAlso store.aqt(reports) AndAlso reports IsNot Nothing Then
+            oj(reports)
+        End If
+        If store.IsOpen Then store.arn()
+        sj()
+    End Sub
+
+    ''' <summary>Copy number of a thumb added to a report: empty for none (0), else the number,
+    ''' three digits when padded.</summary>
+    Private Function GetCopyNumberString(ByVal copyNumber As Integer, ByVal padded As Boolean) As String
+        If copyNumber <= 0 Then Return ""
+        If padded Then Return copyNumber.ToString("000")
+        Return CStr(copyNumber)
+    End Function
+#End Region
+
+#Region "Help popups"
+    Private Sub ug()
+        PlaceHelpPopup(frmToolTip)
+    End Sub
+    Private Sub StopMainFormDisable()
+        ug()
+    End Sub
+    Private Sub PrepareHelpForm()
+        PlaceHelpPopup(My.Forms.frmHelp)
+    End Sub
+    Private Sub ShowThumbStatusMsgSetup()
+        PlaceHelpPopup(frmThumbStatus)
+    End Sub
+
+    ''' <summary>Keeps a help popup inside the working area of the screen that shows this window.</summary>
+    Private Sub PlaceHelpPopup(ByVal popup As Form)
+        Dim area As Rectangle = Screen.FromControl(Me).WorkingArea
+        popup.Left = Math.Max(area.Left, Math.Min(popup.Left, area.Right - popup.Width))
+        popup.Top = Math.Max(area.Top, Math.Min(popup.Top, area.Bottom - popup.Height))
+    End Sub
+
+    ''' <summary>Help popup of the report text fields (subject, prepared by, references), shown below
+    ''' the field whose top is fieldTop.</summary>
+    Private Sub ShowReportInfoToolTip(ByVal fieldTop As Integer)
+        Dim lngTopAdd As Integer = 0
+        With frmToolTip
+            .TextLabel.Text = DecryptText("")
+            If NoDemoPromoPrint = False Then
+                .TextLabel.Text = .TextLabel.Text & vbCrLf & vbCrLf & PromoText
+            Else
+                lngTopAdd = -30
+            End If
+            .Left = Me.Left + (Me.TabC.Left) + txtSubject.Left
+            .Top = Me.Top + (Me.TabC.Top) + fieldTop + txtSubject.Height
+            .Height = 110 + lngTopAdd
+            Call StopMainFormDisable()
+            .ShowDialog()
+        End With
+    End Sub
+#End Region
+
+    ''' <summary>The entry hashes of the open index (isIndex) or size file, as its details list shows them; Nothing when it has none.</summary>
+    Private Function vx(ByVal isIndex As Boolean, ByVal dlg As ae) As String()
+        If lvwCacheDetails.Items.Count = 0 Then Return Nothing
+        Dim keys(lvwCacheDetails.Items.Count - 1) As String
+        For i As Integer = 0 To keys.Length - 1
+            keys(i) = lvwCacheDetails.Items(i).Text
+        Next
+        Return keys
+    End Function
+
+End Class
+End Namespace

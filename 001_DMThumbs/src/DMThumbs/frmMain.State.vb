@@ -1,0 +1,787 @@
+' frmMain's state under one storage per concept. Each frmMain.N.vb used to declare its own field for
+' the same state; those names now forward here to the field the open-file and start-up chains assign.
+Namespace DMThumbs
+Partial Public Class frmMain
+
+    ''' <summary>Set on the first Activated, which then opens the file named on the command line.</summary>
+    Private g_bStartup As Boolean = True
+    ''' <summary>The form went through its first activation.</summary>
+    Private stFromStart As Boolean
+    ''' <summary>Map file names through the system's own mapping database (bgz) before asking for one.</summary>
+    Private bgy As Boolean
+    ''' <summary>Path of the mapping database used by the map job (vw).</summary>
+    Private bgz As String
+
+    ' The open file's stream (fM.4 opens it; PictureArraysInit closes it through CacheFS). Stored in p_Fs1.
+    Private Property bey As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property _StreamCacheFile As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property siCacheFile As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property m_fsThumbs As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property CacheFS As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property FSVista As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    Private Property subThumbDb As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' The open file's stream; it belongs to the form and Dispose does not close it.
+    ''' </summary>
+    Private Property fs As System.IO.FileStream
+        Get
+            Return p_Fs1
+        End Get
+        Set(ByVal value As System.IO.FileStream)
+            p_Fs1 = value
+        End Set
+    End Property
+
+    ' The open file's full path. Stored in p_FullPath.
+    Private Property p As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property piFilePath As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property CacheFile As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property OpenFilePath As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property strCacheFilePath As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property dbPath As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+    Private Property FullRepFilename As String
+        Get
+            Return p_FullPath
+        End Get
+        Set(ByVal value As String)
+            p_FullPath = value
+        End Set
+    End Property
+
+    ' MD5 of the open file (LoadPics): the key of its report and mapping rows in the store. Stored in p_MD5HashStr.
+    Private Property bez As String
+        Get
+            Return p_MD5HashStr
+        End Get
+        Set(ByVal value As String)
+            p_MD5HashStr = value
+        End Set
+    End Property
+    Private Property chrFilePath As String
+        Get
+            Return p_MD5HashStr
+        End Get
+        Set(ByVal value As String)
+            p_MD5HashStr = value
+        End Set
+    End Property
+    Private Property R_ReportCurrentLocation As String
+        Get
+            Return p_MD5HashStr
+        End Get
+        Set(ByVal value As String)
+            p_MD5HashStr = value
+        End Set
+    End Property
+
+    ' True for an index or cache (CMMM) file read from its own stream, False for a Thumbs.db. Stored in p_Ver4.
+    Private Property bfa As Boolean
+        Get
+            Return p_Ver4
+        End Get
+        Set(ByVal value As Boolean)
+            p_Ver4 = value
+        End Set
+    End Property
+    Private Property pbCacheLoaded As Boolean
+        Get
+            Return p_Ver4
+        End Get
+        Set(ByVal value As Boolean)
+            p_Ver4 = value
+        End Set
+    End Property
+    Private Property FolderMatch As Boolean
+        Get
+            Return p_Ver4
+        End Get
+        Set(ByVal value As Boolean)
+            p_Ver4 = value
+        End Set
+    End Property
+    Private Property OpenedFile As Boolean
+        Get
+            Return p_Ver4
+        End Get
+        Set(ByVal value As Boolean)
+            p_Ver4 = value
+        End Set
+    End Property
+    Private Property bolIsCacheFolder As Boolean
+        Get
+            Return p_Ver4
+        End Get
+        Set(ByVal value As Boolean)
+            p_Ver4 = value
+        End Set
+    End Property
+
+    ' Entry count of the index file (pc). Stored in bfe.
+    Private Property p_NumDataOutRecords As Integer
+        Get
+            Return bfe
+        End Get
+        Set(ByVal value As Integer)
+            bfe = value
+        End Set
+    End Property
+    Private Property pnTotalCacheThumbs As Integer
+        Get
+            Return bfe
+        End Get
+        Set(ByVal value As Integer)
+            bfe = value
+        End Set
+    End Property
+    Private Property m_ReportsCount As Integer
+        Get
+            Return bfe
+        End Get
+        Set(ByVal value As Integer)
+            bfe = value
+        End Set
+    End Property
+    Private Property CacheFileIndexLen As Integer
+        Get
+            Return bfe
+        End Get
+        Set(ByVal value As Integer)
+            bfe = value
+        End Set
+    End Property
+
+    ' Entry count of the cache (CMMM) file (RdCacheInf). Stored in _nTotalDirs.
+    Private Property p_NumDelimetedRecords As Integer
+        Get
+            Return _nTotalDirs
+        End Get
+        Set(ByVal value As Integer)
+            _nTotalDirs = value
+        End Set
+    End Property
+    Private Property bfg As Integer
+        Get
+            Return _nTotalDirs
+        End Get
+        Set(ByVal value As Integer)
+            _nTotalDirs = value
+        End Set
+    End Property
+    Private Property pnTotalDatabaseThumbs As Integer
+        Get
+            Return _nTotalDirs
+        End Get
+        Set(ByVal value As Integer)
+            _nTotalDirs = value
+        End Set
+    End Property
+    Private Property m_ReportsFilteredCount As Integer
+        Get
+            Return _nTotalDirs
+        End Get
+        Set(ByVal value As Integer)
+            _nTotalDirs = value
+        End Set
+    End Property
+
+    ' Entry count of the Thumbs.db (oy). Stored in bfi.
+    Private Property _ntVideos As Integer
+        Get
+            Return bfi
+        End Get
+        Set(ByVal value As Integer)
+            bfi = value
+        End Set
+    End Property
+    Private Property pnTotalFromTF As Integer
+        Get
+            Return bfi
+        End Get
+        Set(ByVal value As Integer)
+            bfi = value
+        End Set
+    End Property
+    Private Property m_CacheThumbsCount As Integer
+        Get
+            Return bfi
+        End Get
+        Set(ByVal value As Integer)
+            bfi = value
+        End Set
+    End Property
+
+    ' Page count of the index file (CalculatePageCount). Stored in m_PageCount.
+    Private Property bfn As Integer
+        Get
+            Return m_PageCount
+        End Get
+        Set(ByVal value As Integer)
+            m_PageCount = value
+        End Set
+    End Property
+    Private Property pnNumOfSavePics As Integer
+        Get
+            Return m_PageCount
+        End Get
+        Set(ByVal value As Integer)
+            m_PageCount = value
+        End Set
+    End Property
+
+    ' Page count of the cache (CMMM) file (CalculatePageCount2). Stored in m_PageCount2.
+    Private Property bfo As Integer
+        Get
+            Return m_PageCount2
+        End Get
+        Set(ByVal value As Integer)
+            m_PageCount2 = value
+        End Set
+    End Property
+    Private Property _MaxThumbsPageNumber As Integer
+        Get
+            Return m_PageCount2
+        End Get
+        Set(ByVal value As Integer)
+            m_PageCount2 = value
+        End Set
+    End Property
+
+    ' Page count of the Thumbs.db (CalculatePageCount3). Stored in m_CachePageCount.
+    Private Property bfp As Integer
+        Get
+            Return m_CachePageCount
+        End Get
+        Set(ByVal value As Integer)
+            m_CachePageCount = value
+        End Set
+    End Property
+    Private Property _MaxVidPageNumber As Integer
+        Get
+            Return m_CachePageCount
+        End Get
+        Set(ByVal value As Integer)
+            m_CachePageCount = value
+        End Set
+    End Property
+
+    ' The index file's 32-pixel companion exists (pc). Stored in bfj.
+    Private Property pbLoadFromT32 As Boolean
+        Get
+            Return bfj
+        End Get
+        Set(ByVal value As Boolean)
+            bfj = value
+        End Set
+    End Property
+
+    ' The index file's 96-pixel companion exists (pc). Stored in bfk.
+    Private Property pbLoadFromT96 As Boolean
+        Get
+            Return bfk
+        End Get
+        Set(ByVal value As Boolean)
+            bfk = value
+        End Set
+    End Property
+
+    ' The index file's 256-pixel companion exists (pc). Stored in bfl.
+    Private Property pbLoadFromT256 As Boolean
+        Get
+            Return bfl
+        End Get
+        Set(ByVal value As Boolean)
+            bfl = value
+        End Set
+    End Property
+
+    ' The index file's 1024-pixel companion exists (pc). Stored in bfm.
+    Private Property pbLoadFromT1024 As Boolean
+        Get
+            Return bfm
+        End Get
+        Set(ByVal value As Boolean)
+            bfm = value
+        End Set
+    End Property
+
+    ' Trial: entries after this index are listed without their thumbnail (set by the readers). Stored in _ntNoThumb.
+    Private Property bgu As Integer
+        Get
+            Return _ntNoThumb
+        End Get
+        Set(ByVal value As Integer)
+            _ntNoThumb = value
+        End Set
+    End Property
+    Private Property pnPadding As Integer
+        Get
+            Return _ntNoThumb
+        End Get
+        Set(ByVal value As Integer)
+            _ntNoThumb = value
+        End Set
+    End Property
+
+    ' The user declined to go on with a damaged index (pc); OpenImageDatabase then stops. Stored in bgm.
+    Private Property p_cmdCancel As Boolean
+        Get
+            Return bgm
+        End Get
+        Set(ByVal value As Boolean)
+            bgm = value
+        End Set
+    End Property
+
+    ' The Thumbs.db entry names were tens and pa renumbered them; the thumbnail readers then accept the bitmap layout. Stored in bfr.
+    Friend Property cdtb As Boolean
+        Get
+            Return bfr
+        End Get
+        Set(ByVal value As Boolean)
+            bfr = value
+        End Set
+    End Property
+    Friend Property bCompressBMPS As Boolean
+        Get
+            Return bfr
+        End Get
+        Set(ByVal value As Boolean)
+            bfr = value
+        End Set
+    End Property
+    Friend Property m_25ReportMode As Boolean
+        Get
+            Return bfr
+        End Get
+        Set(ByVal value As Boolean)
+            bfr = value
+        End Set
+    End Property
+    Friend Property SelectAllResults As Boolean
+        Get
+            Return bfr
+        End Get
+        Set(ByVal value As Boolean)
+            bfr = value
+        End Set
+    End Property
+
+    ' Zoom factor of the preview. Stored in zoomValue.
+    Private Property bfq As Double
+        Get
+            Return zoomValue
+        End Get
+        Set(ByVal value As Double)
+            zoomValue = value
+        End Set
+    End Property
+    Private Property _LocPageNumber As Double
+        Get
+            Return zoomValue
+        End Get
+        Set(ByVal value As Double)
+            zoomValue = value
+        End Set
+    End Property
+    Private Property ImageRes As Double
+        Get
+            Return zoomValue
+        End Get
+        Set(ByVal value As Double)
+            zoomValue = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Scale factor applied to the source size. For example, 0.5 on an 800x600 source gives a
+    ''' 400x300 preview bitmap.
+    ''' </summary>
+    Private Property dZoomLevel As Double
+        Get
+            Return zoomValue
+        End Get
+        Set(ByVal value As Double)
+            zoomValue = value
+        End Set
+    End Property
+    Private Property dblZoom As Double
+        Get
+            Return zoomValue
+        End Get
+        Set(ByVal value As Double)
+            zoomValue = value
+        End Set
+    End Property
+
+    ' The preview is larger than its panel and scrolls. Stored in scrollbarsNeeded.
+    Private Property bfv As Boolean
+        Get
+            Return scrollbarsNeeded
+        End Get
+        Set(ByVal value As Boolean)
+            scrollbarsNeeded = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' True while the last update found the image larger than the panel and left picThumb in
+    ''' AutoSize mode. False once it was reset to fill the panel. The first oversized update after
+    ''' False centres the view.
+    ''' </summary>
+    Private Property blLastZoom As Boolean
+        Get
+            Return scrollbarsNeeded
+        End Get
+        Set(ByVal value As Boolean)
+            scrollbarsNeeded = value
+        End Set
+    End Property
+    Private Property SourceCacheInitialLoadActive As Boolean
+        Get
+            Return scrollbarsNeeded
+        End Get
+        Set(ByVal value As Boolean)
+            scrollbarsNeeded = value
+        End Set
+    End Property
+    Private Property bolInternalZoom As Boolean
+        Get
+            Return scrollbarsNeeded
+        End Get
+        Set(ByVal value As Boolean)
+            scrollbarsNeeded = value
+        End Set
+    End Property
+
+    ' The thumbnail handler is selecting the matching details row. Stored in IsSelectingItem.
+    Private Property bga As Boolean
+        Get
+            Return IsSelectingItem
+        End Get
+        Set(ByVal value As Boolean)
+            IsSelectingItem = value
+        End Set
+    End Property
+
+    ' The reports store is usable (set at start-up in ok, cleared when opening it fails). Stored in bgo.
+    Private Property b_Compare_Mode As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+    Private Property ExportMetadataEnabled As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+    Private Property ExportData As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+    Private Property bolCaseOpen As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+    Private Property DatabaseIsOpen As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+    Private Property funclist_is_wait As Boolean
+        Get
+            Return bgo
+        End Get
+        Set(ByVal value As Boolean)
+            bgo = value
+        End Set
+    End Property
+
+    ' The reports store is busy (reports list or a report's thumbnails loading). Stored in bgd.
+    Private Property CacheInUse As Boolean
+        Get
+            Return bgd
+        End Get
+        Set(ByVal value As Boolean)
+            bgd = value
+        End Set
+    End Property
+    Private Property Abort_Add As Boolean
+        Get
+            Return bgd
+        End Get
+        Set(ByVal value As Boolean)
+            bgd = value
+        End Set
+    End Property
+    Private Property Abort_Load As Boolean
+        Get
+            Return bgd
+        End Get
+        Set(ByVal value As Boolean)
+            bgd = value
+        End Set
+    End Property
+
+    ' The shown report was edited and not saved. Stored in R_FileWasUpdated.
+    Private Property bgg As Boolean
+        Get
+            Return R_FileWasUpdated
+        End Get
+        Set(ByVal value As Boolean)
+            R_FileWasUpdated = value
+        End Set
+    End Property
+    Private Property g_bUpdate As Boolean
+        Get
+            Return R_FileWasUpdated
+        End Get
+        Set(ByVal value As Boolean)
+            R_FileWasUpdated = value
+        End Set
+    End Property
+
+    ' The report fields are being filled from the selected report (edits are not changes). Stored in bge.
+    Private Property R_Restoring As Boolean
+        Get
+            Return bge
+        End Get
+        Set(ByVal value As Boolean)
+            bge = value
+        End Set
+    End Property
+
+    ' Row of the last selected report. Stored in bgh.
+    Private Property R_LastSelectedReportRow As Integer
+        Get
+            Return bgh
+        End Get
+        Set(ByVal value As Integer)
+            bgh = value
+        End Set
+    End Property
+
+    ' Saving was offered because another report was selected (update the previous row). Stored in bgi.
+    Private Property R_StartingReport As Boolean
+        Get
+            Return bgi
+        End Get
+        Set(ByVal value As Boolean)
+            bgi = value
+        End Set
+    End Property
+
+    ' Licence state handed over by LicState before the form shows. Stored in bgp.
+    Private Property g_LicState As Boolean
+        Get
+            Return bgp
+        End Get
+        Set(ByVal value As Boolean)
+            bgp = value
+        End Set
+    End Property
+
+    ' The kind of the open file is kept in p_MyPicHeader (set by OpenImageDatabase, refined by the cache
+    ' file reader from its header). Each island reads it through its own enum; a kind the enum has no
+    ' member for reads as the enum's empty value.
+    Private Property bfb As x
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return x.lk
+                Case MyPicHeader.mp : Return x.ll
+                Case MyPicHeader.mp5 : Return x.lm
+                Case MyPicHeader.mp1 : Return x.ln
+                Case MyPicHeader.mp7 : Return x.lo
+                Case MyPicHeader.mp2 : Return x.lp
+                Case MyPicHeader.mp3 : Return x.lq
+            End Select
+            Return Nothing
+        End Get
+        Set(ByVal value As x)
+            Select Case value
+                Case x.lk : p_MyPicHeader = MyPicHeader.mp4
+                Case x.ll : p_MyPicHeader = MyPicHeader.mp
+                Case x.lm : p_MyPicHeader = MyPicHeader.mp5
+                Case x.ln : p_MyPicHeader = MyPicHeader.mp1
+                Case x.lo : p_MyPicHeader = MyPicHeader.mp7
+                Case x.lp : p_MyPicHeader = MyPicHeader.mp2
+                Case x.lq : p_MyPicHeader = MyPicHeader.mp3
+            End Select
+        End Set
+    End Property
+    Private Property _CacheThumbType As enuDbThumbType
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp : Return enuDbThumbType.DbThumb32X32
+                Case MyPicHeader.mp5 : Return enuDbThumbType.DbThumb96X96
+                Case MyPicHeader.mp1 : Return enuDbThumbType.DbThumb256X256
+                Case MyPicHeader.mp7 : Return enuDbThumbType.DbThumb1024X1024
+                Case MyPicHeader.mp3 : Return enuDbThumbType.NoThumbType
+            End Select
+            Return enuDbThumbType.NoThumbType
+        End Get
+        Set(ByVal value As enuDbThumbType)
+            Select Case value
+                Case enuDbThumbType.DbThumb32X32 : p_MyPicHeader = MyPicHeader.mp
+                Case enuDbThumbType.DbThumb96X96 : p_MyPicHeader = MyPicHeader.mp5
+                Case enuDbThumbType.DbThumb256X256 : p_MyPicHeader = MyPicHeader.mp1
+                Case enuDbThumbType.DbThumb1024X1024 : p_MyPicHeader = MyPicHeader.mp7
+                Case enuDbThumbType.NoThumbType : p_MyPicHeader = MyPicHeader.mp3
+            End Select
+        End Set
+    End Property
+    Private ReadOnly Property ptoAddInfo As frmMain.udtOpenInfo
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return udtOpenInfo.FromIndex
+                Case MyPicHeader.mp : Return udtOpenInfo.From32
+                Case MyPicHeader.mp5 : Return udtOpenInfo.From96
+                Case MyPicHeader.mp1 : Return udtOpenInfo.From256
+                Case MyPicHeader.mp7 : Return udtOpenInfo.From1024
+            End Select
+            Return Nothing
+        End Get
+    End Property
+    Private ReadOnly Property SourceCacheLoadState As enuSourceCache
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return enuSourceCache.slCacheFile
+                Case MyPicHeader.mp2 : Return enuSourceCache.slImageFiles
+            End Select
+            Return Nothing
+        End Get
+    End Property
+    Private ReadOnly Property ThumbType As CacheFileType
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return CacheFileType.VistaIndex
+            End Select
+            Return Nothing
+        End Get
+    End Property
+    Private ReadOnly Property udtReadingMode As enuReadingMode
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return enuReadingMode.Details
+                Case MyPicHeader.mp2 : Return enuReadingMode.Thumbnail
+                Case MyPicHeader.mp3 : Return enuReadingMode.Recovered
+            End Select
+            Return Nothing
+        End Get
+    End Property
+    Private ReadOnly Property listOfIDX As ListSource
+        Get
+            Select Case p_MyPicHeader
+                Case MyPicHeader.mp4 : Return ListSource.ThumbCache
+                Case MyPicHeader.mp2 : Return ListSource.ThumbsDB
+            End Select
+            Return Nothing
+        End Get
+    End Property
+End Class
+End Namespace
