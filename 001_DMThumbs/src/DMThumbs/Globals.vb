@@ -73,8 +73,13 @@ Partial Module bi
 
     ''' <summary>Shows a message box (or asks MsgBoxHook).</summary>
     Friend Function ShowBox(ByVal prompt As String, ByVal style As MsgBoxStyle, ByVal title As String) As MsgBoxResult
-        If MsgBoxHook IsNot Nothing Then Return MsgBoxHook(prompt)
         Return MsgBox(prompt, style, title)
+    End Function
+
+    ''' <summary>The MsgBox the program's code calls (or asks MsgBoxHook).</summary>
+    Friend Function MsgBox(ByVal prompt As Object, Optional ByVal buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal title As Object = Nothing) As MsgBoxResult
+        If MsgBoxHook IsNot Nothing Then Return MsgBoxHook(CStr(prompt))
+        Return Interaction.MsgBox(prompt, buttons, title)
     End Function
 
     ''' <summary>Task-dialog text as one prompt: instruction, then the message.</summary>
