@@ -1,5 +1,8 @@
 Imports System.Reflection
 
+' The window and the global module's state (MsgBoxHook, open file, arrays) are shared: test classes run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Starts frmMain the way the program's MyApplication does, and reaches its members.</summary>
 Public Module Program
     Public Function Start() As DMThumbs.frmMain

@@ -18,6 +18,7 @@ Public Class GSToolStrip
     Public Event Btn1CloseClick As EventHandler
     Public Event Btn1ExitClick As EventHandler
     Public Event Btn2MapFilenamesClick As EventHandler
+    Public Event BtnHelpClick As EventHandler
 
     Public Btn1 As New ToolStripDropDownButton("File")
     Public Btn1Open As New ToolStripMenuItem("Open")
@@ -44,6 +45,7 @@ Public Class GSToolStrip
         AddHandler Btn1Close.Click, Sub(s, e) RaiseEvent Btn1CloseClick(Me, e)
         AddHandler Btn1Exit.Click, Sub(s, e) RaiseEvent Btn1ExitClick(Me, e)
         AddHandler btn2Map.Click, Sub(s, e) RaiseEvent Btn2MapFilenamesClick(Me, e)
+        AddHandler ourBtnHelp.Click, Sub(s, e) RaiseEvent BtnHelpClick(Me, e)
     End Sub
 
     Public Property ColorScheme As ColorSchemes

@@ -88,12 +88,13 @@ Partial Module AppCore
         End Get
     End Property
 
+    ''' <summary>The report of the open file (LoadPics finds it by the file's MD5); while it is set no other is created for the file.</summary>
     Public Property CurrentReport As cq.ct
         Get
-            Return bi.vf
+            Return bi.objTempReport
         End Get
         Set(ByVal value As cq.ct)
-            bi.vf = value
+            bi.objTempReport = value
         End Set
     End Property
 

@@ -464,11 +464,18 @@ Partial Module bi
     Public gnCurrentPage As Integer = 1
     ''' <summary>Thumbnails per page.</summary>
     Public ThumbsPerPage As Integer = 15
-    ''' <summary>The active report; "a report is selected" = its source file name is set.</summary>
-    Public vf As cq.ct
-    ''' <summary>The active report as the report panel edits it (its members are written there; it cannot forward to vf).</summary>
+    ''' <summary>The active report as the report panel edits it; "a report is selected" = its source file MD5 (WorkingFolder) is set.</summary>
     Public objCurrentReport As cq.ReportInfo
-    ''' <summary>The report being created.</summary>
+    ''' <summary>The active report under the store's record type (selecting a report fills it).</summary>
+    Public Property vf As cq.ct
+        Get
+            Return objCurrentReport
+        End Get
+        Set(ByVal value As cq.ct)
+            objCurrentReport = value
+        End Set
+    End Property
+    ''' <summary>The report of the open file: created for it, or found when it was opened (AppCore.CurrentReport).</summary>
     Public objTempReport As cq.ReportInfo
     ''' <summary>Demo report row (set once, never read).</summary>
     Public objCurrentDemo As DemoReport
@@ -637,8 +644,8 @@ Partial Module bi
         End Get
     End Property
 
-    ''' <summary>The shown thumbnail as a report thumbnail of the active report.</summary>
-    Public ReadOnly Property selectedFile As cq.sThumbInfo
+    ''' <summary>The shown thumbnail as a report thumbnail of the active report; setting it keeps the id the store gave it (ReportId).</summary>
+    Public Property selectedFile As cq.sThumbInfo
         Get
             Dim r As ExportRecord = g_ExportMetadata
             Return New cq.sThumbInfo With {.ThumbID = vf.aiy, .ReportEntryID = r.ReportId, .PathFirstLevel = r.EntryHash,
@@ -647,6 +654,9 @@ Partial Module bi
                 .AsWIDstring = r.DataChecksum, .PageID = r.HeaderChecksum, .ThumbCopynumberInReport = r.ThumbFileName,
                 .pData = r.ThumbData}
         End Get
+        Set(ByVal value As cq.sThumbInfo)
+            g_ExportMetadata.ReportId = value.ReportEntryID
+        End Set
     End Property
 
     ' Other names of the active report (vf); their members are the extension functions in ReportNames.

@@ -24,6 +24,20 @@ Public Module Licence
         Return True
     End Function
 
+    ''' <summary>Licence state at start: the user name (bytes 5-29) and code (from 41, ended by "0") of the
+    ''' licence block, checked by the validator; False when there is no block.</summary>
+    Public Function StartLicState() As Boolean
+        Dim buf() As Byte = Nothing
+        If Not ReadRegBlock(buf) Then Return False
+        Dim user As String = "", code As String = ""
+        For i As Integer = 5 To 29 : user &= Chr(buf(i)) : Next
+        For i As Integer = 41 To 55
+            If buf(i) = 48 Then Exit For
+            code &= Chr(buf(i))
+        Next
+        Return RegCheck.IsValidRegCode(user, code)
+    End Function
+
     ''' <summary>Writes buf as the licence block.</summary>
     Public Sub WriteRegBlock(ByVal buf() As Byte)
         System.IO.File.WriteAllBytes(RegBlockPath, buf)

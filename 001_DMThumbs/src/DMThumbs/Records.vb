@@ -70,56 +70,279 @@ Public Structure u
     Public kt As Integer
     Public ku As Integer
     Public kv As Integer
-End Structure
 
-''' <summary>Index file record as the 96-pixel viewer reads it.</summary>
-Public Structure udtCacheFileIndex
-    Public itemIndex As ULong
-    Public MSTimestamp As t
-    Public Dat32Offset As Integer
-    Public Dat96Offset As Integer
-    Public Dat256Offset As Integer
-    Public Dat1024Offset As Integer
-End Structure
+    ''' <summary>Key and positions in the 32/96/256/1024 files under the names the index page builder reads them by.</summary>
+    Public ReadOnly Property lKey As ULong
+        Get
+            Return kp
+        End Get
+    End Property
+    Public ReadOnly Property lT032Pos As Integer
+        Get
+            Return ks
+        End Get
+    End Property
+    Public ReadOnly Property lT096Pos As Integer
+        Get
+            Return kt
+        End Get
+    End Property
+    Public ReadOnly Property lT256Pos As Integer
+        Get
+            Return ku
+        End Get
+    End Property
+    Public ReadOnly Property lT1024Pos As Integer
+        Get
+            Return kv
+        End Get
+    End Property
+    ''' <summary>The key under the name the report colouring of LoadPics reads it by (DataOut).</summary>
+    Public ReadOnly Property CachePlacement As ULong
+        Get
+            Return kp
+        End Get
+    End Property
 
-''' <summary>Index file record as the 32-pixel viewer reads it.</summary>
-Public Structure VistaIndexEntry
-    Public EntryHash As ULong
-    Public LastModified As t
-    Public CacheOffset As Integer
-End Structure
-
-''' <summary>Index file record as the 256/1024-pixel viewer reads it.</summary>
-Public Structure udtCacheList
-    Public intKeyDataSize As ULong
-    Public udtFileWriteTime As t
-    Public intCache256Offset As Integer
-    Public intCache1024Offset As Integer
-End Structure
-
-''' <summary>Index file record as the report list reads it.</summary>
-Public Structure IDXEntry
-    Public thumbFilePathHashVal As ULong
-    Public lastModified As t
-    Public thumbs32offset As Integer
-    Public thumbs96offset As Integer
-    Public thumbs256offset As Integer
-    Public thumbs1024offset As Integer
-End Structure
-
-''' <summary>Index entry key of the report colouring.</summary>
-Public Structure ThumbEntry
-    Public CachePlacement As ULong
+    ''' <summary>The same record under the names the 96 (CacheFileIndex), 32 (SdbIndex32) and 256/1024 (arrCacheList) previews read it by.</summary>
+    Public ReadOnly Property itemIndex As ULong
+        Get
+            Return kp
+        End Get
+    End Property
+    Public ReadOnly Property MSTimestamp As t
+        Get
+            Return kq
+        End Get
+    End Property
+    Public ReadOnly Property Dat32Offset As Integer
+        Get
+            Return ks
+        End Get
+    End Property
+    Public ReadOnly Property Dat96Offset As Integer
+        Get
+            Return kt
+        End Get
+    End Property
+    Public ReadOnly Property Dat256Offset As Integer
+        Get
+            Return ku
+        End Get
+    End Property
+    Public ReadOnly Property Dat1024Offset As Integer
+        Get
+            Return kv
+        End Get
+    End Property
+    Public ReadOnly Property EntryHash As ULong
+        Get
+            Return kp
+        End Get
+    End Property
+    Public ReadOnly Property LastModified As t
+        Get
+            Return kq
+        End Get
+    End Property
+    Public ReadOnly Property CacheOffset As Integer
+        Get
+            Return ks
+        End Get
+    End Property
+    Public ReadOnly Property intKeyDataSize As ULong
+        Get
+            Return kp
+        End Get
+    End Property
+    Public ReadOnly Property udtFileWriteTime As t
+        Get
+            Return kq
+        End Get
+    End Property
+    Public ReadOnly Property intCache256Offset As Integer
+        Get
+            Return ku
+        End Get
+    End Property
+    Public ReadOnly Property intCache1024Offset As Integer
+        Get
+            Return kv
+        End Get
+    End Property
+    ''' <summary>The key and offsets under the names Add to Report reads them by (listOfIDXEntries; LastModified above).</summary>
+    Public ReadOnly Property thumbFilePathHashVal As ULong
+        Get
+            Return kp
+        End Get
+    End Property
+    Public ReadOnly Property thumbs32offset As Integer
+        Get
+            Return ks
+        End Get
+    End Property
+    Public ReadOnly Property thumbs96offset As Integer
+        Get
+            Return kt
+        End Get
+    End Property
+    Public ReadOnly Property thumbs256offset As Integer
+        Get
+            Return ku
+        End Get
+    End Property
+    Public ReadOnly Property thumbs1024offset As Integer
+        Get
+            Return kv
+        End Get
+    End Property
 End Structure
 #End Region
 
 #Region "Size cache entry headers (CMMM)"
-''' <summary>Size cache entry: hash, identifier, data size (&gt; 0: has an image) and data offset.</summary>
+''' <summary>Size cache entry: hash, identifier, data size (&gt; 0: has an image), data offset, extension and the two checksums.</summary>
 Public Structure stuCacheDirs
     Public dps As ULong
     Public pdps As Integer
     Public Dirn As String
     Public pdt As Integer
+    Public Extension As String
+    Public DataChecksum As ULong
+    Public HeaderChecksum As ULong
+
+    ''' <summary>The key under the name the report colouring of LoadPics reads it by (p_AryDEV).</summary>
+    Public ReadOnly Property CachePlacement As ULong
+        Get
+            Return dps
+        End Get
+    End Property
+    ''' <summary>The same entry under the names the 96 (CacheFileItems), 32 (SdbIndex), 256/1024 (arrIndexPath) previews and the selection details (patDatabaseThumbs) read it by.</summary>
+    Public ReadOnly Property itemIndex As ULong
+        Get
+            Return dps
+        End Get
+    End Property
+    Public ReadOnly Property Filetype As String
+        Get
+            Return Extension
+        End Get
+    End Property
+    Public ReadOnly Property ParentPath As String
+        Get
+            Return Dirn
+        End Get
+    End Property
+    Public ReadOnly Property PictureIndexHigh As ULong
+        Get
+            Return DataChecksum
+        End Get
+    End Property
+    Public ReadOnly Property PictureIndexLow As ULong
+        Get
+            Return HeaderChecksum
+        End Get
+    End Property
+    Public ReadOnly Property ThumbOffset As Integer
+        Get
+            Return pdt
+        End Get
+    End Property
+    Public ReadOnly Property ThumbSize As Integer
+        Get
+            Return pdps
+        End Get
+    End Property
+    Public ReadOnly Property FileName As String
+        Get
+            Return Dirn
+        End Get
+    End Property
+    Public ReadOnly Property DataOffset As Integer
+        Get
+            Return pdt
+        End Get
+    End Property
+    Public ReadOnly Property DataSize As Integer
+        Get
+            Return pdps
+        End Get
+    End Property
+    Public ReadOnly Property chrDataType As String
+        Get
+            Return Extension
+        End Get
+    End Property
+    Public ReadOnly Property intDataOffset As Integer
+        Get
+            Return pdt
+        End Get
+    End Property
+    Public ReadOnly Property intDataSize As Integer
+        Get
+            Return pdps
+        End Get
+    End Property
+    Public ReadOnly Property intWidth As ULong
+        Get
+            Return DataChecksum
+        End Get
+    End Property
+    Public ReadOnly Property intHeight As ULong
+        Get
+            Return HeaderChecksum
+        End Get
+    End Property
+    Public ReadOnly Property sStatusCode As String
+        Get
+            Return Extension
+        End Get
+    End Property
+    Public ReadOnly Property lLatitude As ULong
+        Get
+            Return DataChecksum
+        End Get
+    End Property
+    Public ReadOnly Property lLongitude As ULong
+        Get
+            Return HeaderChecksum
+        End Get
+    End Property
+    ''' <summary>The entry under the names Add to Report reads it by (listOfDBEntries).</summary>
+    Public ReadOnly Property PathHashKey As ULong
+        Get
+            Return dps
+        End Get
+    End Property
+    Public ReadOnly Property aFileName As String
+        Get
+            Return Dirn
+        End Get
+    End Property
+    Public ReadOnly Property aExtension As String
+        Get
+            Return Extension
+        End Get
+    End Property
+    Public ReadOnly Property Filesize As Integer
+        Get
+            Return pdps
+        End Get
+    End Property
+    Public ReadOnly Property offsetofFile As Integer
+        Get
+            Return pdt
+        End Get
+    End Property
+    Public ReadOnly Property WoWID As ULong
+        Get
+            Return DataChecksum
+        End Get
+    End Property
+    Public ReadOnly Property PageID As ULong
+        Get
+            Return HeaderChecksum
+        End Get
+    End Property
 End Structure
 
 ''' <summary>Size cache entry of the 32-pixel viewer.</summary>
@@ -141,14 +364,6 @@ Public Structure clsCacheFileItem
     Public PictureIndexLow As ULong
     Public ThumbOffset As Integer
     Public ThumbSize As Integer
-End Structure
-
-''' <summary>Loaded image file row of the 96-pixel viewer.</summary>
-Public Structure clsCacheFileItemLoad
-    Public FileName As String
-    Public FileDate As Date
-    Public DateCreated As Date
-    Public DateModified As Date
 End Structure
 
 ''' <summary>Size cache entry of the 256/1024-pixel viewer (type, identifier, size, offset, the two checksums).</summary>
@@ -184,16 +399,6 @@ Public Structure CacheThumbsInfo
     Public lngModifiedDateTime As ULong
 End Structure
 
-''' <summary>Size cache entry key of the report colouring.</summary>
-Public Structure DelimEntry
-    Public CachePlacement As ULong
-End Structure
-
-''' <summary>Size cache entry of the thumbnail list: name and data size.</summary>
-Public Structure stuCacheVidOrSongs
-    Public dt As Integer
-    Public sNameInTag As String
-End Structure
 #End Region
 
 #Region "Thumbs.db listing rows"
@@ -205,17 +410,56 @@ Public Structure w
     Public lh As Integer
     Public li As Date
     Public lj As Date
+
+    ''' <summary>Data size and name under the names the Thumbs.db page builder reads them by.</summary>
+    Public ReadOnly Property dt As Integer
+        Get
+            Return lh
+        End Get
+    End Property
+    Public ReadOnly Property sNameInTag As String
+        Get
+            Return le
+        End Get
+    End Property
+
+    ''' <summary>Name, catalog time and dates under the names the preview (CacheFileItemsLoad) reads them by.</summary>
+    Public ReadOnly Property FileName As String
+        Get
+            Return le
+        End Get
+    End Property
+    Public ReadOnly Property FileDate As Date
+        Get
+            Return lf
+        End Get
+    End Property
+    Public ReadOnly Property DateCreated As Date
+        Get
+            Return li
+        End Get
+    End Property
+    Public ReadOnly Property DateModified As Date
+        Get
+            Return lj
+        End Get
+    End Property
+    ''' <summary>Name and catalog time under the names Add to Report reads them by (listOfThumbsDBEntries).</summary>
+    Public ReadOnly Property ThumbName As String
+        Get
+            Return le
+        End Get
+    End Property
+    Public ReadOnly Property ThumbDateTime As Date
+        Get
+            Return lf
+        End Get
+    End Property
 End Structure
 
 ''' <summary>Thumbs.db image row.</summary>
 Public Structure sImageInfo
     Public dLastWrite As Date
-End Structure
-
-''' <summary>Thumbs.db row of the report list.</summary>
-Public Structure ThumbsDBEntry
-    Public ThumbName As String
-    Public ThumbDateTime As Date
 End Structure
 #End Region
 
@@ -580,15 +824,6 @@ Partial Class frmMain
         From256
         From1024
     End Enum
-
-    ''' <summary>Index record of the 256-pixel list: key and positions in the four size files.</summary>
-    Public Structure udtAddress
-        Public lKey As ULong
-        Public lT032Pos As Integer
-        Public lT096Pos As Integer
-        Public lT256Pos As Integer
-        Public lT1024Pos As Integer
-    End Structure
 
     ''' <summary>Size cache entry of the 256-pixel list.</summary>
     Public Structure udtCacheHeader

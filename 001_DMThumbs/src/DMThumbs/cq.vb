@@ -551,8 +551,9 @@ Public Class cq
         End Try
     End Function
 
-    ''' <summary>The first report of the source file whose MD5 is key, or when key is empty the report with that id.</summary>
+    ''' <summary>The first report of the source file whose MD5 is key, or when key is empty the report with that id (fill: blank when none).</summary>
     Public Function FindSession(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+        If fill Then report = Nothing
         If Not Ready() Then Return False
         Try
             For Each r As DataRow In Ordered(TReports)
@@ -661,17 +662,50 @@ Public Class cq
         Return AddThumb(thumb, report.ajo)
     End Function
 
-    ''' <summary>Adds a thumbnail to the report thumb.ajx (its ThumbID), which must exist.</summary>
-    Public Function AddFileToReport(ByVal thumb As cx) As Boolean
+    ''' <summary>Adds a thumbnail to the report thumb.ThumbID, which must exist; thumb.ReportEntryID gets its id.</summary>
+    Public Function AddFileToReport(ByRef thumb As sThumbInfo) As Boolean
         If Not Ready() Then Return False
         Dim report As ct
-        If Not FindSession("", thumb.ajx, True, report) Then Return False
-        Return AddThumb(thumb, report.ajo)
+        If Not FindSession("", thumb.ThumbID, True, report) Then Return False
+        Dim t As cx = thumb
+        If Not AddThumb(t, report.ajo) Then Return False
+        thumb.ReportEntryID = t.ReportEntryID
+        Return True
+    End Function
+
+    ''' <summary>Removes a report thumbnail and its image file.</summary>
+    Public Function RemoveFileFromReport(ByVal id As Integer) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
+            If r Is Nothing Then Return NotFound()
+            Dim file As String = Txt(r, "ThumbFile")
+            If file <> "" AndAlso IO.File.Exists(IO.Path.Combine(ThumbsFolder(), file)) Then IO.File.Delete(IO.Path.Combine(ThumbsFolder(), file))
+            data.Tables(TThumbs).Rows.Remove(r)
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
+    End Function
+
+    ''' <summary>Sets the comment of a report thumbnail ("" deletes it).</summary>
+    Public Function SetFileComment(ByVal id As Integer, ByVal comment As String) As Boolean
+        If Not Ready() Then Return False
+        Try
+            Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
+            If r Is Nothing Then Return NotFound()
+            r("Comments") = If(comment, "")
+            changed = True
+            Return True
+        Catch ex As Exception
+            Return Failed(ex)
+        End Try
     End Function
 
     ''' <summary>Stores a thumbnail under the next id; an image not kept in the store goes to bi.ux\Thumbs\&lt;id&gt;.dat
     ''' unless the thumbnail already names its file.</summary>
-    Private Function AddThumb(ByVal thumb As cx, ByVal inStore As Boolean) As Boolean
+    Private Function AddThumb(ByRef thumb As cx, ByVal inStore As Boolean) As Boolean
         If Not Ready() Then Return False
         Try
             thumb.ReportEntryID = LastId(TThumbs) + 1

@@ -6,8 +6,6 @@ Namespace DMThumbs
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Dim SdbIndex32() As VistaIndexEntry
-    Dim SdbIndex() As VistaEntry
     Dim zoomValue As Double
     Dim scrollbarsNeeded As Boolean
     Dim licenseCheckActive As Boolean
@@ -613,7 +611,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub dynTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles dynTimer.Elapsed
+    Private Sub dynTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles dynTimer.Elapsed, dynTimer2.Elapsed
         'get
         Dim bAslBB() As Byte
         ReDim bAslBB(0)
@@ -629,7 +627,7 @@ Partial Public Class frmMain
         sValCode = ""
         sDMCode = ""
 
-        dynTimer.Stop()
+        CType(sender, System.Timers.Timer).Stop()
 
         'ditto check it ...
         bData = ReadRegBlock(bAslBB)

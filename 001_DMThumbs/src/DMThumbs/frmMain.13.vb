@@ -11,8 +11,6 @@ Partial Public Class frmMain
 
 #Region " Variables "
 
-    Private arrCacheList() As udtCacheList
-    Private arrIndexPath() As udtCacheThumbInfo
     Private bolMouseDownH As Boolean                  ' flag for horiz scrollbar drag
     Private bolMouseDownV As Boolean                  ' flag for vert scrollbar drag
     Private curXh As Integer                          ' X coordinate of the mouse when pressed
@@ -757,6 +755,7 @@ Partial Public Class frmMain
         End If
 
         If Not bolInternalZoom Then
+            modGlobals.bmpThumb = New Bitmap(modGlobals.bmpThumb)
             modGlobals.bmpThumb.RotateFlip(RotateFlipType.Rotate270FlipNone)
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
@@ -774,6 +773,7 @@ Partial Public Class frmMain
                 intNewTop = Me.picThumb.Image.Width + Me.picThumb.Left - Me.picPanel.Width
             End If
 
+            modGlobals.bmpThumb = New Bitmap(modGlobals.bmpThumb)
             modGlobals.bmpThumb.RotateFlip(RotateFlipType.Rotate270FlipNone)
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb

@@ -27,6 +27,7 @@ Partial Public Class frmMain
 		
 		If bfv = False Then
 			
+			va = New Bitmap(va)
 			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
 			picThumb.Image = va
@@ -44,6 +45,7 @@ Partial Public Class frmMain
 				overflow = (picThumb.Image.Height + picThumb.Top) - picPanel.Height
 			End If
 			
+			va = New Bitmap(va)
 			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
 			picThumb.Image = va

@@ -10,8 +10,6 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private R_ReportDestinationID As ReportLocation
-    Private R_ReportThumbCount As Integer
     Private R_ReportDestinationCount As Integer
     Private R_ReportRecurseThumbCount As Integer
     Private LCOnce As Boolean
@@ -440,7 +438,7 @@ Partial Public Class frmMain
                 objTempReport.ReportSourceFileTypeLength = objReportBufferRet.ReportParentFileTypeLength
             Else
                 objTempReport.ReportHasSourceFileType = False
-                objTempReport.ReportSourceFileTypeLength = 0
+                objTempReport.ReportSourceFileTypeLength = bfb
             End If
 
         Else

@@ -7,9 +7,6 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
 
-    Dim listOfIDXEntries() As IDXEntry 'idx头
-    Dim listOfDBEntries() As DBEntry
-    Dim listOfThumbsDBEntries() As ThumbsDBEntry
 
 
 
@@ -689,13 +686,13 @@ Partial Public Class frmMain
             UDPres.Value = CDec(PrefZoomFactor)
             PrefShowScrolls = CBool(regKey.GetValue(getResourceString("^t!*bs(&$%-"), False))
             chkShowScrolls.Checked = PrefShowScrolls
-            PrefShowTData = CBool(regKey.GetValue(getResourceString(""), True))
+            PrefShowTData = CBool(regKey.GetValue(getResourceString("ShowTData"), True))
             chkShowTData.Checked = PrefShowTData
-            PrefShowComments = CBool(regKey.GetValue(getResourceString(""), True))
+            PrefShowComments = CBool(regKey.GetValue(getResourceString("ShowComments"), True))
             chkShowComments.Checked = PrefShowComments
-            PrefLastPath = CStr(regKey.GetValue(getResourceString(""), ""))
+            PrefLastPath = CStr(regKey.GetValue(getResourceString("LastPath"), ""))
             txtLastPath.Text = PrefLastPath
-            PrefOpenLocation = CInt(regKey.GetValue(getResourceString(""), 1))
+            PrefOpenLocation = CInt(regKey.GetValue(getResourceString("InitialPath"), 1))
             If PrefOpenLocation = 1 Then
                 radCache.Checked = True
                 txtLastPath.Enabled = False
@@ -721,7 +718,7 @@ Partial Public Class frmMain
             End If
             PrefLastSavePath = CStr(regKey.GetValue(getResourceString("Xn&(cr-xdv/$"), ""))
             txtLastSavePath.Text = PrefLastSavePath
-            PrefSaveLocation = CInt(regKey.GetValue(getResourceString(""), 1))
+            PrefSaveLocation = CInt(regKey.GetValue(getResourceString("SavePath"), 1))
             If PrefSaveLocation = 1 Then
                 radSaveMyPictures.Checked = True
                 txtLastSavePath.Enabled = False
@@ -736,7 +733,7 @@ Partial Public Class frmMain
                 radSaveMyPictures.Checked = True
                 txtLastSavePath.Enabled = False
             End If
-            PrefAutoClose = CBool(regKey.GetValue(getResourceString(""), False))
+            PrefAutoClose = CBool(regKey.GetValue(getResourceString("AutoClose"), False))
             chkAutoClose.Checked = PrefAutoClose
             PrefSearchFreespace = CBool(regKey.GetValue(getResourceString("bur)v![-!""1/!$'"), False))
             chkSearchFreespace.Checked = PrefSearchFreespace
@@ -765,14 +762,14 @@ Partial Public Class frmMain
             regKey.SetValue(getResourceString("[qy'f!""!"), PrefShowZoom)
             regKey.SetValue(getResourceString("^tut"), PrefZoomFactor)
             regKey.SetValue(getResourceString("^t!*bs(&$%-"), PrefShowScrolls)
-            regKey.SetValue(getResourceString(""), PrefShowTData)
-            regKey.SetValue(getResourceString(""), PrefShowComments)
-            regKey.SetValue(getResourceString(""), PrefLastPath)
-            regKey.SetValue(getResourceString(""), PrefOpenLocation)
+            regKey.SetValue(getResourceString("ShowTData"), PrefShowTData)
+            regKey.SetValue(getResourceString("ShowComments"), PrefShowComments)
+            regKey.SetValue(getResourceString("LastPath"), PrefLastPath)
+            regKey.SetValue(getResourceString("InitialPath"), PrefOpenLocation)
             regKey.SetValue(getResourceString("Zo""vl#"), PrefThumbsMode)
             regKey.SetValue(getResourceString("Xn&(cr-xdv/$"), PrefLastSavePath)
-            regKey.SetValue(getResourceString(""), PrefSaveLocation)
-            regKey.SetValue(getResourceString(""), PrefAutoClose)
+            regKey.SetValue(getResourceString("SavePath"), PrefSaveLocation)
+            regKey.SetValue(getResourceString("AutoClose"), PrefAutoClose)
             regKey.SetValue(getResourceString("bur)v![-!""1/!$'"), PrefSearchFreespace)
             regKey.SetValue(getResourceString("HxyNl%n"), LastRunInfo)
             regKey.Close()

@@ -18,7 +18,7 @@ Partial Public Class frmMain
     End Property
 
 
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         If g_bStartup Then
             g_bStartup = False
             stFromStart = True

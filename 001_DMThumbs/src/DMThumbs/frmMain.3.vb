@@ -278,9 +278,9 @@ Partial Public Class frmMain
                                         transitConversionOK = False
                                     Else
                                         transitConversionOK = True
-                                        lngReportNewKey = 1
 
                                         prr = hi1.arl(documentsPath)
+                                        lngReportNewKey = hi1.aqo() + 1
                                         If prr = False Then
                                             ' Failed to connect to the new Reports database
                                             transitConversionOK = False
@@ -327,6 +327,7 @@ Partial Public Class frmMain
                                             prr = dbTemp.arc(thcounter, True, rp)
                                             ' Store the retrieved record in the current database with a new key value
                                             If prr = True Then
+                                                Dim oldKey As Integer = rp.aiy
                                                 rp.aiy = lngReportNewKey
                                                 prr = hi1.arh(rp)
                                                 If prr = True Then
@@ -334,7 +335,7 @@ Partial Public Class frmMain
 
                                                     ' Retrieve the thumbnail keys associated with the record
                                                     Dim arrThumbKeyHost(0) As Integer
-                                                    prr = dbTemp.aqu(rp.aiy, arrThumbKeyHost)
+                                                    prr = dbTemp.aqu(oldKey, arrThumbKeyHost)
                                                     If prr = True Then
                                                         Dim xrf As New cq.cx
                                                         Dim tk As String

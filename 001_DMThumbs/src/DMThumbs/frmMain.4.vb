@@ -10,8 +10,6 @@ Partial Public Class frmMain
     Private p_MD5HashStr As String
     Private p_Ver4 As Boolean
     Private p_MyPicHeader As MyPicHeader
-    Private DataOut() As ThumbEntry
-    Private p_AryDEV() As DelimEntry
     Private tb_Is_Cache As Boolean
     Private p_ThumbLoadYes As Boolean
     Private p_SetTxtLastPathTemp As String

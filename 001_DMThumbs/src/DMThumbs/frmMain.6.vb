@@ -10,7 +10,6 @@ Partial Public Class frmMain
     Dim _NextSearchByteLoc As Integer
     Dim _SelectedDirs() As stuCacheDirs
     Dim _nTotalDirs As Integer
-    Dim _AllVidSongs() As stuCacheVidOrSongs
 
     Dim _ntFoundSubDirs As Integer
     Dim _ntNoThumb As Integer
@@ -51,6 +50,7 @@ Partial Public Class frmMain
         lvwCacheThumbs.Items.Clear()
         lvwCacheThumbs.LargeImageList = Nothing
         IL1.Images.Clear()
+        Dim copyOnAdd As IntPtr = IL1.Handle ' the page builders dispose each image after adding it
         pShowSelectedInfo()
     End Sub
 

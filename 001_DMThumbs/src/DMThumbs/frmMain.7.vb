@@ -7,8 +7,6 @@ Partial Public Class frmMain
     Inherits Form
 
 
-    Private patCacheThumbs() As frmMain.udtAddress
-    Private patDatabaseThumbs() As frmMain.udtCacheHeader
 
 
 
@@ -59,7 +57,7 @@ Partial Public Class frmMain
         ' Prepare to load the 32px thumbnails
         If (pbLoadFromT32) Then
             sFile = Me.piFilePath.Replace(mpcCacheHeader, mpcCacheTb032)
-            fs32 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            If File.Exists(sFile) Then fs32 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             If (fs32 Is Nothing) Then
                 ' Failed to open FS, dont use it.
                 pbLoadFromT32 = False
@@ -69,7 +67,7 @@ Partial Public Class frmMain
         ' Prepare to load the 96px thumbnails
         If (pbLoadFromT96) Then
             sFile = Me.piFilePath.Replace(mpcCacheHeader, mpcCacheTb096)
-            fs96 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            If File.Exists(sFile) Then fs96 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             If (fs96 Is Nothing) Then
                 ' Failed to open FS, dont use it.
                 pbLoadFromT96 = False
@@ -79,7 +77,7 @@ Partial Public Class frmMain
         ' Prepare to load the 256px thumbnails
         If (pbLoadFromT256) Then
             sFile = Me.piFilePath.Replace(mpcCacheHeader, mpcCacheTb256)
-            fs256 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            If File.Exists(sFile) Then fs256 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             If (fs256 Is Nothing) Then
                 ' Failed to open FS, dont use it.
                 pbLoadFromT256 = False
@@ -89,7 +87,7 @@ Partial Public Class frmMain
         ' prepare to load the 1024px thumbnails
         If (pbLoadFromT1024) Then
             sFile = Me.piFilePath.Replace(mpcCacheHeader, mpcCacheTb1024)
-            fs1024 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            If File.Exists(sFile) Then fs1024 = New FileStream(sFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             If (fs1024 Is Nothing) Then
                 ' Failed to open FS, dont use it.
                 pbLoadFromT1024 = False
@@ -654,7 +652,7 @@ Partial Public Class frmMain
                     Exit Sub
                 End If
 
-                fsr = New FileStream(sFile1, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                If File.Exists(sFile1) Then fsr = New FileStream(sFile1, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 If (fsr Is Nothing) Then
                     Exit Sub
                 End If

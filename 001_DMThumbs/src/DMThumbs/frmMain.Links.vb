@@ -298,6 +298,9 @@ Partial Public Class frmMain
         Entry.Dirn = info.strPath
         Entry.pdps = info.lngExifSize
         Entry.pdt = info.lngExifOffset
+        Entry.Extension = info.strFilename
+        Entry.DataChecksum = info.lngUpdateDateTime
+        Entry.HeaderChecksum = info.lngModifiedDateTime
     End Function
 
     Private Function ReadCacheHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheHeader) As Boolean

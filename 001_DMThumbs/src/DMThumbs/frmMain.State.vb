@@ -207,6 +207,67 @@ Partial Public Class frmMain
         End Set
     End Property
 
+    ' The index records (pc fills them). Stored in bfd.
+    Private ReadOnly Property patCacheThumbs As u()
+        Get
+            Return bfd
+        End Get
+    End Property
+    Private ReadOnly Property DataOut As u()
+        Get
+            Return bfd
+        End Get
+    End Property
+    ' The size cache entries (RdCacheInf fills them). Stored in _SelectedDirs.
+    Private ReadOnly Property p_AryDEV As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+    End Property
+    Private Property CacheFileIndex As u()
+        Get
+            Return bfd
+        End Get
+        Set(ByVal value As u())
+            bfd = value
+        End Set
+    End Property
+    Private ReadOnly Property SdbIndex32 As u()
+        Get
+            Return bfd
+        End Get
+    End Property
+    Private ReadOnly Property arrCacheList As u()
+        Get
+            Return bfd
+        End Get
+    End Property
+
+    ' The size cache (CMMM) entries (RdCacheInf fills them). Stored in _SelectedDirs.
+    Private Property CacheFileItems As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+        Set(ByVal value As stuCacheDirs())
+            _SelectedDirs = value
+        End Set
+    End Property
+    Private ReadOnly Property SdbIndex As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+    End Property
+    Private ReadOnly Property arrIndexPath As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+    End Property
+    Private ReadOnly Property patDatabaseThumbs As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+    End Property
+
     ' Entry count of the index file (pc). Stored in bfe.
     Private Property p_NumDataOutRecords As Integer
         Get
@@ -282,6 +343,20 @@ Partial Public Class frmMain
         End Get
         Set(ByVal value As Integer)
             bfi = value
+        End Set
+    End Property
+    ' The Thumbs.db rows (oy fills them). Stored in bfh.
+    Private ReadOnly Property _AllVidSongs As w()
+        Get
+            Return bfh
+        End Get
+    End Property
+    Private Property CacheFileItemsLoad As w()
+        Get
+            Return bfh
+        End Get
+        Set(ByVal value As w())
+            bfh = value
         End Set
     End Property
     Private Property pnTotalFromTF As Integer
@@ -654,6 +729,35 @@ Partial Public Class frmMain
         Set(ByVal value As Boolean)
             bge = value
         End Set
+    End Property
+
+    ' The open file's records under the names Add to Report reads them by: index (bfd), size cache (_SelectedDirs), Thumbs.db (bfh).
+    Private ReadOnly Property listOfIDXEntries As u()
+        Get
+            Return bfd
+        End Get
+    End Property
+    Private ReadOnly Property listOfDBEntries As stuCacheDirs()
+        Get
+            Return _SelectedDirs
+        End Get
+    End Property
+    Private ReadOnly Property listOfThumbsDBEntries As w()
+        Get
+            Return bfh
+        End Get
+    End Property
+
+    ' Source of a new report: the open file (ThumbsFile) while one is loaded; its thumbnail count is the details list's.
+    Private ReadOnly Property R_ReportDestinationID As ReportLocation
+        Get
+            Return If(FullRepFilename <> "", ReportLocation.ThumbsFile, ReportLocation.NoLocation)
+        End Get
+    End Property
+    Private ReadOnly Property R_ReportThumbCount As Integer
+        Get
+            Return lvwCacheDetails.Items.Count
+        End Get
     End Property
 
     ' Row of the last selected report. Stored in bgh.
