@@ -137,6 +137,7 @@ Partial Public Class frmMain
                     End If
                 Next
 
+                gJPGHeader = info
                 Dim newImage As Image = ThumbDecoder.GetBMPDataFromStream()
 
                 'Forget about the rest
@@ -414,6 +415,7 @@ Partial Public Class frmMain
                     End If
                 Next
 
+                gJPGHeader = info
                 Dim newImage As Image = ThumbDecoder.GetBMPDataFromStream()
 
                 'Forget about the data
