@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>J2/J4/J19: open a thumbcache index or size file, page through it, jump from the details list, close it.</summary>
 Public Class CacheFileTests
     Implements IDisposable

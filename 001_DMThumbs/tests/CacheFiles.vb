@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Drawing.Imaging
-
 ''' <summary>
 ''' Writes small thumbcache files as the program reads them (shared/plan/formats.md §1-2): an index t_idx.db (IMMM,
 ''' version 20, 40-byte records) and its companions t_32.db, t_96.db, t_256.db, t_1024.db (CMMM, version 20, 56-byte

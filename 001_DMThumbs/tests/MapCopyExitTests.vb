@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports DMThumbs
-
 ''' <summary>Map file names (J7), copy the thumbcaches (J8), the licence re-check (J17), exit (J20).</summary>
 Public Class MapCopyExitTests
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "mce-" & Guid.NewGuid.ToString("N"))

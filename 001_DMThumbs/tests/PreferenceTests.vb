@@ -1,5 +1,3 @@
-Imports DMThumbs
-
 ''' <summary>Issue 9: preferences set through the Preferences tab, kept by SaveSettings/LoadSettings across a
 ''' restart and used; help mode through the toolbar's help item; the layout on resize.</summary>
 Public Class PreferenceTests

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-
 ''' <summary>J5/J6: preview of a selected thumbnail (sizes, zoom, rotate, pan) and saving it, on files CacheFiles writes.</summary>
 Public Class PreviewTests
     Private Const Fl = BindingFlags.Instance Or BindingFlags.NonPublic

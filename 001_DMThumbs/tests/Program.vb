@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ' The window and the global module's state (MsgBoxHook, open file, arrays) are shared: test classes run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

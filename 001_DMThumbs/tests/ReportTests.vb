@@ -1,6 +1,3 @@
-Imports System.IO
-Imports DMThumbs
-
 ''' <summary>J9-J13: reports created, shown, updated and deleted on the Reports tab, thumbnails added and removed, comments.</summary>
 Public Class ReportTests
     Implements IDisposable

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports DMThumbs
-
 ''' <summary>Start-up (J1, J16, J18): Load, the background loader ok and the reports list.</summary>
 Public Class StartupTests
     ' The program's own key and value names: with pass-through decoders they are the literals of ok.

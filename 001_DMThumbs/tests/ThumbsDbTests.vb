@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>J3: a Thumbs.db (compound file) opened the way a file named on the command line is, and its listing.</summary>
 Public Class ThumbsDbTests
     Private Shared ReadOnly Stamp As New Date(2021, 3, 4, 5, 6, 0, DateTimeKind.Local)

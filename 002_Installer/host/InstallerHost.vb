@@ -1,6 +1,3 @@
-Imports System.Collections
-Imports System.Configuration.Install
-
 ''' <summary>
 ''' Example host: does the part of Windows Installer that runs the custom actions of Installer1, e.g.
 ''' InstallerHost install /blob=1 /targ=/opt/dm/ /sourc=/tmp/setup/ /appd=/home/u/appdata /dts=1

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports Microsoft.Win32
-Imports Xunit
-
 ''' <summary>AfterInstall (desktop and start-menu shortcuts, licence, registry values, preferences, launch marker) and AfterRollback.</summary>
 Public Class InstallTests
     Inherits InstallerTest

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports Microsoft.Win32
-Imports Xunit
-
 ''' <summary>
 ''' Runs Installer1 through InstallerHost.Host.Run, as the host's command line does, in a fresh temp folder that
 ''' also holds the Desktop and start-menu folders (XDG_DESKTOP_DIR, XDG_DATA_HOME). HKCU\Software\Tortetro

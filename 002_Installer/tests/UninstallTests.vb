@@ -1,7 +1,3 @@
-Imports System.IO
-Imports Microsoft.Win32
-Imports Xunit
-
 ''' <summary>AfterUninstall: data folder, reports-store prompt, folders, licence, desktop shortcut, registry keys.</summary>
 Public Class UninstallTests
     Inherits InstallerTest

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Namespace DMThumbs
 Public Enum StructureType
     Standard
@@ -14,20 +12,20 @@ End Class
 Public Class ReportRecord
 End Class
 
-<StructLayout(LayoutKind.Sequential)>
+<Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)>
 Public Structure GUID_TYPE
     Public Data1 As Integer
     Public Data2 As Short
     Public Data3 As Short
-    <MarshalAs(UnmanagedType.ByValArray, SizeConst:=8)> Public Data4() As Byte
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=8)> Public Data4() As Byte
 End Structure
 
-<StructLayout(LayoutKind.Sequential)>
+<Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)>
 Public Structure BY_HANDLE_FILE_INFORMATION
     Public dwFileAttributes As Integer
-    Public ftCreationTime As ComTypes.FILETIME
-    Public ftLastAccessTime As ComTypes.FILETIME
-    Public ftLastWriteTime As ComTypes.FILETIME
+    Public ftCreationTime As Runtime.InteropServices.ComTypes.FILETIME
+    Public ftLastAccessTime As Runtime.InteropServices.ComTypes.FILETIME
+    Public ftLastWriteTime As Runtime.InteropServices.ComTypes.FILETIME
     Public dwVolumeSerialNumber As Integer
     Public nFileSizeHigh As Integer
     Public nFileSizeLow As Integer
