@@ -3,6 +3,7 @@ Public Class CacheFileTests
     Implements IDisposable
     Private ReadOnly shown As New List(Of String)
     Private ReadOnly dirs As New List(Of String)
+    Private Shared boxes As Boxes
 
     Private Function NewDir() As String
         dirs.Add(Path.Combine(Path.GetTempPath(), "dmt-" & Guid.NewGuid.ToString("N")))
@@ -17,10 +18,7 @@ Public Class CacheFileTests
 
     ''' <summary>Starts the window and opens the file as the command line does (Load sets bgr/bgq, the first Activated runs tbStart).</summary>
     Private Function Open(ByVal file As String, Optional ByVal answer As MsgBoxResult = MsgBoxResult.Yes) As DMThumbs.frmMain
-        DMThumbs.bi.MsgBoxHook = Function(s As String)
-                                     shown.Add(s)
-                                     Return answer
-                                 End Function
+        boxes = New Boxes(shown, answer)
         Dim f = Program.Start()
         Dim fl As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
         f.GetType().GetField("bgr", fl).SetValue(f, file)
@@ -39,7 +37,7 @@ Public Class CacheFileTests
     End Sub
 
     Private Shared Sub Done(ByVal f As Form)
-        DMThumbs.bi.MsgBoxHook = Nothing
+        boxes.Dispose()
         f.Close()
     End Sub
 

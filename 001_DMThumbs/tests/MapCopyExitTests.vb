@@ -2,15 +2,12 @@
 Public Class MapCopyExitTests
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "mce-" & Guid.NewGuid.ToString("N"))
     Private ReadOnly shown As New List(Of String)
-    Private answer As MsgBoxResult = MsgBoxResult.Yes
+    Private ReadOnly boxes As Boxes
 
     Public Sub New()
         bi.LastRunInfo = Path.Combine(dir, "data")
         Directory.CreateDirectory(bi.LastRunInfo)
-        bi.MsgBoxHook = Function(s As String)
-                            shown.Add(s)
-                            Return answer
-                        End Function
+        boxes = New Boxes(shown)
     End Sub
 
     Private Shared Sub WaitFor(ByVal done As Func(Of Boolean))
@@ -95,7 +92,7 @@ Public Class MapCopyExitTests
             Assert.Equal(2, count)
         Finally
             f.Close()
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
         End Try
     End Sub
 
@@ -106,12 +103,12 @@ Public Class MapCopyExitTests
         Try
             Map(f, Lookup(Hex(CacheFiles.Hash(0)) & vbTab & "old.jpg"))
             shown.Clear()
-            answer = MsgBoxResult.No
+            boxes.Answer = MsgBoxResult.No
             Map(f, Lookup(Hex(CacheFiles.Hash(0)) & vbTab & "other.jpg"))
             Assert.Equal(1, shown.Count)
             Assert.Equal("old.jpg", Stored(f, 0, count))
 
-            answer = MsgBoxResult.Yes
+            boxes.Answer = MsgBoxResult.Yes
             Map(f, Lookup(Hex(CacheFiles.Hash(1)) & vbTab & "new1.jpg", Hex(CacheFiles.Hash(2)) & vbTab & "new2.jpg"))
             Assert.Equal(3, shown.Count)
             Assert.Null(Stored(f, 0, count))
@@ -119,7 +116,7 @@ Public Class MapCopyExitTests
             Assert.Equal(2, count)
         Finally
             f.Close()
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
         End Try
     End Sub
 
@@ -145,7 +142,7 @@ Public Class MapCopyExitTests
         Finally
             t.Dispose()
             f.Close()
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
         End Try
     End Sub
 
@@ -182,7 +179,7 @@ Public Class MapCopyExitTests
             Assert.Equal(title, f.Text)
         Finally
             f.Close()
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
         End Try
     End Sub
 
@@ -193,14 +190,14 @@ Public Class MapCopyExitTests
         Try
             File.WriteAllText(temp, "x")
             Program.Run(f, "set_g_bUpdate", True)
-            answer = MsgBoxResult.Cancel
+            boxes.Answer = MsgBoxResult.Cancel
             f.TS1.Btn1Exit.PerformClick()
             Assert.Single(shown)
             Assert.StartsWith("=T[bPJ`Pg", shown(0))
             Assert.False(f.IsDisposed)
             Assert.True(File.Exists(temp))
 
-            answer = MsgBoxResult.No
+            boxes.Answer = MsgBoxResult.No
             f.TS1.Btn1Exit.PerformClick()
             Assert.Equal(2, shown.Count)
             Assert.True(f.IsDisposed)
@@ -214,9 +211,9 @@ Public Class MapCopyExitTests
             Assert.True(f.IsDisposed)
             Assert.False(File.Exists(temp))
         Finally
-            answer = MsgBoxResult.No
+            boxes.Answer = MsgBoxResult.No
             If Not f.IsDisposed Then f.Close()
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
             File.Delete(temp)
         End Try
     End Sub

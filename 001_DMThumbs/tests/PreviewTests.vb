@@ -1,13 +1,11 @@
 ''' <summary>J5/J6: preview of a selected thumbnail (sizes, zoom, rotate, pan) and saving it, on files CacheFiles writes.</summary>
 Public Class PreviewTests
     Private Const Fl = BindingFlags.Instance Or BindingFlags.NonPublic
+    Private Shared boxes As Boxes
 
     ''' <summary>Opens file as one named on the command line (tbStart → OpenImageDatabase); boxes go to shown.</summary>
     Private Shared Function Open(ByVal file As String, ByVal shown As List(Of String)) As DMThumbs.frmMain
-        DMThumbs.bi.MsgBoxHook = Function(s As String)
-                                     shown.Add(s)
-                                     Return MsgBoxResult.Yes
-                                 End Function
+        boxes = New Boxes(shown, MsgBoxResult.Yes)
         Dim f = Program.Start()
         GetType(DMThumbs.frmMain).GetField("bgr", Fl).SetValue(f, file)
         GetType(DMThumbs.frmMain).GetField("bgq", Fl).SetValue(f, True)
@@ -70,7 +68,7 @@ Public Class PreviewTests
     End Function
 
     Private Shared Sub Done(ByVal f As DMThumbs.frmMain, ByVal dir As String)
-        DMThumbs.bi.MsgBoxHook = Nothing
+        boxes.Dispose()
         f.Close()
         Try
             Directory.Delete(dir, True)

@@ -1,4 +1,4 @@
-' The window and the global module's state (MsgBoxHook, open file, arrays) are shared: test classes run one at a time.
+' The window and the global module's state (open file, arrays) and its message boxes are shared: test classes run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>Starts frmMain the way the program's MyApplication does, and reaches its members.</summary>
@@ -24,3 +24,40 @@ Public Module Program
         Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(target)
     End Function
 End Module
+
+''' <summary>
+''' Answers the program's real message boxes (Mono's MessageBoxForm in Application.OpenForms): a WinForms timer records
+''' each box's text in Shown and presses the button named as Answer. Dispose stops it.
+''' </summary>
+Public Class Boxes
+    Implements IDisposable
+    Public ReadOnly Shown As List(Of String)
+    Public Answer As MsgBoxResult
+    Private ReadOnly timer As New Timer With {.Interval = 50}
+    Private ReadOnly answered As New HashSet(Of Form)
+
+    ''' <summary>Records into shown (a new list when Nothing) and answers answer.</summary>
+    Public Sub New(Optional shown As List(Of String) = Nothing, Optional answer As MsgBoxResult = MsgBoxResult.Yes)
+        Me.Shown = If(shown, New List(Of String))
+        Me.Answer = answer
+        AddHandler timer.Tick, AddressOf Tick
+        timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs)
+        For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If box.GetType().Name <> "MessageBoxForm" OrElse Not box.Visible OrElse answered.Contains(box) Then Continue For
+            Dim buttons() As Button = box.GetType().GetField("buttons", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box)
+            If buttons Is Nothing OrElse buttons.All(Function(b) b Is Nothing) Then Continue For
+            Shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box)))
+            Dim wanted As Button = buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso String.Equals(b.Text.Replace("&", ""), Answer.ToString(), StringComparison.OrdinalIgnoreCase))
+            If wanted Is Nothing Then wanted = buttons.First(Function(b) b IsNot Nothing)
+            answered.Add(box)
+            If box.InvokeRequired Then box.BeginInvoke(New MethodInvoker(AddressOf wanted.PerformClick)) Else wanted.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Dispose()
+    End Sub
+End Class

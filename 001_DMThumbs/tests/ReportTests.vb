@@ -3,6 +3,7 @@ Public Class ReportTests
     Implements IDisposable
     Private dir As String = Path.Combine(Path.GetTempPath(), "rpt-" & Guid.NewGuid.ToString("N"))
     Private shown As New List(Of String)
+    Private boxes As Boxes
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Directory.Exists(dir) Then Directory.Delete(dir, True)
@@ -13,10 +14,7 @@ Public Class ReportTests
         bi.LastRunInfo = Path.Combine(dir, "data")
         bi.objTempReport = Nothing : bi.objCurrentReport = Nothing   ' as in a new process
         shown.Clear()
-        bi.MsgBoxHook = Function(s As String)
-                            shown.Add(s)
-                            Return MsgBoxResult.Yes
-                        End Function
+        boxes = New Boxes(shown)
         Dim f = Program.Start()
         WaitFor(Function() File.Exists(Path.Combine(dir, "data", "dmthreps.gdb")) OrElse shown.Count > 0)
         WaitFor(Function() Not CBool(Program.Field(f, "bgd")))
@@ -65,8 +63,8 @@ Public Class ReportTests
     End Sub
 
     Private Sub Finish(ByVal f As frmMain)
-        f.Close()
-        bi.MsgBoxHook = Nothing
+        If Not f.IsDisposed Then f.Close()
+        boxes.Dispose()
         bi.LastRunInfo = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro\DM Thumbs\2.3")
     End Sub
 
@@ -157,6 +155,33 @@ Public Class ReportTests
             Assert.True(store.arl("") AndAlso store.aqt(reports))
             store.arn()
             Assert.Empty(reports)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
+    Private Shared Function Subjects() As String()
+        Dim store As New cq, reports() As cq.cw = Nothing
+        Assert.True(store.arl("") AndAlso store.aqt(reports))
+        store.arn()
+        Return reports.Select(Function(r) r.ajc).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub EditedReportIsSavedAfterFileCloseAndOnExit()
+        Dim f = StartWith(CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), 3))
+        Try
+            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+            f.txtSubject.Text = "After close"
+            f.TS1.Btn1Close.PerformClick()
+            f.btnUpdateReport.PerformClick()
+            Assert.Equal({"After close"}, Subjects())
+            f.txtSubject.Text = "On exit"
+            shown.Clear()
+            f.TS1.Btn1Exit.PerformClick()                        ' the save question: Yes
+            Assert.Single(shown)
+            Assert.True(f.IsDisposed)
+            Assert.Equal({"On exit"}, Subjects())
         Finally
             Finish(f)
         End Try

@@ -58,10 +58,7 @@ Public Class StartupTests
         Dim dir = NewDir()
         bi.LastRunInfo = dir
         Dim prompts As New List(Of String)
-        bi.MsgBoxHook = Function(p)
-                              prompts.Add(p)
-                              Return MsgBoxResult.Ok
-                          End Function
+        Dim boxes As New Boxes(prompts, MsgBoxResult.Ok)
         Dim f = Program.Start()
         Try
             WaitLoader(f, Function() File.Exists(Path.Combine(dir, "dmthreps.gdb")))
@@ -72,7 +69,7 @@ Public Class StartupTests
             Assert.Empty(reports)
             Assert.Empty(f.lvwReports.Items)
         Finally
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
             f.Close()
         End Try
     End Sub
@@ -89,10 +86,7 @@ Public Class StartupTests
             key.DeleteValue("", False)
         End Using
         Dim prompts As New List(Of String)
-        bi.MsgBoxHook = Function(p)
-                              prompts.Add(p)
-                              Return MsgBoxResult.Yes
-                          End Function
+        Dim boxes As New Boxes(prompts, MsgBoxResult.Yes)
         Dim f = Program.Start()
         Try
             WaitLoader(f, Function() f.lvwReports.Items.Count = 2)
@@ -107,7 +101,7 @@ Public Class StartupTests
                 Assert.Equal(2, key.GetValue(""))
             End Using
         Finally
-            bi.MsgBoxHook = Nothing
+            boxes.Dispose()
             f.Close()
             Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(ProgKey)
                 key.DeleteValue(NewInstall, False)

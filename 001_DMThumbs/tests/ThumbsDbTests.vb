@@ -40,13 +40,12 @@ Public Class ThumbsDbTests
         Return file
     End Function
 
+    Private Shared boxes As Boxes
+
     ''' <summary>Starts the window as MyApplication does with file named on the command line (Load keeps bgr/bgq, the
     ''' first Shown/Activated runs tbStart); shown collects the boxes.</summary>
     Private Shared Function Open(ByVal file As String, ByVal shown As List(Of String)) As DMThumbs.frmMain
-        DMThumbs.bi.MsgBoxHook = Function(s As String)
-                                     shown.Add(s)
-                                     Return MsgBoxResult.Ok
-                                 End Function
+        boxes = New Boxes(shown, MsgBoxResult.Ok)
         Const fl = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
         Dim app As Object = Activator.CreateInstance(GetType(DMThumbs.frmMain).Assembly.GetType("My.MyApplication"))
         app.GetType().GetMethod("OnCreateMainForm", fl).Invoke(app, Nothing)
@@ -59,7 +58,7 @@ Public Class ThumbsDbTests
     End Function
 
     Private Shared Sub Cleanup(ByVal f As DMThumbs.frmMain, ByVal dir As String)
-        DMThumbs.bi.MsgBoxHook = Nothing
+        boxes.Dispose()
         f.Close()
         Try
             Directory.Delete(dir, True)

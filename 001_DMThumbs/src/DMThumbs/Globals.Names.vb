@@ -36,7 +36,7 @@ Partial Module AppCore
 
     ''' <summary>Task-dialog box (owner, title, instruction, message, buttons, icon), shown as a MsgBox.</summary>
     Public Function ShowMessageBox(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As MsgButtons, ByVal icon As MsgIcon) As MsgResult
-        Return CType(bi.ShowBox(bi.TaskPrompt(instruction, message), CType(buttons, MsgBoxStyle) Or CType(icon, MsgBoxStyle), title), MsgResult)
+        Return CType(MsgBox(bi.TaskPrompt(instruction, message), CType(buttons, MsgBoxStyle) Or CType(icon, MsgBoxStyle), title), MsgResult)
     End Function
 
     Public Sub ShowMessageBox(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
@@ -128,7 +128,7 @@ Partial Module modGlobals
 
     ''' <summary>Shows an exception of the reports store.</summary>
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
-        bi.ShowBox(bi.TaskPrompt(If(ex Is Nothing, "", ex.Message), caption), MsgBoxStyle.Critical, bi.BoxTitle)
+        MsgBox(bi.TaskPrompt(If(ex Is Nothing, "", ex.Message), caption), MsgBoxStyle.Critical, bi.BoxTitle)
     End Sub
 
     Public Sub ShowDatabaseError()

@@ -68,20 +68,6 @@ Partial Module bi
 #Region "Message boxes"
     Friend Const BoxTitle As String = "DM Thumbs"
 
-    ''' <summary>Test hook: when set, every message box calls it with its prompt instead of showing, and returns its answer.</summary>
-    Friend MsgBoxHook As Func(Of String, MsgBoxResult)
-
-    ''' <summary>Shows a message box (or asks MsgBoxHook).</summary>
-    Friend Function ShowBox(ByVal prompt As String, ByVal style As MsgBoxStyle, ByVal title As String) As MsgBoxResult
-        Return MsgBox(prompt, style, title)
-    End Function
-
-    ''' <summary>The MsgBox the program's code calls (or asks MsgBoxHook).</summary>
-    Friend Function MsgBox(ByVal prompt As Object, Optional ByVal buttons As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal title As Object = Nothing) As MsgBoxResult
-        If MsgBoxHook IsNot Nothing Then Return MsgBoxHook(CStr(prompt))
-        Return Interaction.MsgBox(prompt, buttons, title)
-    End Function
-
     ''' <summary>Task-dialog text as one prompt: instruction, then the message.</summary>
     Friend Function TaskPrompt(ByVal instruction As String, ByVal message As String) As String
         If String.IsNullOrEmpty(instruction) Then Return message
@@ -144,7 +130,7 @@ Partial Module bi
 
     ''' <summary>Error or information box: the message, with the caption below it when there is one.</summary>
     Public Sub ShowMessage(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
-        ShowBox(TaskPrompt(message, caption), MsgBoxStyle.Exclamation, title)
+        MsgBox(TaskPrompt(message, caption), MsgBoxStyle.Exclamation, title)
     End Sub
 
     Public Sub ShowMessage()
@@ -157,7 +143,7 @@ Partial Module bi
 
     ''' <summary>The fixed error box; its text is not in the code.</summary>
     Public Sub ShowErrorMessage()
-        ShowBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
+        MsgBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
     End Sub
 
     Public Sub alw()
@@ -202,7 +188,7 @@ Partial Module bi
     ''' Returns 1 for the first button, 2 for the second.
     ''' </summary>
     Public Function MsgBoxCustom_Fn(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal content As String, ByVal buttons() As String, ByVal expanderText As String, ByVal expandedText As String, ByVal icon As MsgBoxIconType, ByVal extra As Object) As Integer
-        If ShowBox(TaskPrompt(TaskPrompt(instruction, message), content), MsgBoxStyle.YesNo Or CType(icon, MsgBoxStyle), title) = MsgBoxResult.Yes Then Return 1
+        If MsgBox(TaskPrompt(TaskPrompt(instruction, message), content), MsgBoxStyle.YesNo Or CType(icon, MsgBoxStyle), title) = MsgBoxResult.Yes Then Return 1
         Return 2
     End Function
 
@@ -678,12 +664,13 @@ Partial Module bi
         End Set
     End Property
 
+    ''' <summary>The report of the open file (AppCore.CurrentReport), not the one shown: closing a file clears it.</summary>
     Public Property g_CurrentTypeIndex1 As cq.ct
         Get
-            Return vf
+            Return AppCore.CurrentReport
         End Get
         Set(ByVal value As cq.ct)
-            vf = value
+            AppCore.CurrentReport = value
         End Set
     End Property
 
