@@ -40,12 +40,36 @@ Public Class GSToolStrip
         Btn1.DropDownItems.AddRange(New ToolStripItem() {Btn1Open, Btn1Load, btn1sep, btn1copy, Btn1Close, Btn1Exit})
         Btn2.DropDownItems.AddRange(New ToolStripItem() {btn2Sep, btn2Map})
         Items.AddRange(New ToolStripItem() {Btn1, Btn2, ourBtn3, ourBtnHelp})
-        AddHandler Btn1Open.Click, Sub(s, e) RaiseEvent Btn1OpenClick(Me, e)
-        AddHandler btn1copy.Click, Sub(s, e) RaiseEvent Btn1CopyClick(Me, e)
-        AddHandler Btn1Close.Click, Sub(s, e) RaiseEvent Btn1CloseClick(Me, e)
-        AddHandler Btn1Exit.Click, Sub(s, e) RaiseEvent Btn1ExitClick(Me, e)
-        AddHandler btn2Map.Click, Sub(s, e) RaiseEvent Btn2MapFilenamesClick(Me, e)
-        AddHandler ourBtnHelp.Click, Sub(s, e) RaiseEvent BtnHelpClick(Me, e)
+        AddHandler Btn1Open.Click, AddressOf Btn1Open_Click
+        AddHandler btn1copy.Click, AddressOf btn1copy_Click
+        AddHandler Btn1Close.Click, AddressOf Btn1Close_Click
+        AddHandler Btn1Exit.Click, AddressOf Btn1Exit_Click
+        AddHandler btn2Map.Click, AddressOf btn2Map_Click
+        AddHandler ourBtnHelp.Click, AddressOf ourBtnHelp_Click
+    End Sub
+
+    Private Sub Btn1Open_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Btn1OpenClick(Me, e)
+    End Sub
+
+    Private Sub btn1copy_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Btn1CopyClick(Me, e)
+    End Sub
+
+    Private Sub Btn1Close_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Btn1CloseClick(Me, e)
+    End Sub
+
+    Private Sub Btn1Exit_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Btn1ExitClick(Me, e)
+    End Sub
+
+    Private Sub btn2Map_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Btn2MapFilenamesClick(Me, e)
+    End Sub
+
+    Private Sub ourBtnHelp_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent BtnHelpClick(Me, e)
     End Sub
 
     Public Property ColorScheme As ColorSchemes

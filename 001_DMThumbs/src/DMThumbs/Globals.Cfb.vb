@@ -253,7 +253,12 @@ Partial Module bi
 
     ''' <summary>Sector chain (FAT, mini = False) or mini-sector chain (mini FAT) from start; empty when start is no sector.</summary>
     Public Sub GetCacheIndex(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
-        Dim table() As Integer = If(mini, g_ZoomLeft, vl)
+        Dim table() As Integer
+        If mini Then
+            table = g_ZoomLeft
+        Else
+            table = vl
+        End If
         Dim sectors As New List(Of Integer)
         If table IsNot Nothing Then
             Dim sector As Integer = start
@@ -288,7 +293,11 @@ Partial Module bi
     Private Function CfDirEntry(ByVal b() As Byte, ByVal p As Integer) As clsExportImage1
         Dim entry As clsExportImage1
         Dim nameChars As Integer = Math.Min(CInt(BitConverter.ToUInt16(b, p + 64)), 64) \ 2 - 1
-        entry.acx = If(nameChars > 0, System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2), "")
+        If nameChars > 0 Then
+            entry.acx = System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2)
+        Else
+            entry.acx = ""
+        End If
         entry.ada = b(p + 66)
         entry.adb = (entry.ada = 0)
         entry.acy = CfDate(BitConverter.ToInt64(b, p + 100))
@@ -303,7 +312,12 @@ Partial Module bi
         If entry.lSeekVal <= 0 OrElse entry.lSeekVal > fs.Length Then Return Nothing
         Dim size As Integer = gCacheHeader.lThumbSize
         Dim mini As Boolean = entry.lSeekVal < gCacheHeader.lMaxCacheIndex
-        Dim unit As Integer = If(mini, gCacheHeader.lMiniBlockSize, size)
+        Dim unit As Integer
+        If mini Then
+            unit = gCacheHeader.lMiniBlockSize
+        Else
+            unit = size
+        End If
         Dim chain() As Integer = Nothing
         Dim rootChain() As Integer = Nothing
         Dim data(entry.lSeekVal - 1) As Byte

@@ -55,14 +55,17 @@ Public Module Licence
 
     ''' <summary>MD5 of the text (UTF-8) as 32 upper-case hex digits.</summary>
     Public Function BuildCode(ByVal s As String) As String
-        Using md5 As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
+        Dim md5 As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
+        Try
             Dim hash() As Byte = md5.ComputeHash(System.Text.Encoding.UTF8.GetBytes(s))
             Dim sb As New System.Text.StringBuilder(hash.Length * 2)
             For Each b As Byte In hash
                 sb.Append(b.ToString("X2"))
             Next
             Return sb.ToString()
-        End Using
+        Finally
+            If md5 IsNot Nothing Then md5.Dispose()
+        End Try
     End Function
 
     ''' <summary>

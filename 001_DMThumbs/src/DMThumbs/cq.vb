@@ -91,19 +91,46 @@ Public Class cq
         Public ReportLocationType As LocationType    ' not kept by the store
 
         Public Shared Widening Operator CType(ByVal r As ReportInfo) As ct
-            Return New ct With {.aiy = r.ReportRowID, .aja = r.ReportCreatedDate, .ajb = r.PreparedBy, .ajc = r.Subject,
-                .ajd = r.Ref1, .aje = r.Ref2, .ajf = r.Ref1Title, .ajg = r.Ref2Title, .ajh = r.ShortReportFilename,
-                .aji = r.WorkingFolder, .ajk = r.ReportOriginalCreationDate, .ajl = CType(r.ReportSourceFileTypeLength, x),
-                .ajm = r.Comments, .ajn = r.ReportThumbCount, .ajo = r.IncludePathInFilename}
+            Dim h As ct
+            h.aiy = r.ReportRowID
+            h.aja = r.ReportCreatedDate
+            h.ajb = r.PreparedBy
+            h.ajc = r.Subject
+            h.ajd = r.Ref1
+            h.aje = r.Ref2
+            h.ajf = r.Ref1Title
+            h.ajg = r.Ref2Title
+            h.ajh = r.ShortReportFilename
+            h.aji = r.WorkingFolder
+            h.ajk = r.ReportOriginalCreationDate
+            h.ajl = CType(r.ReportSourceFileTypeLength, x)
+            h.ajm = r.Comments
+            h.ajn = r.ReportThumbCount
+            h.ajo = r.IncludePathInFilename
+            Return h
         End Operator
 
         Public Shared Widening Operator CType(ByVal h As ct) As ReportInfo
-            Return New ReportInfo With {.ReportRowID = h.aiy, .ReportCreatedDate = h.aja, .ReportCreatedOADate = h.aja.ToOADate,
-                .PreparedBy = h.ajb, .Subject = h.ajc, .Ref1 = h.ajd, .Ref2 = h.aje, .Ref1Title = h.ajf, .Ref2Title = h.ajg,
-                .ShortReportFilename = h.ajh, .WorkingFolder = h.aji, .ReportOriginalCreationDate = h.ajk,
-                .ReportOriginalCreationOADate = h.ajk.ToOADate, .ReportSourceFileTypeLength = h.ajl,
-                .ReportHasSourceFileType = (h.ajl <> 0), .Comments = h.ajm, .ReportThumbCount = h.ajn,
-                .IncludePathInFilename = h.ajo}
+            Dim r As ReportInfo
+            r.ReportRowID = h.aiy
+            r.ReportCreatedDate = h.aja
+            r.ReportCreatedOADate = h.aja.ToOADate
+            r.PreparedBy = h.ajb
+            r.Subject = h.ajc
+            r.Ref1 = h.ajd
+            r.Ref2 = h.aje
+            r.Ref1Title = h.ajf
+            r.Ref2Title = h.ajg
+            r.ShortReportFilename = h.ajh
+            r.WorkingFolder = h.aji
+            r.ReportOriginalCreationDate = h.ajk
+            r.ReportOriginalCreationOADate = h.ajk.ToOADate
+            r.ReportSourceFileTypeLength = h.ajl
+            r.ReportHasSourceFileType = (h.ajl <> 0)
+            r.Comments = h.ajm
+            r.ReportThumbCount = h.ajn
+            r.IncludePathInFilename = h.ajo
+            Return r
         End Operator
     End Structure
 
@@ -160,17 +187,37 @@ Public Class cq
         Public ReportLocationType As String
 
         Public Shared Widening Operator CType(ByVal t As ThumbInfo) As cx
-            Return New cx With {.ReportEntryID = t.ThumbID, .ajx = t.ReportRowID, .PathFirstLevel = t.FullFilenamePath,
-                .LastEntryName = t.NewFilename, .LastEntryExt = t.NewDescription, .LastModified = t.NewDateAdded,
-                .pWidth = CShort(t.ThumbNarrowColX), .pHeight = CShort(t.ThumbNarrowColY), .fileSize = t.OrigFileLength,
-                .Comments = t.NewComments, .pData = t.NewThumb, .akf = t.ShortFilenamePath}
+            Dim c As cx
+            c.ReportEntryID = t.ThumbID
+            c.ajx = t.ReportRowID
+            c.PathFirstLevel = t.FullFilenamePath
+            c.LastEntryName = t.NewFilename
+            c.LastEntryExt = t.NewDescription
+            c.LastModified = t.NewDateAdded
+            c.pWidth = CShort(t.ThumbNarrowColX)
+            c.pHeight = CShort(t.ThumbNarrowColY)
+            c.fileSize = t.OrigFileLength
+            c.Comments = t.NewComments
+            c.pData = t.NewThumb
+            c.akf = t.ShortFilenamePath
+            Return c
         End Operator
 
         Public Shared Widening Operator CType(ByVal t As cx) As ThumbInfo
-            Return New ThumbInfo With {.ThumbID = t.ReportEntryID, .ReportRowID = t.ajx, .FullFilenamePath = t.PathFirstLevel,
-                .NewFilename = t.LastEntryName, .NewDescription = t.LastEntryExt, .NewDateAdded = t.LastModified,
-                .ThumbNarrowColX = t.pWidth, .ThumbNarrowColY = t.pHeight, .OrigFileLength = t.fileSize,
-                .NewComments = t.Comments, .NewThumb = t.pData, .ShortFilenamePath = t.akf}
+            Dim i As ThumbInfo
+            i.ThumbID = t.ReportEntryID
+            i.ReportRowID = t.ajx
+            i.FullFilenamePath = t.PathFirstLevel
+            i.NewFilename = t.LastEntryName
+            i.NewDescription = t.LastEntryExt
+            i.NewDateAdded = t.LastModified
+            i.ThumbNarrowColX = t.pWidth
+            i.ThumbNarrowColY = t.pHeight
+            i.OrigFileLength = t.fileSize
+            i.NewComments = t.Comments
+            i.NewThumb = t.pData
+            i.ShortFilenamePath = t.akf
+            Return i
         End Operator
     End Structure
 
@@ -192,17 +239,40 @@ Public Class cq
         Public pData As Byte()
 
         Public Shared Widening Operator CType(ByVal s As sThumbInfo) As cx
-            Return New cx With {.ajx = s.ThumbID, .ReportEntryID = s.ReportEntryID, .PathFirstLevel = s.PathFirstLevel,
-                .LastEntryName = s.LastEntryName, .LastEntryExt = s.LastEntryExt, .LastModified = s.LastModified,
-                .pWidth = s.pWidth, .pHeight = s.pHeight, .fileSize = s.fileSize, .AsWIDstring = s.AsWIDstring,
-                .PageID = s.PageID, .VistaFilename = s.ThumbCopynumberInReport, .pData = s.pData}
+            Dim t As cx
+            t.ajx = s.ThumbID
+            t.ReportEntryID = s.ReportEntryID
+            t.PathFirstLevel = s.PathFirstLevel
+            t.LastEntryName = s.LastEntryName
+            t.LastEntryExt = s.LastEntryExt
+            t.LastModified = s.LastModified
+            t.pWidth = s.pWidth
+            t.pHeight = s.pHeight
+            t.fileSize = s.fileSize
+            t.AsWIDstring = s.AsWIDstring
+            t.PageID = s.PageID
+            t.VistaFilename = s.ThumbCopynumberInReport
+            t.pData = s.pData
+            Return t
         End Operator
 
         Public Shared Widening Operator CType(ByVal t As cx) As sThumbInfo
-            Return New sThumbInfo With {.ThumbID = t.ajx, .ReportEntryID = t.ReportEntryID, .PathFirstLevel = t.PathFirstLevel,
-                .LastEntryName = t.LastEntryName, .LastEntryExt = t.LastEntryExt, .LastModified = t.LastModified,
-                .LastModifiedFlt = t.LastModified.ToOADate, .pWidth = t.pWidth, .pHeight = t.pHeight, .fileSize = t.fileSize,
-                .AsWIDstring = t.AsWIDstring, .PageID = t.PageID, .ThumbCopynumberInReport = t.VistaFilename, .pData = t.pData}
+            Dim s As sThumbInfo
+            s.ThumbID = t.ajx
+            s.ReportEntryID = t.ReportEntryID
+            s.PathFirstLevel = t.PathFirstLevel
+            s.LastEntryName = t.LastEntryName
+            s.LastEntryExt = t.LastEntryExt
+            s.LastModified = t.LastModified
+            s.LastModifiedFlt = t.LastModified.ToOADate
+            s.pWidth = t.pWidth
+            s.pHeight = t.pHeight
+            s.fileSize = t.fileSize
+            s.AsWIDstring = t.AsWIDstring
+            s.PageID = t.PageID
+            s.ThumbCopynumberInReport = t.VistaFilename
+            s.pData = t.pData
+            Return s
         End Operator
     End Structure
 
@@ -397,7 +467,16 @@ Public Class cq
 
     ''' <summary>Rows of a table in id order.</summary>
     Private Function Ordered(ByVal table As String) As DataRow()
-        Return data.Tables(table).Rows.Cast(Of DataRow)().OrderBy(Function(r) CInt(r("Id"))).ToArray()
+        Dim rows As DataRowCollection = data.Tables(table).Rows
+        Dim all(rows.Count - 1) As DataRow
+        Dim keys(rows.Count - 1) As Long
+        For i As Integer = 0 To rows.Count - 1
+            all(i) = rows(i)
+            ' id in the high half, table position in the low half: rows of equal id keep their table order
+            keys(i) = CLng(CInt(rows(i)("Id"))) * 4294967296L + i
+        Next
+        Array.Sort(keys, all)
+        Return all
     End Function
 
     Private Function LastId(ByVal table As String) As Integer
@@ -424,7 +503,9 @@ Public Class cq
     End Function
 
     Private Shared Function SameKey(ByVal a As String, ByVal b As String) As Boolean
-        Return String.Equals(If(a, ""), If(b, ""), StringComparison.OrdinalIgnoreCase)
+        If a Is Nothing Then a = ""
+        If b Is Nothing Then b = ""
+        Return String.Equals(a, b, StringComparison.OrdinalIgnoreCase)
     End Function
 
     Private Shared Function HasImage(ByVal bytes() As Byte) As Boolean
@@ -454,17 +535,17 @@ Public Class cq
     Private Shared Sub WriteReport(ByVal r As DataRow, ByVal h As ct)
         r("Id") = h.aiy
         r("ReportDate") = h.aja
-        r("PreparedBy") = If(h.ajb, "")
-        r("Subject") = If(h.ajc, "")
-        r("Ref1") = If(h.ajd, "")
-        r("Ref2") = If(h.aje, "")
-        r("Ref1Title") = If(h.ajf, "")
-        r("Ref2Title") = If(h.ajg, "")
-        r("SourceFile") = If(h.ajh, "")
-        r("SourceHash") = If(h.aji, "")
+        If h.ajb Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = h.ajb
+        If h.ajc Is Nothing Then r("Subject") = "" Else r("Subject") = h.ajc
+        If h.ajd Is Nothing Then r("Ref1") = "" Else r("Ref1") = h.ajd
+        If h.aje Is Nothing Then r("Ref2") = "" Else r("Ref2") = h.aje
+        If h.ajf Is Nothing Then r("Ref1Title") = "" Else r("Ref1Title") = h.ajf
+        If h.ajg Is Nothing Then r("Ref2Title") = "" Else r("Ref2Title") = h.ajg
+        If h.ajh Is Nothing Then r("SourceFile") = "" Else r("SourceFile") = h.ajh
+        If h.aji Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = h.aji
         r("SourceCreated") = h.ajk
         r("SourceKind") = CInt(h.ajl)
-        r("Comments") = If(h.ajm, "")
+        If h.ajm Is Nothing Then r("Comments") = "" Else r("Comments") = h.ajm
         r("ThumbCount") = h.ajn
         r("ThumbsInStore") = h.ajo
     End Sub
@@ -492,18 +573,18 @@ Public Class cq
     Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As cx)
         r("Id") = t.ReportEntryID
         r("ReportId") = t.ajx
-        r("EntryKey") = If(t.PathFirstLevel, "")
-        r("EntryName") = If(t.LastEntryName, "")
-        r("EntryType") = If(t.LastEntryExt, "")
+        If t.PathFirstLevel Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = t.PathFirstLevel
+        If t.LastEntryName Is Nothing Then r("EntryName") = "" Else r("EntryName") = t.LastEntryName
+        If t.LastEntryExt Is Nothing Then r("EntryType") = "" Else r("EntryType") = t.LastEntryExt
         r("EntryDate") = t.LastModified
         r("Width") = t.pWidth
         r("Height") = t.pHeight
         r("DataSize") = t.fileSize
-        r("TData1") = If(t.AsWIDstring, "")
-        r("TData2") = If(t.PageID, "")
-        r("Comments") = If(t.Comments, "")
-        r("VistaFilename") = If(t.VistaFilename, "")
-        r("ThumbFile") = If(t.akf, "")
+        If t.AsWIDstring Is Nothing Then r("TData1") = "" Else r("TData1") = t.AsWIDstring
+        If t.PageID Is Nothing Then r("TData2") = "" Else r("TData2") = t.PageID
+        If t.Comments Is Nothing Then r("Comments") = "" Else r("Comments") = t.Comments
+        If t.VistaFilename Is Nothing Then r("VistaFilename") = "" Else r("VistaFilename") = t.VistaFilename
+        If t.akf Is Nothing Then r("ThumbFile") = "" Else r("ThumbFile") = t.akf
         If t.pData IsNot Nothing Then r("ThumbData") = t.pData Else r("ThumbData") = DBNull.Value
     End Sub
 
@@ -529,7 +610,13 @@ Public Class cq
             Dim list As New List(Of cw)
             For Each r As DataRow In Ordered(TReports)
                 Dim h As ct = ReadReport(r)
-                list.Add(New cw With {.aiy = h.aiy, .aja = h.aja, .ajb = h.ajb, .ajc = h.ajc, .ajn = h.ajn})
+                Dim item As cw
+                item.aiy = h.aiy
+                item.aja = h.aja
+                item.ajb = h.ajb
+                item.ajc = h.ajc
+                item.ajn = h.ajn
+                list.Add(item)
             Next
             reports = list.ToArray()
             Return True
@@ -557,7 +644,9 @@ Public Class cq
         If Not Ready() Then Return False
         Try
             For Each r As DataRow In Ordered(TReports)
-                If If(key = "", Num(r, "Id") = id, SameKey(Txt(r, "SourceHash"), key)) Then
+                Dim match As Boolean
+                If key = "" Then match = (Num(r, "Id") = id) Else match = SameKey(Txt(r, "SourceHash"), key)
+                If match Then
                     If fill Then report = ReadReport(r)
                     Return True
                 End If
@@ -596,11 +685,11 @@ Public Class cq
             Dim r As DataRow = data.Tables(TReports).Rows.Find(report.aiy)
             If r Is Nothing Then Return NotFound()
             r("ReportDate") = report.aja
-            r("PreparedBy") = If(report.ajb, "")
-            r("Subject") = If(report.ajc, "")
-            r("Ref1") = If(report.ajd, "")
-            r("Ref2") = If(report.aje, "")
-            r("Comments") = If(report.ajm, "")
+            If report.ajb Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = report.ajb
+            If report.ajc Is Nothing Then r("Subject") = "" Else r("Subject") = report.ajc
+            If report.ajd Is Nothing Then r("Ref1") = "" Else r("Ref1") = report.ajd
+            If report.aje Is Nothing Then r("Ref2") = "" Else r("Ref2") = report.aje
+            If report.ajm Is Nothing Then r("Comments") = "" Else r("Comments") = report.ajm
             changed = True
             Return True
         Catch ex As Exception
@@ -637,7 +726,11 @@ Public Class cq
     Public Function aqu(ByVal reportId As Integer, ByRef ids() As Integer) As Boolean
         If Not Ready() Then Return False
         Try
-            ids = Ordered(TThumbs).Where(Function(t) Num(t, "ReportId") = reportId).Select(Function(t) Num(t, "Id")).ToArray()
+            Dim list As New List(Of Integer)
+            For Each t As DataRow In Ordered(TThumbs)
+                If Num(t, "ReportId") = reportId Then list.Add(Num(t, "Id"))
+            Next
+            ids = list.ToArray()
             Return True
         Catch ex As Exception
             Return Failed(ex)
@@ -695,7 +788,7 @@ Public Class cq
         Try
             Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
             If r Is Nothing Then Return NotFound()
-            r("Comments") = If(comment, "")
+            If comment Is Nothing Then r("Comments") = "" Else r("Comments") = comment
             changed = True
             Return True
         Catch ex As Exception
@@ -764,10 +857,14 @@ Public Class cq
                     picture = My.Resources.noimagew
                     If HasImage(bytes) Then loadFailed = True
                 End If
+                Dim entryDate As Object
+                If t.LastModified <> Nothing Then entryDate = CObj(t.LastModified) Else entryDate = ""
+                Dim thumbSize As String
+                If t.pWidth > 0 AndAlso t.pHeight > 0 Then thumbSize = CStr(t.pWidth) & " x " & CStr(t.pHeight) Else thumbSize = ""
+                Dim offset As String
+                If t.fileSize > 0 Then offset = "0x" & Hex(t.fileSize) Else offset = ""
                 Dim i As Integer = grid.Rows.Add(picture, t.PathFirstLevel, t.LastEntryName,
-                    If(t.LastModified <> Nothing, CObj(t.LastModified), ""), t.LastEntryExt,
-                    If(t.pWidth > 0 AndAlso t.pHeight > 0, CStr(t.pWidth) & " x " & CStr(t.pHeight), ""),
-                    If(t.fileSize > 0, "0x" & Hex(t.fileSize), ""), t.AsWIDstring, t.PageID, t.Comments, t.VistaFilename)
+                    entryDate, t.LastEntryExt, thumbSize, offset, t.AsWIDstring, t.PageID, t.Comments, t.VistaFilename)
                 grid.Rows(i).Height = 76
                 grid.Rows(i).Tag = t.ReportEntryID
             Next
@@ -782,17 +879,25 @@ Public Class cq
         If Not HasImage(bytes) Then Return Nothing
         If bytes.Length = 4 AndAlso System.Text.Encoding.ASCII.GetString(bytes) = "need" Then Return My.Resources.need
         Try
-            Using ms As New IO.MemoryStream(bytes), img As Image = Image.FromStream(ms)
-                Dim w As Integer = img.Width, h As Integer = img.Height
-                If w > 64 OrElse h > 64 Then
-                    If w > h Then
-                        h = Math.Max(1, CInt(h / w * 64)) : w = 64
-                    Else
-                        w = Math.Max(1, CInt(w / h * 64)) : h = 64
+            Dim ms As New IO.MemoryStream(bytes)
+            Try
+                Dim img As Image = Image.FromStream(ms)
+                Try
+                    Dim w As Integer = img.Width, h As Integer = img.Height
+                    If w > 64 OrElse h > 64 Then
+                        If w > h Then
+                            h = Math.Max(1, CInt(h / w * 64)) : w = 64
+                        Else
+                            w = Math.Max(1, CInt(w / h * 64)) : h = 64
+                        End If
                     End If
-                End If
-                Return New Bitmap(img, w, h)
-            End Using
+                    Return New Bitmap(img, w, h)
+                Finally
+                    img.Dispose()
+                End Try
+            Finally
+                ms.Dispose()
+            End Try
         Catch
             Return Nothing
         End Try
@@ -807,12 +912,14 @@ Public Class cq
         If Not Ready() Then Return False
         Try
             For Each r As DataRow In Ordered(TGenerals)
-                If If(hash = "", Num(r, "Id") = id, SameKey(Txt(r, "SourceHash"), hash)) Then
+                Dim match As Boolean
+                If hash = "" Then match = (Num(r, "Id") = id) Else match = SameKey(Txt(r, "SourceHash"), hash)
+                If match Then
                     If fill Then
                         header.ajq = Num(r, "Id")
                         header.aji = Txt(r, "SourceHash")
                         header.ajr = Dat(r, "MapDate")
-                        header.ajs = If(r.IsNull("MapOADate"), 0, CDbl(r("MapOADate")))
+                        If r.IsNull("MapOADate") Then header.ajs = 0 Else header.ajs = CDbl(r("MapOADate"))
                         header.ajt = Num(r, "EntryCount")
                     End If
                     Return True
@@ -866,7 +973,7 @@ Public Class cq
         Try
             Dim r As DataRow = data.Tables(TGenerals).NewRow()
             r("Id") = header.ajq
-            r("SourceHash") = If(header.aji, "")
+            If header.aji Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = header.aji
             r("MapDate") = header.ajr
             r("MapOADate") = header.ajs
             r("EntryCount") = header.ajt
@@ -902,8 +1009,8 @@ Public Class cq
             Dim r As DataRow = data.Tables(TMappings).NewRow()
             r("Id") = row.aju
             r("GeneralId") = row.ajq
-            r("EntryKey") = If(row.ajv, "")
-            r("FileName") = If(row.ajh, "")
+            If row.ajv Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = row.ajv
+            If row.ajh Is Nothing Then r("FileName") = "" Else r("FileName") = row.ajh
             data.Tables(TMappings).Rows.Add(r)
             changed = True
             Return True
@@ -929,7 +1036,8 @@ Public Class cq
             End If
             For Each t As DataRow In Ordered(TThumbs)
                 If Num(t, "ReportId") = report.aiy AndAlso names.ContainsKey(Txt(t, "EntryKey")) Then
-                    t("VistaFilename") = If(names(Txt(t, "EntryKey")), "")
+                    Dim fileName As String = names(Txt(t, "EntryKey"))
+                    If fileName Is Nothing Then t("VistaFilename") = "" Else t("VistaFilename") = fileName
                     changed = True
                 End If
             Next
