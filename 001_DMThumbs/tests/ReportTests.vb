@@ -188,6 +188,30 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub TrialEntryAddedInASelectionGetsNoPicture()
+        Dim f = StartWith(CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), 20))
+        Try
+            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+            Assert.Equal("RJKK", f.lvwCacheThumbs.Items(6).Tag)
+            For Each n In {0, 1, 6}
+                f.lvwCacheThumbs.Items(n).Selected = True
+            Next
+            Application.DoEvents()
+            Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+            Reselect(f)
+            Assert.Equal({"pic0.jpg", "pic1.jpg", "pic6.jpg"}, Cells(f, 2))
+            Assert.Equal({"256 x 256", "1024 x 1024", ""}, Cells(f, 5))    ' the first at the shown size
+            Dim store As New cq, ids() As Integer = Nothing, t As New cq.cx
+            Assert.True(store.arl("") AndAlso store.aqu(1, ids) AndAlso store.aqx(ids(2), True, True, t))
+            store.arn()
+            Assert.Equal("pic6.jpg", t.LastEntryName)
+            Assert.True(t.pData.Length <= 1)
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EachFileGetsItsOwnReport()
         Dim x As String = CacheFiles.WriteIndexSet(Path.Combine(dir, "x"), 2), y As String = CacheFiles.WriteIndexSet(Path.Combine(dir, "y"), 3)
         Dim f = StartWith(x)

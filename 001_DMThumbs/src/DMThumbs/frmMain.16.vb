@@ -267,6 +267,7 @@ Partial Public Class frmMain
                                                  currthumbsDBEntry2.Filesize,
                                                  jpegFileData,
                                                  Nothing)
+            If Not gbIsRegistered And actualThumbNumberInList > pnPadding Then presentImg = Nothing
 
             If presentImg Is Nothing Then
                 actualThumbInfos.pWidth = 0
@@ -338,6 +339,7 @@ Partial Public Class frmMain
             presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).offsetofFile, _
                                                  listOfDBEntries(actualThumbNumberInList).Filesize, jpegFileData, _
                                                  fs)
+            If Not (gRegistered) And actualThumbNumberInList > _ntNoThumb Then presentImg = Nothing
             If presentImg Is Nothing Then
                 actualThumbInfos.pWidth = 0
                 actualThumbInfos.pHeight = 0

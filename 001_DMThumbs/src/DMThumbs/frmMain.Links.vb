@@ -285,7 +285,9 @@ Partial Public Class frmMain
     Private Function RdCacheVidImg(ByVal ThumbNum As Integer) As Image
         Return CreateThumbnail(ThumbNum)
     End Function
+    ''' <summary>Thumbnail ThumbID (from 1) of the Thumbs.db; Nothing for an entry the trial lists without one (RdCacheThumbVidInfo).</summary>
     Private Function GetImagefromThumbsDB(ByVal ThumbID As Integer, ByRef OutputBuffer() As Byte) As Image
+        If Not (gRegistered) And (PageNumber > 1 Or ThumbID - 1 > _ntNoThumb) Then Return Nothing
         Return GetThumb(ThumbID, OutputBuffer)
     End Function
 #End Region
