@@ -102,6 +102,7 @@ Public Class PreferenceTests
             For Each c As Control In New Control() {f.btnZoomIn, f.btnZoomOut, f.btnSave, f.btnRotateLeft, f.btnRotateRight, f.grpOptions, f.rad32, f.rad1024, f.lstResults, f.lblPicThumb, f.lvwCacheThumbs, f.lvwCacheDetails, f.lvwReports}
                 Assert.NotNull(TipOf(Sub() down(c)))
             Next
+            Program.Run(f.dgv1, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 30, 30, 0))   ' Mono's grid resets its cursor
             For Each c As Control In New Control() {f.txtFilename, f.txtFileType, f.txtThumbCount, f.txtCreationDate, f.txtHash, f.dgv1, f.txtSubject}
                 Assert.NotNull(TipOf(Sub() click(c)))
             Next

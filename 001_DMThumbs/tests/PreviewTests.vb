@@ -144,6 +144,26 @@ Public Class PreviewTests
     End Sub
 
     <Fact>
+    Public Sub The1024RecordIsSeenOnScreen()
+        Dim dir = NewDir(), shown As New List(Of String)
+        Dim f = Open(CacheFiles.WriteIndexSet(dir, 3), shown)
+        Try
+            Pick(f, 1)
+            f.rad1024.Checked = True
+            f.Refresh()
+            Application.DoEvents()
+            Dim area As Rectangle = f.picPanel.RectangleToScreen(f.picPanel.ClientRectangle)
+            Using shot As New Bitmap(area.Width, area.Height), g = Graphics.FromImage(shot)
+                g.CopyFromScreen(area.Location, Point.Empty, area.Size)
+                Dim c As Color = shot.GetPixel(area.Width \ 2, area.Height \ 2)
+                Assert.True(Math.Abs(c.R - 53) + Math.Abs(c.G - 137) + Math.Abs(c.B - 231) < 30, c.ToString)
+            End Using
+        Finally
+            Done(f, dir)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SavesTheCachedBytesAndTheCurrentView()
         Dim dir = NewDir(), shown As New List(Of String)
         Dim f = Open(CacheFiles.WriteIndexSet(dir, 4), shown)
@@ -154,6 +174,7 @@ Public Class PreviewTests
             Click(f, "btnZoomIn_Click", 1)
             SaveAs(f, "rs", Path.Combine(dir, "view.bmp"))
             Using img = Image.FromFile(Path.Combine(dir, "view.bmp"))
+                Assert.Equal(ImageFormat.Bmp, img.RawFormat)
                 Assert.Equal(New Size(320, 320), img.Size)
             End Using
             Assert.Equal(dir, f.txtLastSavePath.Text)

@@ -704,12 +704,13 @@ Partial Module bi
         Return ResizeImage(img, width, height, back)
     End Function
 
-    ''' <summary>The image encoded as JPEG in a memory stream; Nothing when there is no image or it cannot be encoded.</summary>
+    ''' <summary>The image encoded as BMP (what Save › current view names it) in a memory stream; Nothing when there is no
+    ''' image or it cannot be encoded.</summary>
     Public Function amg(ByVal img As Image) As System.IO.MemoryStream
         If img Is Nothing Then Return Nothing
         Dim ms As New System.IO.MemoryStream()
         Try
-            img.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+            img.Save(ms, System.Drawing.Imaging.ImageFormat.Bmp)
         Catch ex As Exception
             ms.Dispose()
             Return Nothing

@@ -262,13 +262,13 @@ Partial Public Class frmMain
 
 #Region "Image readers (file, offset, length, stream)"
     Private Function ThumbRead(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
-        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+        Return Copy32(GetThumbFromFile(Filename, thumboffset, thumblength, fsSource))
     End Function
     Private Function ReturnImage(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
-        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+        Return Copy32(GetThumbFromFile(Filename, thumboffset, thumblength, fsSource))
     End Function
     Private Function GetThumbnailFromCache(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
-        Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
+        Return Copy32(GetThumbFromFile(Filename, thumboffset, thumblength, fsSource))
     End Function
     Private Function pcReadThumbnail(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
@@ -278,6 +278,13 @@ Partial Public Class frmMain
     End Function
     Private Function GetImagefromThumbsDBnum(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return GetThumbFromFile(Filename, thumboffset, thumblength, arThumb, fsSource)
+    End Function
+    ''' <summary>A 32-bit copy of a preview image (Nothing stays Nothing): libgdiplus (Mono) paints no 24-bit picture in
+    ''' a PictureBox larger than its panel. The cached bytes are not touched.</summary>
+    Private Function Copy32(ByVal img As Image) As Image
+        If img Is Nothing Then Return Nothing
+        Copy32 = New Bitmap(img)
+        img.Dispose()
     End Function
     Private Function ThumbReadOther(ByVal ThumbNum As Integer) As Image
         Return CreateThumbnail(ThumbNum)

@@ -154,8 +154,9 @@ Partial Public Class frmMain
             ShowControlTip(txt, "MD5 hash of the cache file when the report was made.")
         End If
     End Sub
+    ''' <summary>Help mode as the toolbar sets it: Mono's grid sets its own cursor back when the mouse moves over it.</summary>
     Private Sub dgv1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgv1.Click
-        If dgv1.Cursor Is Cursors.Help Then
+        If TS1.ourBtnHelp.Checked Then
             ShowControlTip(dgv1, "The thumbnails added to the report, with their details and comments.")
         End If
     End Sub
