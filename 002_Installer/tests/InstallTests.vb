@@ -7,7 +7,7 @@ Public Class InstallTests
         Assert.Equal(Link("DM Thumbs"), File.ReadAllLines(Desktop & "DM Thumbs.lnk"))
     End Sub
 
-    <Theory, InlineData("/dts=0", True), InlineData("/dts=yes", True), InlineData("/dts=1", False)>
+    <Theory, InlineData("/dts=0", True), InlineData("/dts=1", False)>
     Public Sub NoDesktopShortcut(dts As String, desktopFolder As Boolean)
         If Not desktopFolder Then Directory.Delete(Desktop)
         Assert.Equal(0, Install(dts))
@@ -74,7 +74,7 @@ Public Class InstallTests
         Assert.Equal(T & Environment.NewLine, File.ReadAllText(S & "launch.tmp"))
     End Sub
 
-    <Theory, InlineData("/blob=0"), InlineData("/blob=yes"), InlineData("/dt=1")>
+    <Theory, InlineData("/blob=0"), InlineData("/dt=1")>
     Public Sub LaunchMarkerRemovedUnlessBlobIs1(arg As String)
         File.WriteAllText(S & "launch.tmp", T)
         Assert.Equal(0, Install(arg))

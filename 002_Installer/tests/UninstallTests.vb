@@ -23,15 +23,32 @@ Public Class UninstallTests
 
     ''' <summary>
     ''' A kernel release starting with "6" sends the prompt to TaskDialog in comctl32.dll, which is missing here: the
-    ''' error is caught and the store, Thumbs and folders are kept. Other releases show a MsgBox, which waits for a click.
+    ''' error is caught and the store, Thumbs and folders are kept. Other releases ask by MsgBox: Yes (a timer presses
+    ''' it) deletes the store and Thumbs.
     ''' </summary>
-    <Fact> Public Sub StorePromptFailsHereAndKeepsStore()
-        If Not New Devices.ComputerInfo().OSVersion.StartsWith("6") Then Return
+    <Fact> Public Sub StorePromptKeepsOrDeletesTheStore()
+        Dim taskDialog As Boolean = New Devices.ComputerInfo().OSVersion.StartsWith("6")
         Installed()
         File.WriteAllText(D & "dmthreps.gdb", "")
-        Assert.Equal(0, Uninstall())
-        Assert.True(File.Exists(D & "dmthreps.gdb"))
-        Assert.True(Directory.Exists(D & "Thumbs"))
+        Dim asked As Boolean = False
+        Dim t As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each box As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                                   Dim yes = box.Controls.OfType(Of Windows.Forms.Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
+                                   If box.GetType().Name <> "MessageBoxForm" OrElse yes Is Nothing OrElse asked Then Continue For
+                                   asked = True
+                                   yes.PerformClick()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            Assert.Equal(0, Uninstall())
+        Finally
+            t.Dispose()
+        End Try
+        Assert.Equal(Not taskDialog, asked)
+        Assert.Equal(taskDialog, File.Exists(D & "dmthreps.gdb"))
+        Assert.Equal(taskDialog, Directory.Exists(D & "Thumbs"))
         Assert.False(File.Exists(D & "licence.dat"))
         Assert.False(File.Exists(Desktop & "DM Thumbs.lnk"))
         Assert.Null(Key(""))

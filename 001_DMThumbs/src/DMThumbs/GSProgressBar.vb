@@ -18,7 +18,7 @@ Public Class CustomProgressBar
         Get
             Return _scheme
         End Get
-        Set(value As ColorSchemes)
+        Set(ByVal value As ColorSchemes)
             _scheme = value
             Select Case value
                 Case ColorSchemes.Blue : ForeColor = Color.FromArgb(51, 153, 255)
@@ -32,7 +32,7 @@ Public Class CustomProgressBar
         Get
             Return BackColor
         End Get
-        Set(value As Color)
+        Set(ByVal value As Color)
             BackColor = value
         End Set
     End Property

@@ -76,7 +76,7 @@ Public Class GSToolStrip
         Get
             Return _scheme
         End Get
-        Set(value As ColorSchemes)
+        Set(ByVal value As ColorSchemes)
             _scheme = value
             Select Case value
                 Case ColorSchemes.Blue : BackColor = Color.FromArgb(229, 240, 255)
@@ -90,7 +90,7 @@ Public Class GSToolStrip
         Get
             Return Btn1.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn1.Enabled = value
         End Set
     End Property
@@ -99,7 +99,7 @@ Public Class GSToolStrip
         Get
             Return Btn1Open.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn1Open.Enabled = value
         End Set
     End Property
@@ -108,7 +108,7 @@ Public Class GSToolStrip
         Get
             Return Btn1Load.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn1Load.Enabled = value
         End Set
     End Property
@@ -117,7 +117,7 @@ Public Class GSToolStrip
         Get
             Return Btn1Close.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn1Close.Enabled = value
         End Set
     End Property
@@ -126,7 +126,7 @@ Public Class GSToolStrip
         Get
             Return Btn1Exit.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn1Exit.Enabled = value
         End Set
     End Property
@@ -135,7 +135,7 @@ Public Class GSToolStrip
         Get
             Return Btn2.Enabled
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
             Btn2.Enabled = value
         End Set
     End Property

@@ -60,25 +60,29 @@ Partial Module AppCore
         Dim buf(Chunk - 1) As Byte
         Dim done As Long = 0
         Dim n As Integer
+        Dim src As IO.FileStream = Nothing
+        Dim dst As IO.FileStream = Nothing
         Try
-            Using src As New IO.FileStream(source, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite),
-                  dst As New IO.FileStream(target, IO.FileMode.Create, IO.FileAccess.Write)
-                dlg.gspb.Minimum = 0
-                dlg.gspb.Maximum = 100
-                dlg.gspb.Value = 0
-                Do
-                    n = src.Read(buf, 0, Chunk)
-                    If n <= 0 Then Exit Do
-                    dst.Write(buf, 0, n)
-                    done += n
-                    dlg.gspb.Value = CInt(done * 100 \ Math.Max(1, src.Length))
-                    Application.DoEvents()
-                    If dlg.CancelledOp Then Return False
-                Loop
-            End Using
+            src = New IO.FileStream(source, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+            dst = New IO.FileStream(target, IO.FileMode.Create, IO.FileAccess.Write)
+            dlg.gspb.Minimum = 0
+            dlg.gspb.Maximum = 100
+            dlg.gspb.Value = 0
+            Do
+                n = src.Read(buf, 0, Chunk)
+                If n <= 0 Then Exit Do
+                dst.Write(buf, 0, n)
+                done += n
+                dlg.gspb.Value = CInt(done * 100 \ Math.Max(1, src.Length))
+                Application.DoEvents()
+                If dlg.CancelledOp Then Return False
+            Loop
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            If dst IsNot Nothing Then dst.Close()
+            If src IsNot Nothing Then src.Close()
         End Try
     End Function
 
@@ -128,7 +132,9 @@ Partial Module modGlobals
 
     ''' <summary>Shows an exception of the reports store.</summary>
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
-        MsgBox(bi.TaskPrompt(If(ex Is Nothing, "", ex.Message), caption), MsgBoxStyle.Critical, bi.BoxTitle)
+        Dim message As String = ""
+        If ex IsNot Nothing Then message = ex.Message
+        MsgBox(bi.TaskPrompt(message, caption), MsgBoxStyle.Critical, bi.BoxTitle)
     End Sub
 
     Public Sub ShowDatabaseError()

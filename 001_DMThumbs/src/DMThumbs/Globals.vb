@@ -620,7 +620,8 @@ Partial Module bi
             Return ExportMetadata
         End Get
         Set(ByVal value As ExportRecord)
-            ExportMetadata = If(value, New ExportRecord)
+            If value Is Nothing Then value = New ExportRecord
+            ExportMetadata = value
         End Set
     End Property
 
@@ -634,11 +635,22 @@ Partial Module bi
     Public Property selectedFile As cq.sThumbInfo
         Get
             Dim r As ExportRecord = g_ExportMetadata
-            Return New cq.sThumbInfo With {.ThumbID = vf.aiy, .ReportEntryID = r.ReportId, .PathFirstLevel = r.EntryHash,
-                .LastEntryName = r.FileName, .LastEntryExt = r.Extension, .LastModified = r.ModifiedDate,
-                .LastModifiedFlt = r.ModifiedOADate, .pWidth = r.ThumbWidth, .pHeight = r.ThumbHeight, .fileSize = r.DataSize,
-                .AsWIDstring = r.DataChecksum, .PageID = r.HeaderChecksum, .ThumbCopynumberInReport = r.ThumbFileName,
-                .pData = r.ThumbData}
+            Dim t As cq.sThumbInfo
+            t.ThumbID = vf.aiy
+            t.ReportEntryID = r.ReportId
+            t.PathFirstLevel = r.EntryHash
+            t.LastEntryName = r.FileName
+            t.LastEntryExt = r.Extension
+            t.LastModified = r.ModifiedDate
+            t.LastModifiedFlt = r.ModifiedOADate
+            t.pWidth = r.ThumbWidth
+            t.pHeight = r.ThumbHeight
+            t.fileSize = r.DataSize
+            t.AsWIDstring = r.DataChecksum
+            t.PageID = r.HeaderChecksum
+            t.ThumbCopynumberInReport = r.ThumbFileName
+            t.pData = r.ThumbData
+            Return t
         End Get
         Set(ByVal value As cq.sThumbInfo)
             g_ExportMetadata.ReportId = value.ReportEntryID
@@ -688,11 +700,14 @@ Partial Module bi
         Dim w As Integer = Math.Max(1, CInt(img.Width * scale))
         Dim h As Integer = Math.Max(1, CInt(img.Height * scale))
         Dim result As New Bitmap(width, height)
-        Using g As Graphics = Graphics.FromImage(result)
+        Dim g As Graphics = Graphics.FromImage(result)
+        Try
             g.Clear(back)
             g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
             g.DrawImage(img, (width - w) \ 2, (height - h) \ 2, w, h)
-        End Using
+        Finally
+            g.Dispose()
+        End Try
         Return result
     End Function
 

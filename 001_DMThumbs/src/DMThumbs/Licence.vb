@@ -68,15 +68,5 @@ Public Module Licence
         End Try
     End Function
 
-    ''' <summary>
-    ''' Volume serial of the system drive. Stand-in: Windows gives it (GetFileInformationByHandle);
-    ''' nothing provides it here, so it is 0.
-    ''' </summary>
-    Public ReadOnly Property actFlagToUse As Integer
-        Get
-            Return 0
-        End Get
-    End Property
-
 End Module
 End Namespace

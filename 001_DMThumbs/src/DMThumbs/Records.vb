@@ -355,17 +355,6 @@ Public Structure VistaEntry
     Public HeaderChecksum As ULong
 End Structure
 
-''' <summary>Size cache entry of the 96-pixel viewer.</summary>
-Public Structure clsCacheFileItem
-    Public itemIndex As ULong
-    Public Filetype As String
-    Public ParentPath As String
-    Public PictureIndexHigh As ULong
-    Public PictureIndexLow As ULong
-    Public ThumbOffset As Integer
-    Public ThumbSize As Integer
-End Structure
-
 ''' <summary>Size cache entry of the 256/1024-pixel viewer (type, identifier, size, offset, the two checksums).</summary>
 Public Structure udtCacheThumbInfo
     Public chrDataType As String

@@ -56,9 +56,9 @@ Partial Public Class frmMain
 
     Private Sub PictureArraysInit()
         g_IndexBytes = New Byte(0) {}
-        CacheFileIndex = New u(0) {}
-        CacheFileItems = New stuCacheDirs(0) {}
-        CacheFileItemsLoad = New w(0) {}
+        CacheFileIndex = New udtCacheFileIndex(0) {}
+        CacheFileItems = New clsCacheFileItem(0) {}
+        CacheFileItemsLoad = New clsCacheFileItemLoad(0) {}
         g_CacheView.ImageBytes = New Byte(0) {}
         ListThumbs.g_LVT_ImageBytesHR = New Byte(0) {}
         ListThumbs.g_LVT_ImageBytesLRG = New Byte(0) {}

@@ -79,7 +79,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Read thumbnail to picturebox
-                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataOffset, udtThumbHead.intDataSize, subThumb)
+                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataSize, udtThumbHead.intDataOffset, subThumb)
 
                         If modGlobals.bmpThumb Is Nothing Then
                             If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -164,7 +164,7 @@ Partial Public Class frmMain
 
             ElseIf Me.bolIsCacheFolder = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -258,7 +258,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Read thumbnail to picturebox
-                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataOffset, udtThumbHead.intDataSize, subThumb)
+                        modGlobals.bmpThumb = GetThumbnailFromCache(chrThumbFile, udtThumbHead.intDataSize, udtThumbHead.intDataOffset, subThumb)
 
                         If modGlobals.bmpThumb Is Nothing Then
                             If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -342,7 +342,7 @@ Partial Public Class frmMain
 
             ElseIf Me.bolIsCacheFolder = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then

@@ -263,8 +263,8 @@ Partial Public Class frmMain
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
             presentImg = GetImagefromThumbsDBnum(ftdmodFulls,
-                                                 currthumbsDBEntry2.offsetofFile,
                                                  currthumbsDBEntry2.Filesize,
+                                                 currthumbsDBEntry2.offsetofFile,
                                                  jpegFileData,
                                                  Nothing)
             If Not gbIsRegistered And actualThumbNumberInList > pnPadding Then presentImg = Nothing
@@ -336,8 +336,8 @@ Partial Public Class frmMain
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).offsetofFile, _
-                                                 listOfDBEntries(actualThumbNumberInList).Filesize, jpegFileData, _
+            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
+                                                 listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
                                                  fs)
             If Not (gRegistered) And actualThumbNumberInList > _ntNoThumb Then presentImg = Nothing
             If presentImg Is Nothing Then
@@ -486,8 +486,8 @@ Partial Public Class frmMain
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
             presentImg = GetImagefromThumbsDBnum(ftdmodFulls, _
-                                                 currthumbsDBEntry2.offsetofFile, _
-                                                 currthumbsDBEntry2.Filesize, jpegFileData, _
+                                                 currthumbsDBEntry2.Filesize, _
+                                                 currthumbsDBEntry2.offsetofFile, jpegFileData, _
                                                  Nothing)
 
 
@@ -558,8 +558,8 @@ Partial Public Class frmMain
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).offsetofFile, _
-                                                 listOfDBEntries(actualThumbNumberInList).Filesize, jpegFileData, _
+            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
+                                                 listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
                                                  fs)
             If presentImg Is Nothing Then
                 actualThumbInfos.pWidth = 0

@@ -267,7 +267,8 @@ Partial Public Class frmMain
     Private Function ReturnImage(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return Copy32(GetThumbFromFile(Filename, thumboffset, thumblength, fsSource))
     End Function
-    Private Function GetThumbnailFromCache(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+    ''' <summary>Its callers pass the size before the offset.</summary>
+    Private Function GetThumbnailFromCache(ByVal Filename As String, ByVal thumblength As Integer, ByVal thumboffset As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return Copy32(GetThumbFromFile(Filename, thumboffset, thumblength, fsSource))
     End Function
     Private Function pcReadThumbnail(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
@@ -276,7 +277,8 @@ Partial Public Class frmMain
     Private Function RdCacheDirImg(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
     End Function
-    Private Function GetImagefromThumbsDBnum(ByVal Filename As String, ByVal thumboffset As Integer, ByVal thumblength As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+    ''' <summary>Its callers pass the size before the offset.</summary>
+    Private Function GetImagefromThumbsDBnum(ByVal Filename As String, ByVal thumblength As Integer, ByVal thumboffset As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return GetThumbFromFile(Filename, thumboffset, thumblength, arThumb, fsSource)
     End Function
     ''' <summary>A 32-bit copy of a preview image (Nothing stays Nothing): libgdiplus (Mono) paints no 24-bit picture in
@@ -325,15 +327,7 @@ Partial Public Class frmMain
     End Function
 
     Private Function ReadThumbInfooff(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As clsCacheFileItem) As Boolean
-        Dim info As CacheThumbsInfo
-        ReadThumbInfooff = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.itemIndex = info.fileMD5Hash
-        Entry.Filetype = info.strFilename
-        Entry.ParentPath = info.strPath
-        Entry.ThumbSize = info.lngExifSize
-        Entry.ThumbOffset = info.lngExifOffset
-        Entry.PictureIndexHigh = info.lngUpdateDateTime
-        Entry.PictureIndexLow = info.lngModifiedDateTime
+        Return RdCacheDirInf(CacheBuffer, Offset, FilePos, Entry)
     End Function
 
     Private Function ReadVistaHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As VistaEntry) As Boolean

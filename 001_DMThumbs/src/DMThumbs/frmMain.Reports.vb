@@ -70,7 +70,11 @@ Partial Public Class frmMain
     Private Function UpdateReportEntry(ByVal thumbId As Integer, ByVal comment As String) As Boolean
         Dim DirInfo As New cDirectoryInfo
         Dim done As Boolean = DirInfo.AddReportDir(AssignWorkDir(SetReportDir()))
-        If done Then done = If(comment Is Nothing, DirInfo.RemoveFileFromReport(thumbId), DirInfo.SetFileComment(thumbId, comment))
+        If done And comment Is Nothing Then
+            done = DirInfo.RemoveFileFromReport(thumbId)
+        ElseIf done Then
+            done = DirInfo.SetFileComment(thumbId, comment)
+        End If
         If Not done Then
             If DirInfo.InternalError = cDirectoryInfo.ErrorNumbers.ERR_NUM_CLEAN_DIR_CRITICAL_VAL Then
                 ShowException(DirInfo.InternalException, Handle, getResourceString(""))

@@ -751,7 +751,8 @@ Partial Public Class frmMain
     ' Source of a new report: the open file (ThumbsFile) while one is loaded; its thumbnail count is the details list's.
     Private ReadOnly Property R_ReportDestinationID As ReportLocation
         Get
-            Return If(FullRepFilename <> "", ReportLocation.ThumbsFile, ReportLocation.NoLocation)
+            If FullRepFilename <> "" Then Return ReportLocation.ThumbsFile
+            Return ReportLocation.NoLocation
         End Get
     End Property
     Private ReadOnly Property R_ReportThumbCount As Integer
