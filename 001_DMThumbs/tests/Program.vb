@@ -1,16 +1,21 @@
 ' The window and the global module's state (open file, arrays) and its message boxes are shared: test classes run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>Starts frmMain the way the program's MyApplication does, and reaches its members.</summary>
+''' <summary>Starts frmMain the way the program's MyApplication (My.Application) does, and reaches its members.</summary>
 Public Module Program
     Public Function Start() As DMThumbs.frmMain
-        Dim app As Object = Activator.CreateInstance(GetType(DMThumbs.frmMain).Assembly.GetType("My.MyApplication"))
+        Dim app As Object = MyApplication()
         Dim t As Type = app.GetType()
         t.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app, Nothing)
         Dim f As DMThumbs.frmMain = t.GetProperty("MainForm", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(app)
         f.Show()
         Application.DoEvents()
         Return f
+    End Function
+
+    ''' <summary>The program's My.Application (My.MyProject.Application).</summary>
+    Public Function MyApplication() As Object
+        Return GetType(DMThumbs.frmMain).Assembly.GetType("My.MyProject").GetProperty("Application", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(Nothing)
     End Function
 
     ''' <summary>Calls a member of frmMain (or of another object) by name, whatever its access.</summary>

@@ -109,4 +109,29 @@ Public Class StartupTests
             End Using
         End Try
     End Sub
+    ''' <summary>My.Application.DoEvents, which the start-up loader ok calls on its own thread, pumps messages on the
+    ''' window's thread only: on another thread it leaves even that thread's own messages alone, as Windows does.</summary>
+    <Fact>
+    Public Sub DoEventsPumpsOnlyOnTheWindowsThread()
+        Dim f = Program.Start()
+        Dim doEvents As MethodInfo = Program.MyApplication().GetType().GetMethod("DoEvents", BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+        Try
+            Dim ranHere As Boolean = False, ranThere As Boolean = False
+            f.BeginInvoke(New MethodInvoker(Sub() ranHere = True))
+            doEvents.Invoke(Program.MyApplication(), Nothing)
+            Assert.True(ranHere)
+            Dim worker As New Threading.Thread(Sub()
+                                                   Dim c As New Control
+                                                   c.CreateControl()
+                                                   c.BeginInvoke(New MethodInvoker(Sub() ranThere = True))
+                                                   doEvents.Invoke(Program.MyApplication(), Nothing)
+                                                   c.Dispose()
+                                               End Sub)
+            worker.Start()
+            worker.Join()
+            Assert.False(ranThere)
+        Finally
+            f.Close()
+        End Try
+    End Sub
 End Class

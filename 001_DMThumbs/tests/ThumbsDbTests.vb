@@ -47,7 +47,7 @@ Public Class ThumbsDbTests
     Private Shared Function Open(ByVal file As String, ByVal shown As List(Of String)) As DMThumbs.frmMain
         boxes = New Boxes(shown, MsgBoxResult.Ok)
         Const fl = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-        Dim app As Object = Activator.CreateInstance(GetType(DMThumbs.frmMain).Assembly.GetType("My.MyApplication"))
+        Dim app As Object = Program.MyApplication()
         app.GetType().GetMethod("OnCreateMainForm", fl).Invoke(app, Nothing)
         Dim f As DMThumbs.frmMain = app.GetType().GetProperty("MainForm", fl Or Reflection.BindingFlags.Public).GetValue(app)
         GetType(DMThumbs.frmMain).GetField("bgr", fl).SetValue(f, file)

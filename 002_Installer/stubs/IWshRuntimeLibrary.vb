@@ -12,7 +12,9 @@ Namespace Global.IWshRuntimeLibrary
 
     Public Class WshShell
         Public Function CreateShortcut(ByVal PathLink As String) As Object
-            Return New WshShortcut With {.FullName = PathLink}
+            Dim link As New WshShortcut
+            link.FullName = PathLink
+            Return link
         End Function
     End Class
 
