@@ -343,37 +343,31 @@ Public Structure stuCacheDirs
             Return HeaderChecksum
         End Get
     End Property
-End Structure
-
-''' <summary>Size cache entry of the 32-pixel viewer.</summary>
-Public Structure VistaEntry
-    Public FileName As String
-    Public Extension As String
-    Public DataOffset As Integer
-    Public DataSize As Integer
-    Public DataChecksum As ULong
-    Public HeaderChecksum As ULong
-End Structure
-
-''' <summary>Size cache entry of the 256/1024-pixel viewer (type, identifier, size, offset, the two checksums).</summary>
-Public Structure udtCacheThumbInfo
-    Public chrDataType As String
-    Public chrDataLength As String
-    Public intDataSize As Integer
-    Public intDataOffset As Integer
-    Public intWidth As ULong
-    Public intHeight As ULong
-End Structure
-
-''' <summary>Size cache entry of the report list.</summary>
-Public Structure DBEntry
-    Public PathHashKey As ULong
-    Public aFileName As String
-    Public aExtension As String
-    Public Filesize As Integer
-    Public offsetofFile As Integer
-    Public WoWID As ULong
-    Public PageID As ULong
+    Public ReadOnly Property chrDataLength As String
+        Get
+            Return Dirn
+        End Get
+    End Property
+    Public ReadOnly Property lKey As ULong
+        Get
+            Return dps
+        End Get
+    End Property
+    Public ReadOnly Property sFilename As String
+        Get
+            Return Dirn
+        End Get
+    End Property
+    Public ReadOnly Property lDataLen As Integer
+        Get
+            Return pdps
+        End Get
+    End Property
+    Public ReadOnly Property lDataAddress As Integer
+        Get
+            Return pdt
+        End Get
+    End Property
 End Structure
 
 ''' <summary>Size cache entry as GetNewCacheInfo fills it.</summary>
@@ -813,17 +807,6 @@ Partial Class frmMain
         From256
         From1024
     End Enum
-
-    ''' <summary>Size cache entry of the 256-pixel list.</summary>
-    Public Structure udtCacheHeader
-        Public lKey As ULong
-        Public lDataAddress As Integer
-        Public lDataLen As Integer
-        Public sFilename As String
-        Public sStatusCode As String
-        Public lLatitude As ULong
-        Public lLongitude As ULong
-    End Structure
 End Class
 #End Region
 

@@ -467,16 +467,7 @@ Public Class cq
 
     ''' <summary>Rows of a table in id order.</summary>
     Private Function Ordered(ByVal table As String) As DataRow()
-        Dim rows As DataRowCollection = data.Tables(table).Rows
-        Dim all(rows.Count - 1) As DataRow
-        Dim keys(rows.Count - 1) As Long
-        For i As Integer = 0 To rows.Count - 1
-            all(i) = rows(i)
-            ' id in the high half, table position in the low half: rows of equal id keep their table order
-            keys(i) = CLng(CInt(rows(i)("Id"))) * 4294967296L + i
-        Next
-        Array.Sort(keys, all)
-        Return all
+        Return data.Tables(table).Select("", "Id")
     End Function
 
     Private Function LastId(ByVal table As String) As Integer

@@ -755,7 +755,6 @@ Partial Public Class frmMain
         End If
 
         If Not bolInternalZoom Then
-            modGlobals.bmpThumb = New Bitmap(modGlobals.bmpThumb)
             modGlobals.bmpThumb.RotateFlip(RotateFlipType.Rotate270FlipNone)
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
@@ -773,7 +772,6 @@ Partial Public Class frmMain
                 intNewTop = Me.picThumb.Image.Width + Me.picThumb.Left - Me.picPanel.Width
             End If
 
-            modGlobals.bmpThumb = New Bitmap(modGlobals.bmpThumb)
             modGlobals.bmpThumb.RotateFlip(RotateFlipType.Rotate270FlipNone)
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb

@@ -27,7 +27,6 @@ Partial Public Class frmMain
 		
 		If bfv = False Then
 			
-			va = New Bitmap(va)
 			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
 			picThumb.Image = va
@@ -45,7 +44,6 @@ Partial Public Class frmMain
 				overflow = (picThumb.Image.Height + picThumb.Top) - picPanel.Height
 			End If
 			
-			va = New Bitmap(va)
 			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
 			picThumb.Image = va

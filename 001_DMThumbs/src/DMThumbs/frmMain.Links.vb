@@ -282,14 +282,14 @@ Partial Public Class frmMain
         Return GetThumbFromFile(Filename, thumboffset, thumblength, arThumb, fsSource)
     End Function
     ''' <summary>A 32-bit copy of a preview image (Nothing stays Nothing): libgdiplus (Mono) paints no 24-bit picture in
-    ''' a PictureBox larger than its panel. The cached bytes are not touched.</summary>
+    ''' a PictureBox larger than its panel and aborts when it rotates one that was drawn. The cached bytes are not touched.</summary>
     Private Function Copy32(ByVal img As Image) As Image
         If img Is Nothing Then Return Nothing
         Copy32 = New Bitmap(img)
         img.Dispose()
     End Function
     Private Function ThumbReadOther(ByVal ThumbNum As Integer) As Image
-        Return CreateThumbnail(ThumbNum)
+        Return Copy32(CreateThumbnail(ThumbNum))
     End Function
     Private Function RdCacheVidImg(ByVal ThumbNum As Integer) As Image
         Return CreateThumbnail(ThumbNum)
@@ -301,7 +301,7 @@ Partial Public Class frmMain
     End Function
 #End Region
 
-#Region "Size cache entry headers (GetNewCacheInfo into each caller's record)"
+#Region "Size cache entry headers (GetNewCacheInfo into stuCacheDirs, each caller's name of it)"
     Private Function RdCacheDirInf(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As stuCacheDirs) As Boolean
         Dim info As CacheThumbsInfo
         RdCacheDirInf = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
@@ -315,15 +315,7 @@ Partial Public Class frmMain
     End Function
 
     Private Function ReadCacheHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheHeader) As Boolean
-        Dim info As CacheThumbsInfo
-        ReadCacheHeader = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.lKey = info.fileMD5Hash
-        Entry.sStatusCode = info.strFilename
-        Entry.sFilename = info.strPath
-        Entry.lDataLen = info.lngExifSize
-        Entry.lDataAddress = info.lngExifOffset
-        Entry.lLatitude = info.lngUpdateDateTime
-        Entry.lLongitude = info.lngModifiedDateTime
+        Return RdCacheDirInf(CacheBuffer, Offset, FilePos, Entry)
     End Function
 
     Private Function ReadThumbInfooff(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As clsCacheFileItem) As Boolean
@@ -331,37 +323,15 @@ Partial Public Class frmMain
     End Function
 
     Private Function ReadVistaHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As VistaEntry) As Boolean
-        Dim info As CacheThumbsInfo
-        ReadVistaHeader = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.Extension = info.strFilename
-        Entry.FileName = info.strPath
-        Entry.DataSize = info.lngExifSize
-        Entry.DataOffset = info.lngExifOffset
-        Entry.DataChecksum = info.lngUpdateDateTime
-        Entry.HeaderChecksum = info.lngModifiedDateTime
+        Return RdCacheDirInf(CacheBuffer, Offset, FilePos, Entry)
     End Function
 
     Private Function GetCacheThumbInfo(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheThumbInfo) As Boolean
-        Dim info As CacheThumbsInfo
-        GetCacheThumbInfo = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.chrDataType = info.strFilename
-        Entry.chrDataLength = info.strPath
-        Entry.intDataSize = info.lngExifSize
-        Entry.intDataOffset = info.lngExifOffset
-        Entry.intWidth = info.lngUpdateDateTime
-        Entry.intHeight = info.lngModifiedDateTime
+        Return RdCacheDirInf(CacheBuffer, Offset, FilePos, Entry)
     End Function
 
     Private Function ReadEntry(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As DBEntry) As Boolean
-        Dim info As CacheThumbsInfo
-        ReadEntry = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.PathHashKey = info.fileMD5Hash
-        Entry.aExtension = info.strFilename
-        Entry.aFileName = info.strPath
-        Entry.Filesize = info.lngExifSize
-        Entry.offsetofFile = info.lngExifOffset
-        Entry.WoWID = info.lngUpdateDateTime
-        Entry.PageID = info.lngModifiedDateTime
+        Return RdCacheDirInf(CacheBuffer, Offset, FilePos, Entry)
     End Function
 #End Region
 
