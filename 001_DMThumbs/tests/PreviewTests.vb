@@ -150,6 +150,7 @@ Public Class PreviewTests
         Try
             Pick(f, 1)
             f.rad1024.Checked = True
+            f.Location = Point.Empty   ' each new window opens further down and right: keep the panel on the screen
             f.Refresh()
             Application.DoEvents()
             Dim area As Rectangle = f.picPanel.RectangleToScreen(f.picPanel.ClientRectangle)

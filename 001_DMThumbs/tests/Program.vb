@@ -38,6 +38,8 @@ Public Class Boxes
     Implements IDisposable
     Public ReadOnly Shown As List(Of String)
     Public Answer As MsgBoxResult
+    ''' <summary>Boxes that came up on another thread than the timer's (the window's).</summary>
+    Public OffThread As Integer
     Private ReadOnly timer As New Timer With {.Interval = 50}
     Private ReadOnly answered As New HashSet(Of Form)
 
@@ -58,6 +60,7 @@ Public Class Boxes
             Dim wanted As Button = buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso String.Equals(b.Text.Replace("&", ""), Answer.ToString(), StringComparison.OrdinalIgnoreCase))
             If wanted Is Nothing Then wanted = buttons.First(Function(b) b IsNot Nothing)
             answered.Add(box)
+            If box.InvokeRequired Then OffThread += 1
             If box.InvokeRequired Then box.BeginInvoke(New MethodInvoker(AddressOf wanted.PerformClick)) Else wanted.PerformClick()
         Next
     End Sub

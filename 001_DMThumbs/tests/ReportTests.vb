@@ -240,6 +240,7 @@ Public Class ReportTests
         Dim f = StartWith(idx)                                   ' the store cannot be opened
         Try
             Assert.NotEmpty(shown)
+            Assert.Equal(0, boxes.OffThread)                     ' the loader's error box, on the window's thread
             Assert.False(f.btnCreateReport.Enabled)
             Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
             Assert.Equal(0, f.lvwReports.Items.Count)

@@ -91,6 +91,7 @@ Public Class StartupTests
         Try
             WaitLoader(f, Function() f.lvwReports.Items.Count = 2)
             Assert.Single(prompts)
+            Assert.Equal(0, boxes.OffThread)   ' the loader's question, on the window's thread
             Assert.Equal({Row(1, "New case", 1), Row(1, "Old case", 2)}, Rows(f))
             Dim s As New cq, ids() As Integer = Nothing, t As cq.cx
             Assert.True(s.arl("") AndAlso s.aqu(2, ids) AndAlso ids.Length = 1 AndAlso s.aqx(ids(0), True, True, t))

@@ -130,8 +130,14 @@ Partial Module modGlobals
         Return s
     End Function
 
-    ''' <summary>Shows an exception of the reports store.</summary>
+    Private Delegate Sub ExceptionBox(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
+
+    ''' <summary>Shows an exception of the reports store; on another thread, on the window's thread (bi.ShowErrorMessage).</summary>
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
+        If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
+            Application.OpenForms(0).Invoke(New ExceptionBox(AddressOf ShowException), ex, owner, caption)
+            Exit Sub
+        End If
         Dim message As String = ""
         If ex IsNot Nothing Then message = ex.Message
         MsgBox(bi.TaskPrompt(message, caption), MsgBoxStyle.Critical, bi.BoxTitle)

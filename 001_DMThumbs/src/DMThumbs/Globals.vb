@@ -141,8 +141,14 @@ Partial Module bi
         ShowMessage(message, title, owner, caption)
     End Sub
 
-    ''' <summary>The fixed error box; its text is not in the code.</summary>
+    ''' <summary>The fixed error box; its text is not in the code. Called on another thread (the start-up loader), it comes
+    ''' up on the window's thread, as the loader's other window work does (Invoke): under Mono a box drawn on a second
+    ''' thread at the same time as the window corrupts the text-drawing library's memory.</summary>
     Public Sub ShowErrorMessage()
+        If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
+            Application.OpenForms(0).Invoke(New MethodInvoker(AddressOf ShowErrorMessage))
+            Exit Sub
+        End If
         MsgBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
     End Sub
 

@@ -250,7 +250,7 @@ Partial Public Class frmMain
                             Dim msg As String = bi.alz(""), msgboxmsg As String = bi.alz("") & vbNewLine & vbNewLine & bi.alz(":fsripwt_mt!vr$yxhv!pp#-'wu1)xw)- 09(.<6+%9A+)=+--@3JD@MG<:QE=PU-AMMQTT]'EYGII\O*")
 
                             If bi.uv = False Then
-                                Dim tempResult As MsgBoxResult = MsgBox(msgboxmsg, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, "RENRITIA Thumbs")
+                                Dim tempResult As MsgBoxResult = WindowMsgBox(msgboxmsg, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                                 If tempResult = MsgBoxResult.Yes Then
                                     performImportTranit = True
                                 ElseIf tempResult = MsgBoxResult.Cancel Then
