@@ -134,8 +134,8 @@ Partial Module modGlobals
 
     ''' <summary>Shows an exception of the reports store; on another thread, on the window's thread (bi.ShowErrorMessage).</summary>
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
-        If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
-            Application.OpenForms(0).Invoke(New ExceptionBox(AddressOf ShowException), ex, owner, caption)
+        If Not My.Application.IsWindowThread() Then
+            My.Application.InvokeOnWindow(New ExceptionBox(AddressOf ShowException), ex, owner, caption)
             Exit Sub
         End If
         Dim message As String = ""

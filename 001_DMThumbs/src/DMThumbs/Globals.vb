@@ -142,11 +142,11 @@ Partial Module bi
     End Sub
 
     ''' <summary>The fixed error box; its text is not in the code. Called on another thread (the start-up loader), it comes
-    ''' up on the window's thread, as the loader's other window work does (Invoke): under Mono a box drawn on a second
-    ''' thread at the same time as the window corrupts the text-drawing library's memory.</summary>
+    ''' up on the window's thread, as the loader's other window work does: under Mono a box drawn on a second thread at
+    ''' the same time as the window corrupts the text-drawing library's memory.</summary>
     Public Sub ShowErrorMessage()
-        If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
-            Application.OpenForms(0).Invoke(New MethodInvoker(AddressOf ShowErrorMessage))
+        If Not My.Application.IsWindowThread() Then
+            My.Application.InvokeOnWindow(New MethodInvoker(AddressOf ShowErrorMessage))
             Exit Sub
         End If
         MsgBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
