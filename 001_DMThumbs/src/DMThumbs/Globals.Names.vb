@@ -130,17 +130,11 @@ Partial Module modGlobals
         Return s
     End Function
 
-    Private Delegate Sub ExceptionBox(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
-
-    ''' <summary>Shows an exception of the reports store; on another thread, on the window's thread (bi.ShowErrorMessage).</summary>
+    ''' <summary>Shows an exception of the reports store.</summary>
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
-        If Not My.Application.IsWindowThread() Then
-            My.Application.InvokeOnWindow(New ExceptionBox(AddressOf ShowException), ex, owner, caption)
-            Exit Sub
-        End If
         Dim message As String = ""
         If ex IsNot Nothing Then message = ex.Message
-        MsgBox(bi.TaskPrompt(message, caption), MsgBoxStyle.Critical, bi.BoxTitle)
+        bi.WindowMsgBox(bi.TaskPrompt(message, caption), MsgBoxStyle.Critical, bi.BoxTitle)
     End Sub
 
     Public Sub ShowDatabaseError()

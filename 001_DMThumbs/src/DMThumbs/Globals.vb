@@ -141,16 +141,19 @@ Partial Module bi
         ShowMessage(message, title, owner, caption)
     End Sub
 
-    ''' <summary>The fixed error box; its text is not in the code. Called on another thread (the start-up loader), it comes
-    ''' up on the window's thread, as the loader's other window work does: under Mono a box drawn on a second thread at
-    ''' the same time as the window corrupts the text-drawing library's memory.</summary>
+    ''' <summary>The fixed error box; its text is not in the code.</summary>
     Public Sub ShowErrorMessage()
-        If Not My.Application.IsWindowThread() Then
-            My.Application.InvokeOnWindow(New MethodInvoker(AddressOf ShowErrorMessage))
-            Exit Sub
-        End If
-        MsgBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
+        WindowMsgBox(DecodeString(""), MsgBoxStyle.Critical, BoxTitle)
     End Sub
+
+    Private Delegate Function BoxOnWindow(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String) As MsgBoxResult
+
+    ''' <summary>VB's MsgBox on the window's thread: the start-up loader asks and reports errors from its own thread, and
+    ''' under Mono a box drawn on a second thread at the same time as the window corrupts the text-drawing library's memory.</summary>
+    Public Function WindowMsgBox(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String) As MsgBoxResult
+        If Not My.Application.IsWindowThread() Then Return CType(My.Application.InvokeOnWindow(New BoxOnWindow(AddressOf WindowMsgBox), prompt, buttons, title), MsgBoxResult)
+        Return MsgBox(prompt, buttons, title)
+    End Function
 
     Public Sub alw()
         ShowErrorMessage()

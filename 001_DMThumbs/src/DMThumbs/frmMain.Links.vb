@@ -476,14 +476,5 @@ Partial Public Class frmMain
         Return keys
     End Function
 
-    Private Delegate Function BoxOnWindow(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String) As MsgBoxResult
-
-    ''' <summary>VB's MsgBox on the window's thread: the start-up loader ok asks from its own thread, and under Mono a box
-    ''' drawn on a second thread at the same time as the window corrupts the text-drawing library's memory.</summary>
-    Private Function WindowMsgBox(ByVal prompt As String, ByVal buttons As MsgBoxStyle, ByVal title As String) As MsgBoxResult
-        If Not My.Application.IsWindowThread() Then Return CType(My.Application.InvokeOnWindow(New BoxOnWindow(AddressOf WindowMsgBox), prompt, buttons, title), MsgBoxResult)
-        Return MsgBox(prompt, buttons, title)
-    End Function
-
 End Class
 End Namespace
