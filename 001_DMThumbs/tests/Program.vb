@@ -4,6 +4,8 @@
 ''' <summary>Starts frmMain the way the program's MyApplication (My.Application) does, and reaches its members.</summary>
 Public Module Program
     Public Function Start() As DMThumbs.frmMain
+        ' Mono's file dialogs fall back to the Desktop when the folder they last used is gone, and save or open nothing while it is missing
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
         Dim app As Object = MyApplication()
         Dim t As Type = app.GetType()
         t.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app, Nothing)
