@@ -62,8 +62,12 @@ Public Class Boxes
             Dim wanted As Button = buttons.FirstOrDefault(Function(b) b IsNot Nothing AndAlso String.Equals(b.Text.Replace("&", ""), Answer.ToString(), StringComparison.OrdinalIgnoreCase))
             If wanted Is Nothing Then wanted = buttons.First(Function(b) b IsNot Nothing)
             answered.Add(box)
-            If box.InvokeRequired Then OffThread += 1
-            If box.InvokeRequired Then box.BeginInvoke(New MethodInvoker(AddressOf wanted.PerformClick)) Else wanted.PerformClick()
+            If box.InvokeRequired Then
+                OffThread += 1
+                box.BeginInvoke(New MethodInvoker(AddressOf wanted.PerformClick))
+            Else
+                wanted.PerformClick()
+            End If
         Next
     End Sub
 
