@@ -233,6 +233,43 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ReportsOfTwoFilesGetTheirOwnThumbnails()
+        Dim a As String = CacheFiles.WriteIndexSet(Path.Combine(dir, "a"), 8), b As String = CacheFiles.WriteIndexSet(Path.Combine(dir, "b"), 6)
+        Dim f = StartWith(a)
+        Try
+            For Each mode In {3, 2}                              ' pictures in the store, then as separate files
+                bi.PrefThumbsMode = mode
+                For Each cache In {a, b}                         ' B's entries have the hashes of A's: none is in B's report
+                    If CStr(Program.Field(f, "p_FullPath")) <> cache Then OpenCache(f, cache)
+                    Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+                    f.lvwCacheThumbs.Items(0).Selected = True
+                    f.lvwCacheThumbs.Items(1).Selected = True
+                    Application.DoEvents()
+                    Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+                    Assert.Equal({"pic0.jpg", "pic1.jpg"}, Cells(f, 2))
+                    Assert.Equal({"256 x 256", "1024 x 1024"}, Cells(f, 5))
+                Next
+                Dim store As New cq, ids() As Integer = Nothing, t As New cq.cx
+                Assert.True(store.arl(""))
+                For Each report In {1, 2}                        ' each report holds its own two, with their pictures
+                    Assert.True(store.aqu(report, ids))
+                    Assert.Equal(2, ids.Length)
+                    For Each id In ids
+                        Assert.True(store.aqx(id, True, True, t))
+                        Assert.True(If(mode = 3, t.pData.Length > 1, File.Exists(Path.Combine(dir, "data", "Thumbs", t.akf))))
+                    Next
+                Next
+                store.arn()
+                Finish(f)
+                If mode = 3 Then File.Delete(Path.Combine(dir, "data", "dmthreps.gdb")) : f = StartWith(a)
+            Next
+        Finally
+            bi.PrefThumbsMode = 3
+            Finish(f)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReportsNeedAStoreAndALoadedFile()
         Directory.CreateDirectory(Path.Combine(dir, "data"))
         File.WriteAllText(Path.Combine(dir, "data", "dmthreps.gdb"), "not a store")

@@ -666,7 +666,8 @@ Partial Module bi
         End Set
     End Property
 
-    ' Other names of the active report (vf); their members are the extension functions in ReportNames.
+    ' Other names of the active report (vf) and of the open file's report (gOptions, AppDefault: the listing colours the
+    ' file's thumbnails by it); their members are the extension functions in ReportNames.
     Public Property selectedReport As cq.ct
         Get
             Return vf
@@ -678,10 +679,10 @@ Partial Module bi
 
     Public Property gOptions As cq.ct
         Get
-            Return vf
+            Return AppCore.CurrentReport
         End Get
         Set(ByVal value As cq.ct)
-            vf = value
+            AppCore.CurrentReport = value
         End Set
     End Property
 
@@ -697,7 +698,7 @@ Partial Module bi
 
     Public ReadOnly Property AppDefault As cq.ct
         Get
-            Return vf
+            Return AppCore.CurrentReport
         End Get
     End Property
 #End Region
