@@ -677,13 +677,10 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property gOptions As cq.ct
+    Public ReadOnly Property gOptions As cq.ct
         Get
             Return AppCore.CurrentReport
         End Get
-        Set(ByVal value As cq.ct)
-            AppCore.CurrentReport = value
-        End Set
     End Property
 
     ''' <summary>The report of the open file (AppCore.CurrentReport), not the one shown: closing a file clears it.</summary>
