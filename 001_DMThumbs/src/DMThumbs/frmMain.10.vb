@@ -336,7 +336,7 @@ Partial Public Class frmMain
                 End If
             End If
         Else
-            If e.Button = Windows.Forms.MouseButtons.Left Then
+            If e.Button = Windows.Forms.MouseButtons.Right Then
                 If CacheFile <> "" Then
                     ThumbListContextMenu2()
                     thumbPopup.Show(lvwCacheThumbs, e.Location)
@@ -591,14 +591,14 @@ Partial Public Class frmMain
 
                         Call tmpCacheReader3.Read(tmpHeader, 0, 1024)
                         If tmpHeader(0) = 67 And tmpHeader(1) = 77 And tmpHeader(2) = 77 And tmpHeader(3) = 77 Then
-                            If Me.rad96.Checked Then
+                            If Me.rad96.Checked And CacheFileIndex(g_SelectedImageIndex).Dat96Offset <> Integer.MaxValue Then
                                 tmpMatch = ReadThumbInfooff(tmpHeader, 0, CacheFileIndex(g_SelectedImageIndex).Dat96Offset, tmpImageDetail)
-                            ElseIf Me.rad256.Checked Then
+                            ElseIf Me.rad256.Checked And CacheFileIndex(g_SelectedImageIndex).Dat256Offset <> Integer.MaxValue Then
                                 tmpMatch = ReadThumbInfooff(tmpHeader, 0, CacheFileIndex(g_SelectedImageIndex).Dat256Offset, tmpImageDetail)
-                            ElseIf Me.rad32.Checked Then
+                            ElseIf Me.rad32.Checked And CacheFileIndex(g_SelectedImageIndex).Dat32Offset <> Integer.MaxValue Then
                                 tmpMatch = ReadThumbInfooff(tmpHeader, 0, CacheFileIndex(g_SelectedImageIndex).Dat32Offset, tmpImageDetail)
 
-                            ElseIf Me.rad1024.Checked Then
+                            ElseIf Me.rad1024.Checked And CacheFileIndex(g_SelectedImageIndex).Dat1024Offset <> Integer.MaxValue Then
                                 tmpMatch = ReadThumbInfooff(tmpHeader, 0, CacheFileIndex(g_SelectedImageIndex).Dat1024Offset, tmpImageDetail)
 
                             ElseIf CacheFileIndex(g_SelectedImageIndex).Dat256Offset <> Integer.MaxValue Then

@@ -633,7 +633,7 @@ Partial Public Class frmMain
                     curYv = e.Location.Y
                 End If
             End If
-        ElseIf e.Button = MouseButtons.Right Then
+        ElseIf e.Button = MouseButtons.Left Then
             If Me.hs1.Visible Then
                 bolMouseDownH = True
                 curXh = e.Location.X
@@ -670,9 +670,9 @@ Partial Public Class frmMain
             intDeltaX = curXh - e.Location.X
 
             If Me.vs1.Visible Then
-                intViewH = Me.picPanel.Height - 18
+                intViewH = Me.picPanel.Width - 18
             Else
-                intViewH = Me.picPanel.Height
+                intViewH = Me.picPanel.Width
             End If
 
             If intDeltaX > 0 And Me.picThumb.Left > -(Me.picThumb.Width - intViewH) Then
@@ -698,9 +698,9 @@ Partial Public Class frmMain
             intDeltaY = curYv - e.Location.Y
 
             If Me.hs1.Visible Then
-                intViewV = Me.picPanel.Width - 18
+                intViewV = Me.picPanel.Height - 18
             Else
-                intViewV = Me.picPanel.Width
+                intViewV = Me.picPanel.Height
             End If
 
             If intDeltaY > 0 And Me.picThumb.Top > -(Me.picThumb.Height - intViewV) Then
@@ -734,10 +734,10 @@ Partial Public Class frmMain
                     Me.picPopup.Show(Me.picThumb, e.Location)
                 End If
             End If
-        ElseIf e.Button = MouseButtons.Right Then
+        ElseIf e.Button = MouseButtons.Left Then
             bolMouseDownH = False
             bolMouseDownV = False
-        ElseIf e.Button = MouseButtons.Left Then
+        ElseIf e.Button = MouseButtons.Right Then
             If Me.picThumb.Image IsNot Nothing Then
                 SetPopupMenuState()
                 Me.picPopup.Show(Me.picThumb, e.Location)

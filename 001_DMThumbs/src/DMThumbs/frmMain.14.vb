@@ -409,7 +409,7 @@ Partial Public Class frmMain
 				reportsPopup.Show(lvwReports, e.Location)
 			End If
 		Else
-			If e.Button = MouseButtons.Left Then
+			If e.Button = MouseButtons.Right Then
 				sb(True)
 				reportsPopup.Show(lvwReports, e.Location)
 			End If
@@ -451,7 +451,7 @@ Partial Public Class frmMain
 				sj()
 				bge = False
 				LockWindowUpdate(0)
-				bgh = lvwReports.SelectedItems(0).Index
+				bgh = -1
 				Me.Cursor = Cursors.Default
 				Exit Sub
 			End If
@@ -478,7 +478,7 @@ Partial Public Class frmMain
 					sj()
 					bge = False
 					LockWindowUpdate(0)
-					bgh = lvwReports.SelectedItems(0).Index
+					bgh = -1
 					Me.Cursor = Cursors.Default
 					Exit Sub
 				End If

@@ -432,7 +432,7 @@ Partial Public Class frmMain
             objReportBufferRet = Nothing
             blnReportExists = objReportBufferClass.CoreOpenReportTable(strReportFile)
             If blnReportExists = False Then objTempReport.ReportHasSourceFileType = False : objTempReport.ReportSourceFileTypeLength = 0 : GoTo SkipReportFileTypeCheck
-            blnReportExists = objReportsCollection.CoreGetReportRow(R_ReportCurrentLocation, 0, True, objReportBufferRet)
+            blnReportExists = objReportBufferClass.CoreGetReportRow(R_ReportCurrentLocation, 0, True, objReportBufferRet)
             If blnReportExists = True Then
                 objTempReport.ReportHasSourceFileType = True
                 objTempReport.ReportSourceFileTypeLength = objReportBufferRet.ReportParentFileTypeLength
@@ -440,6 +440,7 @@ Partial Public Class frmMain
                 objTempReport.ReportHasSourceFileType = False
                 objTempReport.ReportSourceFileTypeLength = bfb
             End If
+            objReportBufferClass.CoreCloseReportTable()
 
         Else
             objTempReport.ReportHasSourceFileType = False

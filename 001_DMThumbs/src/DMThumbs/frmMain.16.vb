@@ -602,11 +602,13 @@ Partial Public Class frmMain
                 Dim tmpMem As New System.IO.MemoryStream(actualThumbInfos.pData)
                 tmpImg = Drawing.Image.FromStream(tmpMem)
                 If tmpImg.Width > 64 Or tmpImg.Height > 64 Then
+                    Dim tmpSrc As System.Drawing.Image = tmpImg
                     If tmpImg.Width > tmpImg.Height Then
                         tmpImg = ResizeImage(tmpImg, 64, CInt(tmpImg.Height / tmpImg.Width * 64), Color.White)
                     Else
                         tmpImg = ResizeImage(tmpImg, CInt(tmpImg.Width / tmpImg.Height * 64), 64, Color.White)
                     End If
+                    tmpSrc.Dispose()
 
                 End If
                 If Not tmpImg Is Nothing Then
@@ -614,8 +616,6 @@ Partial Public Class frmMain
                 Else
                     dgv1.Item(0, rownum).Value = My.Resources.noimagew
                 End If
-                tmpMem.Close()
-                tmpMem.Dispose()
 
             End If
 

@@ -512,6 +512,7 @@ Partial Public Class frmMain
         ' Subroutine Name: ol
         ' Purpose: Clears the list of reports and the report details
         '*
+        If Not My.Application.IsWindowThread() Then My.Application.InvokeOnWindow(New MethodInvoker(AddressOf ol)) : Exit Sub
         Me.btnCreateReport.Enabled = False
         Me.btnDeleteReport.Enabled = False
         Me.btnUpdateReport.Enabled = False

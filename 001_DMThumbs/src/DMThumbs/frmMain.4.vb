@@ -279,7 +279,11 @@ Partial Public Class frmMain
 
         'validate existence of file before proceeding any further
         If My.Computer.FileSystem.FileExists(p_FullPath) = True Then
-            p_Fs1 = New FileStream(p_FullPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            Try
+                p_Fs1 = New FileStream(p_FullPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            Catch
+                p_Fs1 = Nothing
+            End Try
             If p_Fs1 Is Nothing = True Then
                 AppCore.ShowAlert(AppCore.DecodeStr("") + p_FullPath + ".", "Uy""w3`)w 8^1204", Me.Handle, AppCore.DecodeStr(""))
                 p_FullPath = ""

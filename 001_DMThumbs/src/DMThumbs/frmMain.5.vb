@@ -378,7 +378,11 @@ Partial Public Class frmMain
 
         lvwCacheDetails.BeginUpdate()
 
-        If bi.vj Then Exit Sub
+        If bi.vj Then
+            lvwCacheDetails.EndUpdate()
+            If showProgress = True Then lblLoadIndex.Visible = False : PB1.Visible = False
+            Exit Sub
+        End If
 
         Dim percent As Integer
         Dim item As ListViewItem

@@ -111,6 +111,7 @@ Partial Public Class frmMain
         If ntTransferArraySize < 65536 Then
             ReDim Preserve TransferArray(ntTransferArraySize - 1)
         End If
+        If ntTransferArraySize < 24 Then FileReadError() : Exit Sub
         If (TransferArray(0) <> 67 Or TransferArray(1) <> 77 Or _
             TransferArray(2) <> 77 Or TransferArray(3) <> 77) _
             Then
@@ -172,6 +173,7 @@ Partial Public Class frmMain
             If nextAddRebased > _SelectedDirs.Length - 1 Then
                 ReDim Preserve _SelectedDirs(_SelectedDirs.Length - 1 + 64)
             End If
+            blRepeatRead = False
             Do
                 blReadOk = RdCacheDirInf(TransferArray, nxtAdd, _NextSearchByteLoc, _SelectedDirs(nextAddRebased))
                 If blReadOk Then
@@ -233,8 +235,8 @@ Partial Public Class frmMain
             nextAddRebased = nextAddRebased + 1
             nxtAdd = nxtAdd + ntThisIndexLen
             If blIsBigTable Then
-                If (Int((_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length) > nPctDone) Then
-                    nPctDone = CInt(Int((_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length))
+                If (Int(CLng(_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length) > nPctDone) Then
+                    nPctDone = CInt(Int(CLng(_NextSearchByteLoc + nxtAdd) * 100 / _StreamCacheFile.Length))
                     If nPctDone < PB1.Maximum Then
                         PB1.Value = nPctDone
                     Else

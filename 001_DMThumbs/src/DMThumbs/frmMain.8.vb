@@ -275,8 +275,7 @@ Partial Public Class frmMain
                     For i = 0 To UBound(PicData.AllData) - 2 Step 3
                         cm = PicData.AllData(i)
                         PicData.AllData(i) = PicData.AllData(i + 2)
-                        PicData.AllData(i + 2) = PicData.AllData(i + 1)
-                        PicData.AllData(i + 1) = cm
+                        PicData.AllData(i + 2) = cm
                     Next i
                 Else
                     'Transpose columns and rows
@@ -315,7 +314,7 @@ Partial Public Class frmMain
                 bmpBytes(26) = 1
                 ' 24 bits per pixel. Compression stays 0, which is uncompressed.
                 bmpBytes(28) = 24
-                Call LongToBytes(UBound(PicData.AllData) + 1, bmpBytes(5), bmpBytes(4), bmpBytes(3), bmpBytes(2))
+                Call LongToBytes(UBound(PicData.AllData) + 1, bmpBytes(37), bmpBytes(36), bmpBytes(35), bmpBytes(34))
                 Array.Copy(PicData.AllData, 0, bmpBytes, 54, UBound(PicData.AllData) + 1)
                 ' BMPInfo keeps the complete BMP file bytes.
                 ReDim BMPInfo(bmpBytes.Length - 1)

@@ -276,8 +276,7 @@ Partial Public Class frmMain
                     For j = 0 To UBound(bytThumb) - 2 Step 3
                         byt = bytThumb(j)
                         bytThumb(j) = bytThumb(j + 2)
-                        bytThumb(j + 2) = bytThumb(j + 1)
-                        bytThumb(j + 1) = byt
+                        bytThumb(j + 2) = byt
                     Next
                 Else
                     For j = 1 To UBound(bytMVIData) + 1
@@ -315,7 +314,7 @@ Partial Public Class frmMain
                 bytBMP(26) = 1
                 bytBMP(28) = 24
 
-                LongToBytes(bytThumb.Length, bytBMP(5), bytBMP(4), bytBMP(3), bytBMP(2))
+                LongToBytes(bytThumb.Length, bytBMP(37), bytBMP(36), bytBMP(35), bytBMP(34))
 
                 System.Array.Copy(bytThumb, 0, bytBMP, 54, bytThumb.Length)
 
@@ -553,8 +552,6 @@ Partial Public Class frmMain
             Dim mstThumb As MemoryStream = New MemoryStream(arByte)
             ReDim arByte(0)
             Dim newImage As Image = Image.FromStream(mstThumb, True, True)
-            mstThumb.Close()
-            mstThumb.Dispose()
 
             Return newImage
 
@@ -631,8 +628,6 @@ Partial Public Class frmMain
             Dim mstThumb As MemoryStream = New MemoryStream(arByte)
             ReDim arByte(0)
             Dim newImage As Image = Image.FromStream(mstThumb, True, True)
-            mstThumb.Close()
-            mstThumb.Dispose()
 
             Return newImage
 

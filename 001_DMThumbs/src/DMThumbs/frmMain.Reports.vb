@@ -13,7 +13,7 @@ Partial Public Class frmMain
                 reportsPopup.Show(dgv1, e.Location)
             End If
         Else
-            If e.Button = MouseButtons.Left Then
+            If e.Button = MouseButtons.Right Then
                 sb(False)
                 reportsPopup.Show(dgv1, e.Location)
             End If

@@ -246,7 +246,7 @@ Partial Public Class frmMain
     ''' This returns an HRESULT where zero means success. On success lpiid receives the parsed GUID,
     ''' so check the result before reading lpiid.
     ''' </summary>
-    Private Declare Function IIDFromString Lib "ole32.dll" (ByVal lpsz As String, ByRef lpiid As GUID_TYPE) As Integer
+    Private Declare Unicode Function IIDFromString Lib "ole32.dll" (ByVal lpsz As String, ByRef lpiid As GUID_TYPE) As Integer
 
     ''' <summary>
     ''' This returns nonzero on success and zero on failure. hFile must be an open handle such as

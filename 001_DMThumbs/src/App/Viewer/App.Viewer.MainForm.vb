@@ -181,7 +181,12 @@ Partial Public Class MainForm
                 Next
 
                 MS = New MemoryStream(Helpers.BO.D)
-                Bitmap = Image.FromStream(MS)
+                Try
+                    Bitmap = Image.FromStream(MS)
+                Catch
+                    Helpers.GG()
+                    Return Nothing
+                End Try
 
                 ReDim Helpers.BM(Helpers.BO.D.Length - 1)
                 Array.Copy(Helpers.BO.D, Helpers.BM, Helpers.BO.D.Length)
@@ -269,8 +274,7 @@ Partial Public Class MainForm
                     For n2 = 0 To UBound(Buffers.BC) - 2 Step 3
                         TempByte = Buffers.BC(n2)
                         Buffers.BC(n2) = Buffers.BC(n2 + 2)
-                        Buffers.BC(n2 + 2) = Buffers.BC(n2 + 1)
-                        Buffers.BC(n2 + 1) = TempByte
+                        Buffers.BC(n2 + 2) = TempByte
                     Next
 
                 Else
@@ -309,7 +313,7 @@ Partial Public Class MainForm
                 T(26) = 1
                 T(28) = 24
 
-                Helpers.HL(Buffers.BC.Length - 1 + 1, T(5), T(4), T(3), T(2)) 'length of image
+                Helpers.HL(Buffers.BC.Length - 1 + 1, T(37), T(36), T(35), T(34)) 'length of image
                 Array.Copy(Buffers.BC, 0, T, 54, Buffers.BC.Length - 1 + 1)
 
                 ReDim Helpers.BM(T.Length - 1)
@@ -563,7 +567,12 @@ Partial Public Class MainForm
                 Next
 
                 MS = New MemoryStream(Helpers.BO.D)
-                Bitmap = Image.FromStream(MS)
+                Try
+                    Bitmap = Image.FromStream(MS)
+                Catch
+                    Helpers.GG()
+                    Return Nothing
+                End Try
 
                 ReDim Helpers.BM(Helpers.BO.D.Length - 1)
                 Array.Copy(Helpers.BO.D, Helpers.BM, Helpers.BO.D.Length)

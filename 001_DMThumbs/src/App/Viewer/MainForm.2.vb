@@ -375,7 +375,11 @@ Partial Public Class MainForm
         ReDim _entries(63)
         _entriesListView.BeginUpdate()
         Dim intCounter As Integer
-        If Helpers.CancelRequested = True Then Exit Sub
+        If Helpers.CancelRequested = True Then
+            _entriesListView.EndUpdate()
+            If blnBar = True Then _statusLabel.Visible = False : _loadProgressBar.Visible = False
+            Exit Sub
+        End If
         ' The loop runs only while at least 40 bytes remain. A shorter tail is never read as a
         ' record.
         Do Until _readPosition > _fileStream.Length - 40

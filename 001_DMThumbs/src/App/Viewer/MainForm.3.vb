@@ -57,7 +57,11 @@ Partial Public Class MainForm
         End If
         ReDim _entries(63)
         ABE.BeginUpdate()
-        If BW Then Exit Sub
+        If BW Then
+            ABE.EndUpdate()
+            If showProgress Then ABK.Visible = False : ABJ.Visible = False
+            Exit Sub
+        End If
         Do While FI <= _fileStream.Length - 40
             Dim hashValue As ULong
             hashValue = BL(offset) + (CULng(BL(offset + 1)) << 8) + (CULng(BL(offset + 2)) << 16) _
@@ -414,6 +418,7 @@ Partial Public Class MainForm
         ReDim BL(65535)
         readSize = _fileStream.Read(BL, 0, 65536)
         If readSize < 65536 Then ReDim Preserve BL(readSize - 1)
+        If readSize < 24 Then Call ClearState() : Exit Sub
         If BL(0) <> 67 Or BL(1) <> 77 Or BL(2) <> 77 Or BL(3) <> 77 Then
             ' If we didn't encounter a "CMMM" data block, that means we have
             ' an invalid '.dbs' file.
@@ -483,6 +488,7 @@ Partial Public Class MainForm
             If entryIndex > _secondaryEntries.Length - 1 Then
                 ReDim Preserve _secondaryEntries(_secondaryEntries.Length - 1 + 64)
             End If
+            retried = False
             Do
                 parsed = ParseDirectoryEntry(BL, offset, FI, _secondaryEntries(entryIndex))
                 If parsed Then

@@ -337,15 +337,14 @@ Partial Public Class MainForm
 
         Next
 
-        ' Each 3-byte group (x, y, z) becomes (z, x, y) across the whole buffer, padding included,
+        ' Each 3-byte group (x, y, z) becomes (z, y, x) across the whole buffer, padding included,
         ' without regard to row ends. Only the plain layout is rearranged; the split layout is
         ' flipped vertically instead.
         If Not SplitImage Then
           For jj = 0 To UBound(bDWMF_Data) - 2 Step 3
             bytCpp = bDWMF_Data(jj)
             bDWMF_Data(jj) = bDWMF_Data(jj + 2)
-            bDWMF_Data(jj + 2) = bDWMF_Data(jj + 1)
-            bDWMF_Data(jj + 1) = bytCpp
+            bDWMF_Data(jj + 2) = bytCpp
           Next jj
         Else
           ' jj counts bytes from 1. Every fourth byte (jj Mod 4 = 0) is dropped and the rest are
@@ -396,7 +395,7 @@ Partial Public Class MainForm
         tmpbd1(28) = 24
 
         'lengte bestand
-        Helpers.SetLong(bDWMF_Data.Length - 1 + 1, tmpbd1(5), tmpbd1(4), tmpbd1(3), tmpbd1(2))
+        Helpers.SetLong(bDWMF_Data.Length - 1 + 1, tmpbd1(37), tmpbd1(36), tmpbd1(35), tmpbd1(34))
 
         Array.Copy(bDWMF_Data, 0, tmpbd1, 54, (bDWMF_Data.Length - 1 + 1))
         ' tmpBD receives the whole built BMP file, header included, not the raw cache bytes.
@@ -654,8 +653,6 @@ Partial Public Class MainForm
       ' buffer.
       ReDim an(0)
       Dim functi As Image = Image.FromStream(str1, True, True)
-      str1.Close()
-      str1.Dispose()
       Return functi
     Catch ex As Exception
       Return Nothing
@@ -712,8 +709,6 @@ Partial Public Class MainForm
       Dim str1 As New IO.MemoryStream(an)
       ReDim an(0)
       Dim functi As Image = Image.FromStream(str1, True, True)
-      str1.Close()
-      str1.Dispose()
       Return functi
     Catch ex As Exception
       Return Nothing

@@ -418,8 +418,8 @@ Partial Public Class MainForm
 
     Private Sub ShowContextMenu(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
-        ' The menu follows the ButtonsSwapped setting: the right button normally, the left when
-        ' the buttons are swapped.
+        ' e.Button already names the logical button, so the menu opens on the right (secondary)
+        ' button whether or not the buttons are swapped.
         If My.Computer.Mouse.ButtonsSwapped = False Then
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 ' The menu opens only while a file is loaded, which is when _filePath is not
@@ -430,7 +430,7 @@ Partial Public Class MainForm
                 End If
             End If
         Else
-            If e.Button = Windows.Forms.MouseButtons.Left Then
+            If e.Button = Windows.Forms.MouseButtons.Right Then
                 If Not _filePath = Helpers.DecodeString("") Then
                     UpdateActionButtons()
                     Me._itemContextMenu.Show(CType(Me._thumbListView, System.Windows.Forms.Control), e.Location)
@@ -697,26 +697,26 @@ Partial Public Class MainForm
 
                         If bbuf(0) = 67 And bbuf(1) = 77 And bbuf(2) = 77 And bbuf(3) = 77 Then
 
-                            If _cacheRadioButton1.Checked = True Then
+                            If _cacheRadioButton1.Checked = True And Not (_entries(Helpers.SelectedIndex).Offset1 = Integer.MaxValue) Then
 
                                 If _useAlternateDecoder = False Then
                                     flg = ParseDirectoryEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset1, t)
                                 Else
                                     flg = ParseShortEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset1, t)
                                 End If
-                            ElseIf _cacheRadioButton2.Checked = True Then
+                            ElseIf _cacheRadioButton2.Checked = True And Not (_entries(Helpers.SelectedIndex).Offset2 = Integer.MaxValue) Then
                                 If _useAlternateDecoder = False Then
                                     flg = ParseDirectoryEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset2, t)
                                 Else
                                     flg = ParseShortEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset2, t)
                                 End If
-                            ElseIf _cacheRadioButton3.Checked = True Then
+                            ElseIf _cacheRadioButton3.Checked = True And Not (_entries(Helpers.SelectedIndex).Offset3 = Integer.MaxValue) Then
                                 If _useAlternateDecoder = False Then
                                     flg = ParseDirectoryEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset3, t)
                                 Else
                                     flg = ParseShortEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset3, t)
                                 End If
-                            ElseIf _cacheRadioButton4.Checked = True Then
+                            ElseIf _cacheRadioButton4.Checked = True And Not (_entries(Helpers.SelectedIndex).Offset4 = Integer.MaxValue) Then
                                 If _useAlternateDecoder = False Then
                                     flg = ParseDirectoryEntry(CType(bbuf, Byte()), 0, _entries(Helpers.SelectedIndex).Offset4, t)
                                 Else

@@ -210,6 +210,9 @@ Partial Public Class MainForm
         If previewPictureBox.Image.Width > previewPanel.Width Then ShowV = True
         Dim ShowH As Boolean
         If previewPictureBox.Image.Height > previewPanel.Height Then ShowH = True
+        ' The transition branches below test the bars as they were before this layout shows or hides them.
+        Dim blnWasH As Boolean = horizontalScrollBar.Visible
+        Dim blnWasV As Boolean = verticalScrollBar.Visible
 
         If ShowV = True And ShowH = True Then
 
@@ -235,7 +238,7 @@ Partial Public Class MainForm
                 ' image in a 418-pixel panel (400 visible) gives (800 - 400) / 2 = 200.
                 yChange = CInt((previewPictureBox.Image.Height - (previewPanel.Height - 18)) / 2) 'Centre
                 xChange = CInt((previewPictureBox.Image.Width - (previewPanel.Width - 18)) / 2)
-            ElseIf horizontalScrollBar.Visible = False And verticalScrollBar.Visible = True Then
+            ElseIf blnWasH = False And blnWasV = True Then
 
                 previewPictureBox.Left = 0
                 ' A positive difference means the image bottom sits above the horizontal bar and
@@ -255,7 +258,7 @@ Partial Public Class MainForm
 
                 horizontalScrollBar.Value = 0
                 verticalScrollBar.Value = 0
-            ElseIf horizontalScrollBar.Visible = True And verticalScrollBar.Visible = False Then
+            ElseIf blnWasH = True And blnWasV = False Then
 
                 previewPictureBox.Top = 0
                 Dim xDiff As Integer = verticalScrollBar.Left - (previewPictureBox.Left + previewPictureBox.Width)
@@ -313,7 +316,7 @@ Partial Public Class MainForm
                 Dim nTest As Integer = (previewPanel.Height - 18) - previewPictureBox.Image.Height
                 previewPictureBox.Top = CInt(nTest / 2)
                 xChange = CInt((previewPictureBox.Width - previewPanel.Width) / 2)
-            ElseIf horizontalScrollBar.Visible = True And verticalScrollBar.Visible = True Then
+            ElseIf blnWasH = True And blnWasV = True Then
 
                 Dim yDiff As Integer = previewPanel.Width - (previewPictureBox.Left + previewPictureBox.Width)
                 If yDiff > 0 Then
@@ -327,7 +330,7 @@ Partial Public Class MainForm
                 Dim nTest As Integer = (previewPanel.Height - 18) - previewPictureBox.Image.Height
                 previewPictureBox.Top = CInt(nTest / 2)
 
-            ElseIf horizontalScrollBar.Visible = False And verticalScrollBar.Visible = True Then
+            ElseIf blnWasH = False And blnWasV = True Then
 
                 horizontalScrollBar.Value = 0
                 horizontalScrollBar.Visible = True
@@ -369,7 +372,7 @@ Partial Public Class MainForm
                 previewPictureBox.Left = CInt(nTest / 2)
                 nTest = previewPictureBox.Image.Height - previewPanel.Height
                 yChange = CInt(nTest / 2)
-            ElseIf (verticalScrollBar.Visible = True And horizontalScrollBar.Visible = True) Then
+            ElseIf (blnWasV = True And blnWasH = True) Then
 
                 Dim yDiff As Integer = previewPanel.Height - (previewPictureBox.Top + previewPictureBox.Height)
                 If yDiff > 0 Then
@@ -381,7 +384,7 @@ Partial Public Class MainForm
                 verticalScrollBar.Value = 0
                 Dim nTest As Integer = (previewPanel.Width - 18) - previewPictureBox.Width
                 previewPictureBox.Left = CInt(nTest / 2)
-            ElseIf verticalScrollBar.Visible = False And horizontalScrollBar.Visible = True Then
+            ElseIf blnWasV = False And blnWasH = True Then
 
                 verticalScrollBar.Value = 0
                 Dim nTest As Integer = (previewPanel.Width - 18) - previewPictureBox.Image.Width

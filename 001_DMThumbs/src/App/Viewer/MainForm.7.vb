@@ -1025,8 +1025,8 @@ Partial Public Class MainForm
 
         End If
 
-        ' With swapped buttons the primary button is the right one, so dragging always follows the
-        ' primary button.
+        ' e.Button already names the logical button, so with swapped buttons too the left
+        ' (primary) one drags.
         If My.Computer.Mouse.ButtonsSwapped = False Then
 
             If e.Button = MouseButtons.Left Then
@@ -1042,7 +1042,7 @@ Partial Public Class MainForm
 
         Else
 
-            If e.Button = MouseButtons.Right Then
+            If e.Button = MouseButtons.Left Then
                 If _horizontalScrollBar.Visible = True Then
                     _dragHorizontal = True
                     _dragStartX = e.Location.X

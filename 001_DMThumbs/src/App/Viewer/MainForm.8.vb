@@ -57,9 +57,9 @@ Partial Public Class MainForm
 
             If _vScrollBar.Visible = True Then
                 ' 18 is taken off while the other scroll bar is shown.
-                W = _picturePanel.Height - 18
+                W = _picturePanel.Width - 18
             Else
-                W = _picturePanel.Height
+                W = _picturePanel.Width
             End If
 
             ' Moves only when the picture is not already at that end, so further moves at a limit
@@ -92,9 +92,9 @@ Partial Public Class MainForm
             Y = _dragStartY - e.Location.Y
 
             If _hScrollBar.Visible = True Then
-                H = _picturePanel.Width - 18
+                H = _picturePanel.Height - 18
             Else
-                H = _picturePanel.Width
+                H = _picturePanel.Height
             End If
 
             ' Same clamping as the horizontal case, with the limit at the bottom and 0 at the top.
@@ -144,11 +144,11 @@ Partial Public Class MainForm
             End If
 
         Else
-            If e.Button = Windows.Forms.MouseButtons.Right Then
+            If e.Button = Windows.Forms.MouseButtons.Left Then
                 _isDraggingX = False
                 _isDraggingY = False
 
-            ElseIf e.Button = Windows.Forms.MouseButtons.Left Then
+            ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                 If _pictureBox.Image IsNot Nothing Then
                     UpdateNavButtonStates()
                     _imageMenu.Show(_pictureBox, e.Location)
@@ -800,7 +800,7 @@ Partial Public Class MainForm
             End If
 
         Else
-            If e.Button = Windows.Forms.MouseButtons.Left Then
+            If e.Button = Windows.Forms.MouseButtons.Right Then
                 SetReportMode(True)
                 _reportMenu.Show(_reportListView, e.Location)
             End If

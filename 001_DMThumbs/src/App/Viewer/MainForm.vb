@@ -521,7 +521,11 @@ Partial Public Class MainForm
         '* Validate access to the file
         If My.Computer.FileSystem.FileExists(_filePath) Then
             '* Attempt to open the file for reading
-            _fileStream = New FileStream(_filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            Try
+                _fileStream = New FileStream(_filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            Catch
+                _fileStream = Nothing
+            End Try
             If _fileStream Is Nothing Then
                 Helpers.ShowError(("x20>2IF1DM4BP;IJHLVKMCMIOI^XMKbNRVPg") & _filePath & ("/"), ("Uy""w3`)w 8^1204"), Me.Handle, ("Ptxr.T'(&*"))
                 _filePath = ("")
