@@ -163,6 +163,42 @@ Public Class CacheFileTests
         End Try
     End Sub
 
+    ''' <summary>A 96 size file of count entries of size bytes each (name of nameChars characters, a 32 x 32 JPEG and
+    ''' zeros as data), laid out as CacheFiles writes them.</summary>
+    Private Function WriteSizeFile(ByVal count As Integer, ByVal nameChars As Integer, ByVal size As Integer) As String
+        Dim file As String = Path.Combine(NewDir(), "t_96.db")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Using w As New BinaryWriter(IO.File.Create(file))
+            w.Write(&H4D4D4D43) : w.Write(20) : w.Write(1) : w.Write(0) : w.Write(0) : w.Write(count)
+            For i As Integer = 0 To count - 1
+                Dim name() As Byte = Text.Encoding.Unicode.GetBytes(CacheFiles.EntryName(i).PadRight(nameChars, "x"c))
+                Dim data(size - 56 - name.Length - 1) As Byte
+                CacheFiles.ImageBytes(i, 32).CopyTo(data, 0)
+                w.Write(&H4D4D4D43) : w.Write(size) : w.Write(CacheFiles.Hash(i))
+                w.Write(Text.Encoding.Unicode.GetBytes("jpg")) : w.Write(CShort(0))
+                w.Write(name.Length) : w.Write(0) : w.Write(data.Length) : w.Write(0) : w.Write(0L) : w.Write(0L)
+                w.Write(name) : w.Write(data)
+            Next
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>The 64 KB read buffer: entries whose names cross its end (one in each buffer here) are read again from
+    ''' their start, and a file over 21 MB with 200 entries counts its progress past Integer range.</summary>
+    <Theory>
+    <InlineData(120, 40, 1768)>
+    <InlineData(200, 8, 110000)>
+    Public Sub SizeFileEntriesAcrossBufferEndsAreAllListed(ByVal count As Integer, ByVal nameChars As Integer, ByVal size As Integer)
+        Dim f = Open(WriteSizeFile(count, nameChars, size))
+        Try
+            Assert.Empty(shown)
+            Assert.Equal(count, f.lvwCacheDetails.Items.Count)
+            Assert.Equal(Hex(CacheFiles.Hash(count - 1)), f.lvwCacheDetails.Items(count - 1).Text)
+        Finally
+            Done(f)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub IndexWithoutCompanionsListsEntriesWithoutThumbnails()
         Dim dir As String = NewDir()
@@ -220,6 +256,19 @@ Public Class CacheFileTests
         f = Open(other)
         Try
             Assert.Equal({""}, shown)
+            Assert.Equal(0, f.lvwCacheDetails.Items.Count)
+            Assert.False(f.TS1.Btn1Close.Enabled)
+        Finally
+            Done(f)
+        End Try
+        ' a file another program holds locked: the code's open error with its name, nothing loaded
+        shown.Clear()
+        Using held As New FileStream(idx, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            f = Open(idx)
+        End Using
+        Try
+            Assert.Single(shown)
+            Assert.StartsWith(idx & ".", shown(0))
             Assert.Equal(0, f.lvwCacheDetails.Items.Count)
             Assert.False(f.TS1.Btn1Close.Enabled)
         Finally

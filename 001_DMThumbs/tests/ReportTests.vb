@@ -294,6 +294,13 @@ Public Class ReportTests
             Assert.True(store.arl(""))
             Assert.Equal(0, store.aqo())
             store.arn()
+            Finish(f)
+
+            f = StartWith(idx)                                   ' the store is gone when a report is selected
+            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+            File.Delete(Path.Combine(dir, "data", "dmthreps.gdb"))
+            Reselect(f)
+            Assert.Equal(0, f.lvwReports.Items.Count)
         Finally
             Finish(f)
         End Try

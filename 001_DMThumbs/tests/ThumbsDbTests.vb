@@ -17,8 +17,10 @@ Public Class ThumbsDbTests
     End Function
 
     ''' <summary>Writes a Thumbs.db: streams names(i) in layout B (12-byte header, JPEG from +12); stream 0 is a big
-    ''' red JPEG, the others small blue ones (mini stream); a Catalog naming item k "img<k>.jpg" at Stamp + k hours.</summary>
-    Private Shared Function WriteDb(ByVal dir As String, ByVal names() As String, Optional ByVal ver As OpenMcdf.Version = OpenMcdf.Version.V3) As String
+    ''' red JPEG, the others small blue ones (mini stream); a Catalog naming item k "img<k>.jpg" at Stamp + k hours.
+    ''' With dib, stream 0 is instead a 40 x 40 bitmap in the 24-bit layout (header 24, width at 12, height at 16, pixel
+    ''' bytes at 20, rows from 28), each pixel stored R, G, B = 200, 40, 0.</summary>
+    Private Shared Function WriteDb(ByVal dir As String, ByVal names() As String, Optional ByVal ver As OpenMcdf.Version = OpenMcdf.Version.V3, Optional ByVal dib As Boolean = False) As String
         Directory.CreateDirectory(dir)
         Dim file As String = Path.Combine(dir, "Thumbs.db")
         Dim cat As New MemoryStream, bw As New BinaryWriter(cat)
@@ -27,8 +29,18 @@ Public Class ThumbsDbTests
             For i As Integer = 0 To names.Length - 1
                 Dim img() As Byte = If(i = 0, Jpeg(200, 150, Color.FromArgb(190, 0, 0), 60), Jpeg(16, 12, Color.Blue, 1))
                 Using s = root.CreateStream(names(i))
-                    s.Write(BitConverter.GetBytes(12), 0, 4) : s.Write(BitConverter.GetBytes(1), 0, 4)
-                    s.Write(BitConverter.GetBytes(img.Length), 0, 4) : s.Write(img, 0, img.Length)
+                    If dib AndAlso i = 0 Then
+                        Dim head(27) As Byte, pixels(40 * 40 * 3 - 1) As Byte
+                        head(0) = 24 : head(12) = 40 : head(16) = 40
+                        BitConverter.GetBytes(pixels.Length).CopyTo(head, 20)
+                        For p As Integer = 0 To pixels.Length - 1 Step 3
+                            pixels(p) = 200 : pixels(p + 1) = 40
+                        Next
+                        s.Write(head, 0, 28) : s.Write(pixels, 0, pixels.Length)
+                    Else
+                        s.Write(BitConverter.GetBytes(12), 0, 4) : s.Write(BitConverter.GetBytes(1), 0, 4)
+                        s.Write(BitConverter.GetBytes(img.Length), 0, 4) : s.Write(img, 0, img.Length)
+                    End If
                 End Using
                 Dim name() As Byte = Text.Encoding.Unicode.GetBytes("img" & (i + 1) & ".jpg" & ChrW(0))
                 bw.Write(16 + name.Length + 4) : bw.Write(i + 1) : bw.Write(Stamp.AddHours(i + 1).ToFileTime()) : bw.Write(name) : bw.Write(0)
@@ -131,6 +143,20 @@ Public Class ThumbsDbTests
                 Assert.Equal({"img1.jpg", "img2.jpg", "img3.jpg"}, f.lvwCacheThumbs.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                 Assert.True(CentrePixel(f, "th2").B > 150)
             End If
+        Finally
+            Cleanup(f, dir)
+        End Try
+    End Sub
+
+    ''' <summary>Renumbered names let the readers take the bitmap layout: its R and B bytes are swapped, G stays.</summary>
+    <Fact>
+    Public Sub BitmapThumbnailKeepsItsColours()
+        Dim dir As String = NewDir()
+        Dim shown As New List(Of String), f = Open(WriteDb(dir, {"10", "20", "30"}, dib:=True), shown)
+        Try
+            Assert.Equal(3, f.lvwCacheDetails.Items.Count)
+            Dim c As Color = CentrePixel(f, "th0")
+            Assert.True(c.R > 150 AndAlso c.G < 100 AndAlso c.B < 60, c.ToString)
         Finally
             Cleanup(f, dir)
         End Try

@@ -119,7 +119,7 @@ Imports Microsoft.Win32
                 My.Computer.FileSystem.CreateDirectory(szAppd)
                 My.Application.DoEvents()
             End If
-            My.Computer.FileSystem.MoveFile(szLicFile, szLicTarget)
+            My.Computer.FileSystem.MoveFile(szLicFile, szLicTarget, True)
         End If
         ' Opened writable and created when missing, so the values below always have a key to go
         ' into.
@@ -235,7 +235,7 @@ Imports Microsoft.Win32
             Dim CoReg As Microsoft.Win32.RegistryKey = Nothing
             Dim UserReg As Microsoft.Win32.RegistryKey = Nothing
             CoReg = Microsoft.Win32.Registry.CurrentUser
-            CoReg.DeleteSubKey("Software\Tortetro\Temp", True)
+            CoReg.DeleteSubKey("Software\Tortetro\Temp", False)
             UserReg = Microsoft.Win32.Registry.CurrentUser
             UserReg = UserReg.OpenSubKey("Software\Tortetro", True)
             If Not UserReg Is Nothing Then

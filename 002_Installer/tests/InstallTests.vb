@@ -23,9 +23,11 @@ Public Class InstallTests
         If present Then Assert.Equal(Link("DM Thumbs 2.3"), File.ReadAllLines(Programs & "DM Thumbs 2.3.lnk"))
     End Sub
 
-    <Theory, InlineData(False), InlineData(True)>
-    Public Sub LicenceMovedToDataFolder(appdPresent As Boolean)
+    ''' <summary>On a reinstall a licence from the earlier install is already in the data folder: the new one replaces it.</summary>
+    <Theory, InlineData(False, False), InlineData(True, False), InlineData(True, True)>
+    Public Sub LicenceMovedToDataFolder(appdPresent As Boolean, reinstall As Boolean)
         If appdPresent Then Directory.CreateDirectory(A)
+        If reinstall Then Directory.CreateDirectory(D) : File.WriteAllText(D & "licence.dat", "old")
         File.WriteAllText(S & "licence.dat", "lic")
         Assert.Equal(0, Install())
         Assert.Equal("lic", File.ReadAllText(D & "licence.dat"))

@@ -741,6 +741,7 @@ Partial Public Class frmMain
         Dim bm As New Bitmap(imX, imy)
         gr = Graphics.FromImage(bm)
         gr.DrawImage(g_Image, 0, 0, bm.Width, bm.Height)
+        gr.Dispose()
         picThumb.Image = bm
         UpDateThumbPos()
 

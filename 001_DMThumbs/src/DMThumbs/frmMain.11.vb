@@ -22,6 +22,7 @@ Partial Public Class frmMain
 
         ' Drawing into the full target rectangle stretches the source to the zoomed size.
         tmpMainGfx.DrawImage(biThumb.gSourceImg, 0, 0, tgMainImg.Width, tgMainImg.Height)
+        tmpMainGfx.Dispose()
         picThumb.Image = tgMainImg
     End Sub
 

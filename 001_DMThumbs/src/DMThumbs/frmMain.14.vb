@@ -135,6 +135,7 @@ Partial Public Class frmMain
 					outFile.Write(uz, 0, uz.Length)
 					outFile.Close()
 				Catch
+					If Not outFile Is Nothing Then outFile.Close()
 					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 				End Try
 			End If
@@ -199,6 +200,7 @@ Partial Public Class frmMain
 						alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 					End If
 				Catch
+					If Not outFile Is Nothing Then outFile.Close()
 					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 				End Try
 			End If

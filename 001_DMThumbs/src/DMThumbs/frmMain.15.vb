@@ -401,12 +401,14 @@ Partial Public Class frmMain
         If Trim(ReportPrefRef1) = "" Then
             ReportPrefRef1 = DecryptText("")
             txtPrefRef1.Text = DecryptText("")
+            objTempReport.Ref1Title = ReportPrefRef1
         Else
             objTempReport.Ref1Title = ReportPrefRef1
         End If
         If Trim(ReportPrefRef2) = "" Then
             ReportPrefRef2 = DecryptText("")
             txtPrefRef2.Text = DecryptText("")
+            objTempReport.Ref2Title = ReportPrefRef2
         Else
             objTempReport.Ref2Title = ReportPrefRef2
         End If
@@ -602,6 +604,8 @@ SkipReportFileTypeCheck:
         blnReportExists = objReportsCollection.CoreUpdateReportRecord(objCurrentReport)
         If blnReportExists = False Then
             ShowMessageBox(DecryptText(" 53A5LI4GP7ES>LMKOYTPECWMSMb\QOf^R^^be "), DecryptText(""), Me.Handle, DecryptText(""))
+            objReportsCollection.CoreCloseReportTable()
+            Exit Sub
         End If
 
         'close the report

@@ -93,6 +93,9 @@ Partial Public Class frmMain
                 End If
             ElseIf Me.listOfIDX = ListSource.ThumbCache And Me.lvwCacheThumbs.SelectedItems.Count = 1 Then
                 ok2add = DirInfo.AddFileToReport(selectedFile)
+            Else
+                cleanFilename = False
+                Continue For
             End If
             If Not ok2add Then
                 If DirInfo.InternalError = cDirectoryInfo.ErrorNumbers.ERR_NUM_CLEAN_DIR_VAL Then
@@ -669,7 +672,7 @@ Partial Public Class frmMain
         Dim currentUserKey As RegistryKey = My.Computer.Registry.CurrentUser
         regKey = currentUserKey.OpenSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True)
         If regKey Is Nothing Then
-            My.Computer.Registry.CurrentUser.CreateSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"))
+            My.Computer.Registry.CurrentUser.CreateSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr")).Close()
             regKey = currentUserKey.OpenSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True)
         End If
         Try
@@ -739,6 +742,7 @@ Partial Public Class frmMain
             chkAutoClose.Checked = PrefAutoClose
             PrefSearchFreespace = CBool(regKey.GetValue(getResourceString("bur)v![-!""1/!$'"), False))
             chkSearchFreespace.Checked = PrefSearchFreespace
+            regKey.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -748,7 +752,7 @@ Partial Public Class frmMain
         Dim currentUserKey As RegistryKey = My.Computer.Registry.CurrentUser
         regKey = currentUserKey.OpenSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True)
         If regKey Is Nothing Then
-            My.Computer.Registry.CurrentUser.CreateSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"))
+            regKey = My.Computer.Registry.CurrentUser.CreateSubKey(getResourceString("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"))
         End If
         Try
             If Trim(PrefRef1) = "" Then

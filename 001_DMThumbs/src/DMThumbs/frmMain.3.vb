@@ -198,6 +198,7 @@ Partial Public Class frmMain
         Dim RegistryKey_Path As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser
         RegistryKey_Name_Thumbs = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True) ' True to Open registry with right to read/write
         RegistryKey_Name_Page = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olo"), True)
+        If Not RegistryKey_Name_Page Is Nothing Then RegistryKey_Name_Page.Close()
 
         If Not RegistryKey_Name_Thumbs Is Nothing Then
             LastPage = CStr(RegistryKey_Name_Thumbs.GetValue(bi.alz("Xp(V!')r#$"), ""))

@@ -435,6 +435,7 @@ Partial Public Class frmMain
                     Try
                         entryDate = Date.FromFileTime(fileTime)
                     Catch
+                        entryDate = Nothing
                     End Try
                     item.SubItems.Add(entryDate.ToShortDateString)
                     item.SubItems.Add(entryDate.ToLongTimeString)

@@ -520,6 +520,7 @@ Partial Public Class frmMain
 
 
         If thumblength <= 0 Then
+            If bAlready = False Then fsx.Close()
             Return Nothing
         End If
 
@@ -528,6 +529,7 @@ Partial Public Class frmMain
 
         If bAlready = False Then
             If CInt(thumblength + thumboffset) > fsx.Length Then
+                fsx.Close()
                 Return Nothing
             End If
         Else
@@ -557,6 +559,7 @@ Partial Public Class frmMain
 
         Catch ex
 
+            If bAlready = False Then fsx.Close()
             Return Nothing
 
         End Try
@@ -594,6 +597,7 @@ Partial Public Class frmMain
 
 
         If thumblength <= 0 Then
+            If bAlready = False Then fsx.Close()
             Return Nothing
         End If
 
@@ -602,6 +606,7 @@ Partial Public Class frmMain
 
         If bAlready = False Then
             If CInt(thumblength + thumboffset) > fsx.Length Then
+                fsx.Close()
                 Return Nothing
             End If
         Else
@@ -633,6 +638,7 @@ Partial Public Class frmMain
 
         Catch ex
 
+            If bAlready = False Then fsx.Close()
             Return Nothing
 
         End Try

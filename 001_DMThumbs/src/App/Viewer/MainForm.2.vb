@@ -445,6 +445,7 @@ Partial Public Class MainForm
                     Try
                         dateTemp = DateTime.FromFileTime(lngDate).ToUniversalTime
                     Catch ex As Exception
+                        dateTemp = Nothing
                     End Try
                     lstItem.SubItems.Add(dateTemp.ToShortDateString)
                     lstItem.SubItems.Add(dateTemp.ToLongTimeString)

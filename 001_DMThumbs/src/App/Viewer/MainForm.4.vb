@@ -621,14 +621,18 @@ Partial Public Class MainForm
     End If
     'no file without size
     If iSize <= 0 Then
+      If Not blnConnected Then fsx.Close()
       Return Nothing
     End If
 
     'no overlap please
-    If iOffset < 0 Then Return Nothing
+    If iOffset < 0 Then
+      If Not blnConnected Then fsx.Close()
+      Return Nothing
+    End If
     If Not blnConnected Then
       ' CLng keeps iSize + iOffset from overflowing Integer near 2 GB.
-      If CLng(iSize) + iOffset > fsx.Length Then Return Nothing
+      If CLng(iSize) + iOffset > fsx.Length Then fsx.Close() : Return Nothing
     Else
       If CLng(iSize) + iOffset > fsin.Length Then Return Nothing
     End If
@@ -655,6 +659,7 @@ Partial Public Class MainForm
       Dim functi As Image = Image.FromStream(str1, True, True)
       Return functi
     Catch ex As Exception
+      If Not blnConnected Then fsx.Close()
       Return Nothing
     End Try
   End Function
@@ -680,13 +685,17 @@ Partial Public Class MainForm
     End If
     'no file without size
     If iSize <= 0 Then
+      If Not blnConnected Then fsx.Close()
       Return Nothing
     End If
 
     'no overlap please
-    If iOffset < 0 Then Return Nothing
+    If iOffset < 0 Then
+      If Not blnConnected Then fsx.Close()
+      Return Nothing
+    End If
     If Not blnConnected Then
-      If CLng(iSize) + iOffset > fsx.Length Then Return Nothing
+      If CLng(iSize) + iOffset > fsx.Length Then fsx.Close() : Return Nothing
     Else
       If CLng(iSize) + iOffset > fsin.Length Then Return Nothing
     End If
@@ -711,6 +720,7 @@ Partial Public Class MainForm
       Dim functi As Image = Image.FromStream(str1, True, True)
       Return functi
     Catch ex As Exception
+      If Not blnConnected Then fsx.Close()
       Return Nothing
     End Try
   End Function

@@ -249,7 +249,7 @@ Partial Public Class MainForm
 
                         ' LoadImageFromFile reads through fs, so fs is closed only after this
                         ' call.
-                        Helpers.CurrentImage = LoadImageFromFile(source, t.DataSize, t.DataOffset, fs)
+                        Helpers.CurrentImage = LoadImageFromFile(source, t.DataOffset, t.DataSize, fs)
 
                         If Helpers.CurrentImage Is Nothing Then
                             ' The label is assigned only when its text differs, so reselecting
@@ -349,7 +349,7 @@ Partial Public Class MainForm
 
                     ' This shared _fileStream is owned by the form and is not closed here.
                     ' ClearState closes it when the state is cleared.
-                    Helpers.CurrentImage = LoadImageFromFile(Helpers.DecodeString(""), _secondaryEntries(Helpers.SelectedIndex).DataSize, _secondaryEntries(Helpers.SelectedIndex).DataOffset, _fileStream)
+                    Helpers.CurrentImage = LoadImageFromFile(Helpers.DecodeString(""), _secondaryEntries(Helpers.SelectedIndex).DataOffset, _secondaryEntries(Helpers.SelectedIndex).DataSize, _fileStream)
 
                     If Helpers.CurrentImage Is Nothing Then
                         If Not _statusLabel.Text = Helpers.DecodeString("i!)#""4&&>s-;4*Di0@.7;C") Then _statusLabel.Text = Helpers.DecodeString("i!)#""4&&>s-;4*Di0@.7;C")

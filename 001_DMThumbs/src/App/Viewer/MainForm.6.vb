@@ -96,6 +96,7 @@ Partial Public Class MainForm
         g = Graphics.FromImage(l)
 
         g.DrawImage(Helpers.CurrentImage, 0, 0, l.Width, l.Height)
+        g.Dispose()
 
         previewPictureBox.Image = l
 
@@ -127,6 +128,7 @@ Partial Public Class MainForm
         g = Graphics.FromImage(l)
 
         g.DrawImage(Helpers.CurrentImage, 0, 0, l.Width, l.Height)
+        g.Dispose()
 
         previewPictureBox.Image = l
 
@@ -685,7 +687,7 @@ Partial Public Class MainForm
                         End If
 
                         'decode bitmap
-                        Helpers.CurrentImage = LoadImageFromFile(StrCacheDB, TempT.ImageLength, TempT.ImageOffset, fs2)
+                        Helpers.CurrentImage = LoadImageFromFile(StrCacheDB, TempT.ImageOffset, TempT.ImageLength, fs2)
 
                         If Helpers.CurrentImage Is Nothing Then
 
@@ -790,7 +792,7 @@ Partial Public Class MainForm
                 ' Here the image is read from the already open _fileStream using
                 ' _secondaryEntries, so SelectedIndex must index that array. No signature check or
                 ' entry parse is done.
-                Helpers.CurrentImage = LoadImageFromFile(Helpers.DecodeString(""), _secondaryEntries(Helpers.SelectedIndex).ImageLength, _secondaryEntries(Helpers.SelectedIndex).ImageOffset, _fileStream)
+                Helpers.CurrentImage = LoadImageFromFile(Helpers.DecodeString(""), _secondaryEntries(Helpers.SelectedIndex).ImageOffset, _secondaryEntries(Helpers.SelectedIndex).ImageLength, _fileStream)
 
                 If Helpers.CurrentImage Is Nothing Then
                     If Me.statusLabel.Text <> Helpers.DecodeString("i!)#""4&&>s-;4*Di0@.7;C") Then

@@ -410,6 +410,7 @@ Partial Public Class MainForm
                     fsMem.Write(ImageBytes, 0, ImageBytes.Length)
                     fsMem.Close()
                 Catch
+                    If fsMem IsNot Nothing Then fsMem.Close()
                     ShowMessage(DecodeText("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), DecodeText("MW+`u(!r)"), Me.Handle, DecodeText("Uy""w3gv1!8^1204"))
                 End Try
 
@@ -501,6 +502,8 @@ Partial Public Class MainForm
                     End If
 
                 Catch
+                    If fsMem IsNot Nothing Then fsMem.Close()
+                    If msTemp IsNot Nothing Then msTemp.Close()
                     ShowMessage(DecodeText("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), DecodeText("MW+`u(!r)"), Me.Handle, DecodeText("Uy""w3gv1!8^1204"))
                 End Try
 
