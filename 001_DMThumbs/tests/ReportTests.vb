@@ -306,6 +306,24 @@ Public Class ReportTests
         End Try
     End Sub
 
+    ''' <summary>Thumbs.db pictures in the 28-byte layout, from regular and from mini sectors, go to the decoder.</summary>
+    <Fact>
+    Public Sub ThumbsDbThumbnailsOfTheBareJpegLayoutAreAdded()
+        Dim f = StartWith(ThumbsDbTests.WriteDb(Path.Combine(dir, "t"), {"1", "2", "3"}, bare:=True))
+        Try
+            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+            For Each n In {0, 1, 2}
+                f.lvwCacheThumbs.Items(n).Selected = True
+            Next
+            Application.DoEvents()
+            Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+            Reselect(f)
+            Assert.Equal({"200 x 150", "16 x 12", "200 x 150"}, Cells(f, 5))
+        Finally
+            Finish(f)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ThumbnailsKeptAsFilesThatAreGoneAreReported()
         Dim f = StartWith(CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), 2))

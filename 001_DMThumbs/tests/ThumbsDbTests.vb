@@ -19,8 +19,10 @@ Public Class ThumbsDbTests
     ''' <summary>Writes a Thumbs.db: streams names(i) in layout B (12-byte header, JPEG from +12); stream 0 is a big
     ''' red JPEG, the others small blue ones (mini stream); a Catalog naming item k "img<k>.jpg" at Stamp + k hours.
     ''' With dib, stream 0 is instead a 40 x 40 bitmap in the 24-bit layout (header 24, width at 12, height at 16, pixel
-    ''' bytes at 20, rows from 28), each pixel stored R, G, B = 200, 40, 0.</summary>
-    Private Shared Function WriteDb(ByVal dir As String, ByVal names() As String, Optional ByVal ver As OpenMcdf.Version = OpenMcdf.Version.V3, Optional ByVal dib As Boolean = False) As String
+    ''' bytes at 20, rows from 28), each pixel stored R, G, B = 200, 40, 0. With bare, every stream holds its JPEG in the
+    ''' 28-byte layout (length at 16, width at 20, height at 24), without the segments before its frame header, and
+    ''' stream 2 is big as well.</summary>
+    Friend Shared Function WriteDb(ByVal dir As String, ByVal names() As String, Optional ByVal ver As OpenMcdf.Version = OpenMcdf.Version.V3, Optional ByVal dib As Boolean = False, Optional ByVal bare As Boolean = False) As String
         Directory.CreateDirectory(dir)
         Dim file As String = Path.Combine(dir, "Thumbs.db")
         Dim cat As New MemoryStream, bw As New BinaryWriter(cat)
@@ -37,6 +39,18 @@ Public Class ThumbsDbTests
                             pixels(p) = 200 : pixels(p + 1) = 40
                         Next
                         s.Write(head, 0, 28) : s.Write(pixels, 0, pixels.Length)
+                    ElseIf bare Then
+                        If i = 2 Then img = Jpeg(200, 150, Color.FromArgb(190, 0, 0), 60)
+                        Dim pos As Integer = 2
+                        Do While img(pos + 1) <> &HC0
+                            pos += 2 + img(pos + 2) * 256 + img(pos + 3)
+                        Loop
+                        img = New Byte() {&HFF, &HD8}.Concat(img.Skip(pos)).ToArray()
+                        Dim head(27) As Byte
+                        Dim size As Size = If(i Mod 2 = 0, New Size(200, 150), New Size(16, 12))
+                        BitConverter.GetBytes(img.Length).CopyTo(head, 16)
+                        BitConverter.GetBytes(size.Width).CopyTo(head, 20) : BitConverter.GetBytes(size.Height).CopyTo(head, 24)
+                        s.Write(head, 0, 28) : s.Write(img, 0, img.Length)
                     Else
                         s.Write(BitConverter.GetBytes(12), 0, 4) : s.Write(BitConverter.GetBytes(1), 0, 4)
                         s.Write(BitConverter.GetBytes(img.Length), 0, 4) : s.Write(img, 0, img.Length)
