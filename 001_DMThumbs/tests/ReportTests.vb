@@ -68,6 +68,16 @@ Public Class ReportTests
         bi.LastRunInfo = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro\DM Thumbs\2.3")
     End Sub
 
+    ''' <summary>Creates the open file's report and adds the thumbnails items to it in one selection.</summary>
+    Private Shared Sub AddToNewReport(ByVal f As frmMain, ParamArray items() As Integer)
+        Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
+        For Each n In items
+            f.lvwCacheThumbs.Items(n).Selected = True
+        Next
+        Application.DoEvents()
+        Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+    End Sub
+
     Private Shared Function Cells(ByVal f As frmMain, ByVal col As Integer) As String()
         Return f.dgv1.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(col).Value)).ToArray()
     End Function
@@ -191,13 +201,8 @@ Public Class ReportTests
     Public Sub TrialEntryAddedInASelectionGetsNoPicture()
         Dim f = StartWith(CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), 20))
         Try
-            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
             Assert.Equal("RJKK", f.lvwCacheThumbs.Items(6).Tag)
-            For Each n In {0, 1, 6}
-                f.lvwCacheThumbs.Items(n).Selected = True
-            Next
-            Application.DoEvents()
-            Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+            AddToNewReport(f, 0, 1, 6)
             Reselect(f)
             Assert.Equal({"pic0.jpg", "pic1.jpg", "pic6.jpg"}, Cells(f, 2))
             Assert.Equal({"256 x 256", "1024 x 1024", ""}, Cells(f, 5))    ' the first at the shown size
@@ -241,11 +246,7 @@ Public Class ReportTests
                 bi.PrefThumbsMode = mode
                 For Each cache In {a, b}                         ' B's entries have the hashes of A's: none is in B's report
                     If CStr(Program.Field(f, "p_FullPath")) <> cache Then OpenCache(f, cache)
-                    Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
-                    f.lvwCacheThumbs.Items(0).Selected = True
-                    f.lvwCacheThumbs.Items(1).Selected = True
-                    Application.DoEvents()
-                    Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+                    AddToNewReport(f, 0, 1)
                     Assert.Equal({"pic0.jpg", "pic1.jpg"}, Cells(f, 2))
                     Assert.Equal({"256 x 256", "1024 x 1024"}, Cells(f, 5))
                 Next
@@ -311,12 +312,7 @@ Public Class ReportTests
     Public Sub ThumbsDbThumbnailsOfTheBareJpegLayoutAreAdded()
         Dim f = StartWith(ThumbsDbTests.WriteDb(Path.Combine(dir, "t"), {"1", "2", "3"}, bare:=True))
         Try
-            Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
-            For Each n In {0, 1, 2}
-                f.lvwCacheThumbs.Items(n).Selected = True
-            Next
-            Application.DoEvents()
-            Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
+            AddToNewReport(f, 0, 1, 2)
             Reselect(f)
             Assert.Equal({"200 x 150", "16 x 12", "200 x 150"}, Cells(f, 5))
         Finally
