@@ -38,7 +38,7 @@ Module modGen
         Dim pszCollapsedControlText As String
         Dim hFooterIcon As IntPtr
         Dim pszFooter As String
-        Dim pfCallback As MyDelegate
+        Dim pfCallback As TaskDialogCallback
         Dim lpCallbackData As Long
         Dim cxWidth As UInt32
     End Structure
@@ -107,7 +107,7 @@ Module modGen
     ''' Signature for pfCallback. The delegate must stay referenced while the dialog is open, or the
     ''' collector may free it.
     ''' </summary>
-    Public Delegate Function MyDelegate(ByVal hWnd As IntPtr, ByVal uNotification As UInteger, ByVal wParam As Integer, ByVal lparam As Integer, _
+    Public Delegate Function TaskDialogCallback(ByVal hWnd As IntPtr, ByVal uNotification As UInteger, ByVal wParam As Integer, ByVal lparam As Integer, _
                                          ByVal dwRefData As IntPtr) As IntPtr
 
     ''' <summary>
@@ -174,7 +174,7 @@ Module modGen
             Return VISTA_DIALOG_RESPONSE.BUTTON_ERROR
         End If
         Dim vOut As Integer
-        Dim hr As Integer = Nothing
+        Dim hr As Integer
         Dim iconval As UInt32
         ' An unlisted icon value leaves iconval at 0, so no icon is shown.
         If iIcon = VISTA_ICONS.NO_ICON Then
