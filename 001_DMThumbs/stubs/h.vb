@@ -2,7 +2,7 @@
 ' It reads the same lookups (entry hash -> file name) from a plain text file: one per line, "<hash>" TAB "<file name>",
 ' the hash written as the open file's keys are (hex, as the entry list shows it); keys match without regard to case.
 Namespace DMThumbs
-Public Class h
+Public Class SearchIndexReader
 
     ''' <summary>What a key becomes when the file holds no entry for it.</summary>
     Private Const NoEntry As String = "\\NOENTRY"
@@ -10,7 +10,7 @@ Public Class h
     Private _map As Dictionary(Of String, String)
 
     ''' <summary>Opens the lookup file and reads its lookups.</summary>
-    Public Sub au(ByVal path As String)
+    Public Sub Open(ByVal path As String)
         _map = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         For Each line As String In System.IO.File.ReadAllLines(path)
             Dim tab As Integer = line.IndexOf(ControlChars.Tab)
@@ -23,7 +23,7 @@ Public Class h
     End Sub
 
     ''' <summary>Replaces each key by its file name, or by "\\NOENTRY" when there is none; stops when the dialog is cancelled.</summary>
-    Public Sub GetData(ByRef keys() As String, ByVal dlg As ae)
+    Public Sub GetData(ByRef keys() As String, ByVal dlg As ProgressDialog)
         Lookup(keys, dlg)
     End Sub
 
@@ -31,16 +31,16 @@ Public Class h
     ''' Second pass for the keys the first left unmapped (the database's free space). A text file has
     ''' no free space, so this reads the same lookups again.
     ''' </summary>
-    Public Sub ar(ByRef keys() As String, ByVal dlg As ae)
+    Public Sub GetDataFromFreeSpace(ByRef keys() As String, ByVal dlg As ProgressDialog)
         Lookup(keys, dlg)
     End Sub
 
     ''' <summary>Closes the lookup file.</summary>
-    Public Sub av()
+    Public Sub Close()
         _map = Nothing
     End Sub
 
-    Private Sub Lookup(ByVal keys() As String, ByVal dlg As ae)
+    Private Sub Lookup(ByVal keys() As String, ByVal dlg As ProgressDialog)
         If keys Is Nothing OrElse keys.Length = 0 Then Exit Sub
         dlg.gspb.Minimum = 0
         dlg.gspb.Maximum = keys.Length - 1

@@ -5,8 +5,8 @@ Public Class MapCopyExitTests
     Private ReadOnly boxes As Boxes
 
     Public Sub New()
-        bi.LastRunInfo = Path.Combine(dir, "data")
-        Directory.CreateDirectory(bi.LastRunInfo)
+        AppGlobals.LastRunInfo = Path.Combine(dir, "data")
+        Directory.CreateDirectory(AppGlobals.LastRunInfo)
         boxes = New Boxes(shown)
     End Sub
 
@@ -25,7 +25,7 @@ Public Class MapCopyExitTests
         GetType(frmMain).GetField("bgr", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, idx)
         GetType(frmMain).GetField("bgq", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, True)
         Program.Run(f, "tbStart")
-        WaitFor(Function() CStr(Program.Field(f, "p_MD5HashStr")) <> "" AndAlso Not CBool(Program.Field(f, "bgd")) AndAlso File.Exists(Path.Combine(bi.ux, "dmthreps.gdb")))
+        WaitFor(Function() CStr(Program.Field(f, "p_MD5HashStr")) <> "" AndAlso Not CBool(Program.Field(f, "bgd")) AndAlso File.Exists(Path.Combine(AppGlobals.AppDataFolder, "dmthreps.gdb")))
         Return f
     End Function
 
@@ -132,7 +132,7 @@ Public Class MapCopyExitTests
                                Next
                            End Sub
         Try
-            Assert.False(bi.vc)
+            Assert.False(AppGlobals.vc)
             Assert.False(f.TS1.btn1copy.Enabled)
             t.Start()
             Program.Run(f, "OpenReportsDatabase")
@@ -165,17 +165,17 @@ Public Class MapCopyExitTests
             Recheck(f)
             Assert.Single(shown)
             Assert.StartsWith("BL Ujxqgy", shown(0))
-            Assert.False(File.Exists(Path.Combine(bi.ux, "licence.dat")))
+            Assert.False(File.Exists(Path.Combine(AppGlobals.AppDataFolder, "licence.dat")))
 
             Dim block(89) As Byte
             For i As Integer = 0 To 89 : block(i) = 65 + i Mod 26 : Next
             block(50) = 48
-            File.WriteAllBytes(Path.Combine(bi.ux, "licence.dat"), block)
+            File.WriteAllBytes(Path.Combine(AppGlobals.AppDataFolder, "licence.dat"), block)
             Recheck(f)
             Assert.Single(shown)
             Assert.StartsWith("BL Ujxqgy", shown(0))
-            Assert.Equal(block, File.ReadAllBytes(Path.Combine(bi.ux, "licence.dat")))
-            Assert.False(bi.vc)
+            Assert.Equal(block, File.ReadAllBytes(Path.Combine(AppGlobals.AppDataFolder, "licence.dat")))
+            Assert.False(AppGlobals.vc)
             Assert.Equal(title, f.Text)
         Finally
             f.Close()

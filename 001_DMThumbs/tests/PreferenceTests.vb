@@ -42,9 +42,9 @@ Public Class PreferenceTests
             autoClose = Not f.chkAutoClose.Checked : f.chkAutoClose.Checked = autoClose
             freeSpace = Not f.chkSearchFreespace.Checked : f.chkSearchFreespace.Checked = freeSpace
             factor = If(f.UDPres.Value = 3.75D, 4D, 3.75D) : f.UDPres.Value = factor
-            openMode = If(bi.PrefOpenLocation = 2, 3, 2) : Pick(If(openMode = 2, f.radMyDocs, f.radLastPath))
-            saveMode = If(bi.PrefSaveLocation = 2, 3, 2) : Pick(If(saveMode = 2, f.radSaveMyDocs, f.radLastSavePath))
-            thumbsMode = If(bi.PrefThumbsMode = 2, 1, 2) : Pick(If(thumbsMode = 2, f.radThumbsSeparate, f.radThumbsStore))
+            openMode = If(AppGlobals.PrefOpenLocation = 2, 3, 2) : Pick(If(openMode = 2, f.radMyDocs, f.radLastPath))
+            saveMode = If(AppGlobals.PrefSaveLocation = 2, 3, 2) : Pick(If(saveMode = 2, f.radSaveMyDocs, f.radLastSavePath))
+            thumbsMode = If(AppGlobals.PrefThumbsMode = 2, 1, 2) : Pick(If(thumbsMode = 2, f.radThumbsSeparate, f.radThumbsStore))
             f.txtPrefPreparedBy.Text = "By " & stamp
             f.txtPrefSubject.Text = "Subject " & stamp
             f.txtPrefRef1.Text = "Case " & stamp
@@ -54,36 +54,36 @@ Public Class PreferenceTests
             ' used where the program reads them
             Assert.Equal(openMode, AppCore.OpenDirMode)
             Assert.Equal(openMode = 3, f.txtLastPath.Enabled)
-            Assert.Equal(saveMode, bi.wk)
-            Assert.Equal(thumbsMode, bi.ReportUserSettings)
-            Assert.Equal("By " & stamp, bi.ReportPreparedBy)
-            Assert.Equal("Subject " & stamp, bi.ReportSubject)
-            Assert.Equal("Case " & stamp, bi.ReportPrefRef1)
-            Assert.Equal(freeSpace, bi.wn)
+            Assert.Equal(saveMode, AppGlobals.SaveFolderMode)
+            Assert.Equal(thumbsMode, AppGlobals.ReportUserSettings)
+            Assert.Equal("By " & stamp, AppGlobals.ReportPreparedBy)
+            Assert.Equal("Subject " & stamp, AppGlobals.ReportSubject)
+            Assert.Equal("Case " & stamp, AppGlobals.ReportPrefRef1)
+            Assert.Equal(freeSpace, AppGlobals.SearchFreespace)
             Assert.Equal(zoom, f.UDPres.Enabled)
         Finally
             f.Close()
         End Try
         ' start again with other values in memory: LoadSettings brings back what SaveSettings kept
-        bi.PrefRef1 = "" : bi.PrefRef2 = "" : bi.PrefPreparedBy = "" : bi.PrefSubject = ""
-        bi.PrefShowZoom = Not zoom : bi.PrefZoomFactor = 2.5 : bi.PrefShowScrolls = Not scrolls
-        bi.PrefShowTData = Not tdata : bi.PrefShowComments = Not comments : bi.PrefAutoClose = Not autoClose
-        bi.PrefOpenLocation = 1 : bi.PrefSaveLocation = 1
+        AppGlobals.PrefRef1 = "" : AppGlobals.PrefRef2 = "" : AppGlobals.PrefPreparedBy = "" : AppGlobals.PrefSubject = ""
+        AppGlobals.PrefShowZoom = Not zoom : AppGlobals.PrefZoomFactor = 2.5 : AppGlobals.PrefShowScrolls = Not scrolls
+        AppGlobals.PrefShowTData = Not tdata : AppGlobals.PrefShowComments = Not comments : AppGlobals.PrefAutoClose = Not autoClose
+        AppGlobals.PrefOpenLocation = 1 : AppGlobals.PrefSaveLocation = 1
         f = Program.Start()
         Try
             Assert.Equal("By " & stamp, f.txtPrefPreparedBy.Text)
-            Assert.Equal("Subject " & stamp, bi.ReportSubject)
+            Assert.Equal("Subject " & stamp, AppGlobals.ReportSubject)
             Assert.Equal("Case " & stamp, f.txtPrefRef1.Text)
-            Assert.Equal("Exhibit " & stamp, bi.ReportPrefRef2)
+            Assert.Equal("Exhibit " & stamp, AppGlobals.ReportPrefRef2)
             Assert.False(f.btnUpdateReferences.Enabled)
             Assert.Equal(zoom, f.chkShowZoom.Checked)
             Assert.Equal(factor, f.UDPres.Value)
-            Assert.Equal(scrolls, bi.PrefShowScrolls)
+            Assert.Equal(scrolls, AppGlobals.PrefShowScrolls)
             Assert.Equal(tdata, f.chkShowTData.Checked)
             Assert.Equal(comments, f.chkShowComments.Checked)
             Assert.Equal(autoClose, f.chkAutoClose.Checked)
             Assert.Equal(openMode, AppCore.OpenDirMode)
-            Assert.Equal(saveMode, bi.wk)
+            Assert.Equal(saveMode, AppGlobals.SaveFolderMode)
         Finally
             f.Close()
         End Try
@@ -107,7 +107,7 @@ Public Class PreferenceTests
                 Assert.NotNull(TipOf(Sub() click(c)))
             Next
             ' the trial's registration notice closes the tip
-            Assert.EndsWith(vbCrLf & vbCrLf & bi.ye, TipOf(Sub() down(f.btnSave)))
+            Assert.EndsWith(vbCrLf & vbCrLf & AppGlobals.ye, TipOf(Sub() down(f.btnSave)))
             f.TS1.ourBtnHelp.PerformClick()
             Assert.NotSame(Cursors.Help, f.btnSave.Cursor)
             Assert.Null(TipOf(Sub() down(f.btnSave)))

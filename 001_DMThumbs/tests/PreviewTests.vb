@@ -95,7 +95,7 @@ Public Class PreviewTests
                 r.Checked = True
                 Application.DoEvents()
                 Assert.Equal(New Size(size, size), f.picThumb.Image.Size)
-                Assert.Equal(CacheFiles.ImageBytes(1, size), DMThumbs.bi.g_ImageBytes)
+                Assert.Equal(CacheFiles.ImageBytes(1, size), DMThumbs.AppGlobals.g_ImageBytes)
                 Assert.Contains(If(size = 32, "pic1.jpg", "jpg"), Lines(f))
             Next
             Assert.Empty(shown)
@@ -134,7 +134,7 @@ Public Class PreviewTests
             Click(f, "btnZoomIn_Click", 1)
             Click(f, "btnRotateLeft_Click", 1)
             Assert.Equal(New Size(50, 100), f.picThumb.Image.Size)
-            Assert.Equal(New Size(100, 200), DMThumbs.bi.g_Image.Size)
+            Assert.Equal(New Size(100, 200), DMThumbs.AppGlobals.g_Image.Size)
             Click(f, "rl", 1)
             Assert.Equal(New Size(100, 50), f.picThumb.Image.Size)
             Assert.Empty(shown)
@@ -201,7 +201,7 @@ Public Class PreviewTests
             Pick(f, 2)
             Assert.False(f.rad256.Enabled)
             Assert.True(f.rad96.Checked)
-            Assert.Equal(CacheFiles.ImageBytes(2, 96), DMThumbs.bi.g_ImageBytes)
+            Assert.Equal(CacheFiles.ImageBytes(2, 96), DMThumbs.AppGlobals.g_ImageBytes)
             f.rad1024.Checked = True
             Application.DoEvents()
             Assert.Equal(New Size(1024, 1024), f.picThumb.Image.Size)
@@ -218,7 +218,7 @@ Public Class PreviewTests
         Try
             Pick(f, 2)
             Assert.True(f.rad256.Checked And Not f.rad96.Enabled)
-            Assert.Equal(CacheFiles.ImageBytes(2, 256), DMThumbs.bi.g_ImageBytes)
+            Assert.Equal(CacheFiles.ImageBytes(2, 256), DMThumbs.AppGlobals.g_ImageBytes)
             Assert.Contains("Width: " & Hex(CacheFiles.Hash(2) Xor CULng(CacheFiles.ImageBytes(2, 256).Length)), Lines(f))
             Assert.Equal("NEED", f.lvwCacheThumbs.Items(6).Tag)
             Pick(f, 6)

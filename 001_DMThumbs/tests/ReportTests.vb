@@ -11,8 +11,8 @@ Public Class ReportTests
 
     ''' <summary>Starts the window with its own data folder (store) and the message boxes collected; opens cache if given.</summary>
     Private Function StartWith(ByVal cache As String) As frmMain
-        bi.LastRunInfo = Path.Combine(dir, "data")
-        bi.objTempReport = Nothing : bi.objCurrentReport = Nothing   ' as in a new process
+        AppGlobals.LastRunInfo = Path.Combine(dir, "data")
+        AppGlobals.objTempReport = Nothing : AppGlobals.objCurrentReport = Nothing   ' as in a new process
         shown.Clear()
         boxes = New Boxes(shown)
         Dim f = Program.Start()
@@ -65,7 +65,7 @@ Public Class ReportTests
     Private Sub Finish(ByVal f As frmMain)
         If Not f.IsDisposed Then f.Close()
         boxes.Dispose()
-        bi.LastRunInfo = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro\DM Thumbs\2.3")
+        AppGlobals.LastRunInfo = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro\DM Thumbs\2.3")
     End Sub
 
     ''' <summary>Creates the open file's report and adds the thumbnails items to it in one selection.</summary>
@@ -243,7 +243,7 @@ Public Class ReportTests
         Dim f = StartWith(a)
         Try
             For Each mode In {3, 2}                              ' pictures in the store, then as separate files
-                bi.PrefThumbsMode = mode
+                AppGlobals.PrefThumbsMode = mode
                 For Each cache In {a, b}                         ' B's entries have the hashes of A's: none is in B's report
                     If CStr(Program.Field(f, "p_FullPath")) <> cache Then OpenCache(f, cache)
                     AddToNewReport(f, 0, 1)
@@ -265,7 +265,7 @@ Public Class ReportTests
                 If mode = 3 Then File.Delete(Path.Combine(dir, "data", "dmthreps.gdb")) : f = StartWith(a)
             Next
         Finally
-            bi.PrefThumbsMode = 3
+            AppGlobals.PrefThumbsMode = 3
             Finish(f)
         End Try
     End Sub
@@ -324,7 +324,7 @@ Public Class ReportTests
     Public Sub ThumbnailsKeptAsFilesThatAreGoneAreReported()
         Dim f = StartWith(CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), 2))
         Try
-            bi.PrefThumbsMode = 2                                ' thumbnails as separate files
+            AppGlobals.PrefThumbsMode = 2                                ' thumbnails as separate files
             Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
             f.lvwCacheThumbs.Items(1).Selected = True
             Application.DoEvents()
@@ -340,7 +340,7 @@ Public Class ReportTests
             Assert.Single(shown)
             Assert.StartsWith("1NMF]RJ", shown(0))               ' the code's own (hidden) text
         Finally
-            bi.PrefThumbsMode = 3
+            AppGlobals.PrefThumbsMode = 3
             Finish(f)
         End Try
     End Sub

@@ -10,7 +10,7 @@ Public Class StartupTests
     ''' <summary>Writes the store of data folder dir through cq: report i (from 1) has the subject subjects(i - 1)
     ''' and one thumbnail kept in the store whose key and bytes are that subject.</summary>
     Private Shared Sub WriteStore(dir As String, ParamArray subjects() As String)
-        bi.LastRunInfo = dir
+        AppGlobals.LastRunInfo = dir
         Dim s As New cq
         Assert.True(s.aqk("") AndAlso s.arl(""))
         For i = 1 To subjects.Length
@@ -45,7 +45,7 @@ Public Class StartupTests
         Dim f = Program.Start()
         Try
             WaitLoader(f, Function() f.lvwReports.Items.Count = 2)
-            Assert.False(bi.vc)
+            Assert.False(AppGlobals.vc)
             Assert.False(CBool(Program.Field(f, "bgp")))
             Assert.Equal({Row(1, "Case A", 1), Row(2, "Case B", 2)}, Rows(f))
         Finally
@@ -56,7 +56,7 @@ Public Class StartupTests
     <Fact>
     Public Sub StartWithoutStoreCreatesIt()
         Dim dir = NewDir()
-        bi.LastRunInfo = dir
+        AppGlobals.LastRunInfo = dir
         Dim prompts As New List(Of String)
         Dim boxes As New Boxes(prompts, MsgBoxResult.Ok)
         Dim f = Program.Start()

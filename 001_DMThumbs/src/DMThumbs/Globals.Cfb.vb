@@ -11,7 +11,7 @@ Public Structure CompoundHeader
     Public lExtStart As Integer
     Public lExtSectors As Integer
 
-    Public ReadOnly Property aco As Integer
+    Public ReadOnly Property SectorSize As Integer
         Get
             Return lThumbSize
         End Get
@@ -20,27 +20,27 @@ End Structure
 
 ''' <summary>Compound-file directory entry (acx name, ada type: 0 empty, 2 stream, 5 root; adb unused slot).</summary>
 Public Structure clsExportImage1
-    Public acx As String
-    Public ada As Integer
-    Public adb As Boolean
+    Public EntryName As String
+    Public EntryType As Integer
+    Public IsUnused As Boolean
     Public lSeekIndex As Integer
     Public lSeekVal As Integer
-    Public acy As Date
-    Public acz As Date
+    Public CreatedTime As Date
+    Public ModifiedTime As Date
 
-    Public ReadOnly Property lg As Integer
+    Public ReadOnly Property StartSector As Integer
         Get
             Return lSeekIndex
         End Get
     End Property
 
-    Public ReadOnly Property OBN As Integer
+    Public ReadOnly Property FirstSector As Integer
         Get
             Return lSeekIndex
         End Get
     End Property
 
-    Public ReadOnly Property lh As Integer
+    Public ReadOnly Property StreamSize As Integer
         Get
             Return lSeekVal
         End Get
@@ -55,23 +55,23 @@ End Structure
 
 ''' <summary>Thumbs.db catalog row: item number, file name, time.</summary>
 Public Structure clsFilterItem1
-    Public add As Integer
-    Public adc As String
-    Public ade As Date
+    Public ItemNumber As Integer
+    Public ItemFileName As String
+    Public ItemTime As Date
 End Structure
 
-Partial Module bi
+Partial Module AppGlobals
 
     Public gCacheHeader As CompoundHeader
     ''' <summary>Sector allocation table (FAT).</summary>
-    Public vl() As Integer
+    Public SectorTable() As Integer
     ''' <summary>Directory entries in directory order; slot 0 is the root.</summary>
     Public siImageInfo() As clsExportImage1
     ''' <summary>Number of directory slots read.</summary>
-    Public vp As Integer
+    Public DirectoryEntryCount As Integer
     ''' <summary>Catalog rows and their number.</summary>
-    Public vs() As clsFilterItem1
-    Public vr As Integer
+    Public CatalogEntries() As clsFilterItem1
+    Public CatalogEntryCount As Integer
     ''' <summary>Master allocation table: the sectors that hold the FAT.</summary>
     Public g_ZoomPercentage() As Integer
     ''' <summary>Mini-sector allocation table.</summary>
@@ -79,13 +79,13 @@ Partial Module bi
     ''' <summary>Sectors of the extended master table.</summary>
     Public g_ZoomTop() As Integer
 
-    Public ReadOnly Property vk As CompoundHeader
+    Public ReadOnly Property CompoundFileHeader As CompoundHeader
         Get
             Return gCacheHeader
         End Get
     End Property
 
-    Public Property vo As clsExportImage1()
+    Public Property DirectoryEntries As clsExportImage1()
         Get
             Return siImageInfo
         End Get
@@ -111,15 +111,15 @@ Partial Module bi
 
     Public Property g_FilterItems As clsFilterItem1()
         Get
-            Return vs
+            Return CatalogEntries
         End Get
         Set(ByVal value As clsFilterItem1())
-            vs = value
+            CatalogEntries = value
         End Set
     End Property
 
     ''' <summary>Reads the header into gCacheHeader and its 109 master-table entries into g_ZoomPercentage.</summary>
-    Public Function amb(ByVal fs As System.IO.Stream) As Boolean
+    Public Function ReadHeader(ByVal fs As System.IO.Stream) As Boolean
         Dim h(511) As Byte
         If Not CfRead(fs, 0, h, 0, 512) Then Return False
         If BitConverter.ToUInt64(h, 0) <> &HE11AB1A1E011CFD0UL Then Return False
@@ -148,14 +148,14 @@ Partial Module bi
     End Function
 
     ''' <summary>Reads the FAT sectors that the header lists into vl.</summary>
-    Public Function amm(ByVal fs As System.IO.Stream) As Boolean
-        vl = New Integer(-1) {}
+    Public Function ReadAllocationTable(ByVal fs As System.IO.Stream) As Boolean
+        SectorTable = New Integer(-1) {}
         If g_ZoomPercentage Is Nothing OrElse g_ZoomPercentage.Length = 0 Then Return False
         Return CfReadFat(fs, 0)
     End Function
 
     ''' <summary>Follows the extended master table and appends the FAT sectors it lists to vl.</summary>
-    Public Function amn(ByVal fs As System.IO.Stream) As Boolean
+    Public Function ReadExtendedTable(ByVal fs As System.IO.Stream) As Boolean
         Dim first As Integer = g_ZoomPercentage.Length
         Dim size As Integer = gCacheHeader.lThumbSize
         Dim buf(size - 1) As Byte
@@ -179,7 +179,7 @@ Partial Module bi
     End Function
 
     ''' <summary>Reads the mini-sector allocation table into g_ZoomLeft.</summary>
-    Public Function amx(ByVal fs As System.IO.Stream) As Boolean
+    Public Function ReadMiniAllocationTable(ByVal fs As System.IO.Stream) As Boolean
         Dim chain() As Integer = Nothing
         Dim size As Integer = gCacheHeader.lThumbSize
         Dim buf(size - 1) As Byte
@@ -194,7 +194,7 @@ Partial Module bi
     End Function
 
     ''' <summary>Reads every directory slot, in order, into siImageInfo; vp is their number.</summary>
-    Public Function amy(ByVal fs As System.IO.Stream) As Boolean
+    Public Function ReadDirectoryEntries(ByVal fs As System.IO.Stream) As Boolean
         Dim chain() As Integer = Nothing
         Dim size As Integer = gCacheHeader.lThumbSize
         Dim perSector As Integer = size \ 128
@@ -209,20 +209,20 @@ Partial Module bi
                 siImageInfo(i * perSector + j) = CfDirEntry(buf, j * 128)
             Next
         Next
-        vp = siImageInfo.Length
+        DirectoryEntryCount = siImageInfo.Length
         Return True
     End Function
 
     ''' <summary>Reads the Catalog stream into vs/vr and marks its directory slot unused, so that only thumbnails are listed.</summary>
-    Public Function ana(ByVal fs As System.IO.Stream) As Boolean
-        vr = 0
-        ReDim vs(0)
+    Public Function ReadCatalog(ByVal fs As System.IO.Stream) As Boolean
+        CatalogEntryCount = 0
+        ReDim CatalogEntries(0)
         Dim index As Integer
         For index = 0 To UBound(siImageInfo)
-            If siImageInfo(index).ada = 2 AndAlso String.Compare(siImageInfo(index).acx, "Catalog", True) = 0 Then Exit For
+            If siImageInfo(index).EntryType = 2 AndAlso String.Compare(siImageInfo(index).EntryName, "Catalog", True) = 0 Then Exit For
         Next
         If index > UBound(siImageInfo) Then Return False
-        siImageInfo(index).adb = True
+        siImageInfo(index).IsUnused = True
 
         Dim data() As Byte = CfReadStream(fs, siImageInfo(index))
         If data Is Nothing OrElse data.Length < 16 Then Return False
@@ -238,16 +238,16 @@ Partial Module bi
             Do While nameEnd + 1 < pos + length AndAlso (data(nameEnd) <> 0 OrElse data(nameEnd + 1) <> 0)
                 nameEnd += 2
             Loop
-            row.add = BitConverter.ToInt32(data, pos + 4)
-            row.ade = CfDate(BitConverter.ToInt64(data, pos + 8))
-            row.adc = System.Text.Encoding.Unicode.GetString(data, pos + 16, nameEnd - pos - 16)
+            row.ItemNumber = BitConverter.ToInt32(data, pos + 4)
+            row.ItemTime = CfDate(BitConverter.ToInt64(data, pos + 8))
+            row.ItemFileName = System.Text.Encoding.Unicode.GetString(data, pos + 16, nameEnd - pos - 16)
             rows.Add(row)
             pos += length
         Loop
 
-        vr = rows.Count
-        If vr = 0 Then Return False
-        vs = rows.ToArray()
+        CatalogEntryCount = rows.Count
+        If CatalogEntryCount = 0 Then Return False
+        CatalogEntries = rows.ToArray()
         Return True
     End Function
 
@@ -257,7 +257,7 @@ Partial Module bi
         If mini Then
             table = g_ZoomLeft
         Else
-            table = vl
+            table = SectorTable
         End If
         Dim sectors As New List(Of Integer)
         If table IsNot Nothing Then
@@ -270,7 +270,7 @@ Partial Module bi
         chain = sectors.ToArray()
     End Sub
 
-    Public Sub anc(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
+    Public Sub GetSectorChain(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
         GetCacheIndex(start, mini, chain)
     End Sub
 
@@ -281,11 +281,11 @@ Partial Module bi
     Private Function CfReadFat(ByVal fs As System.IO.Stream, ByVal first As Integer) As Boolean
         Dim size As Integer = gCacheHeader.lThumbSize
         Dim buf(size - 1) As Byte
-        Dim start As Integer = vl.Length
-        ReDim Preserve vl(start + (g_ZoomPercentage.Length - first) * (size \ 4) - 1)
+        Dim start As Integer = SectorTable.Length
+        ReDim Preserve SectorTable(start + (g_ZoomPercentage.Length - first) * (size \ 4) - 1)
         For i As Integer = first To g_ZoomPercentage.Length - 1
             If Not CfReadSector(fs, g_ZoomPercentage(i), buf) Then Return False
-            System.Buffer.BlockCopy(buf, 0, vl, start * 4 + (i - first) * size, size)
+            System.Buffer.BlockCopy(buf, 0, SectorTable, start * 4 + (i - first) * size, size)
         Next
         Return True
     End Function
@@ -294,14 +294,14 @@ Partial Module bi
         Dim entry As clsExportImage1
         Dim nameChars As Integer = Math.Min(CInt(BitConverter.ToUInt16(b, p + 64)), 64) \ 2 - 1
         If nameChars > 0 Then
-            entry.acx = System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2)
+            entry.EntryName = System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2)
         Else
-            entry.acx = ""
+            entry.EntryName = ""
         End If
-        entry.ada = b(p + 66)
-        entry.adb = (entry.ada = 0)
-        entry.acy = CfDate(BitConverter.ToInt64(b, p + 100))
-        entry.acz = CfDate(BitConverter.ToInt64(b, p + 108))
+        entry.EntryType = b(p + 66)
+        entry.IsUnused = (entry.EntryType = 0)
+        entry.CreatedTime = CfDate(BitConverter.ToInt64(b, p + 100))
+        entry.ModifiedTime = CfDate(BitConverter.ToInt64(b, p + 108))
         entry.lSeekIndex = BitConverter.ToInt32(b, p + 116)
         entry.lSeekVal = BitConverter.ToInt32(b, p + 120)
         Return entry

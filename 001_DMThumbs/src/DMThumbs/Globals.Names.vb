@@ -31,24 +31,24 @@ Partial Module AppCore
     End Enum
 
     Public Function DecodeStr(ByVal s As String) As String
-        Return bi.DecodeString(s)
+        Return AppGlobals.DecodeString(s)
     End Function
 
     ''' <summary>Task-dialog box (owner, title, instruction, message, buttons, icon), shown as a MsgBox.</summary>
     Public Function ShowMessageBox(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As MsgButtons, ByVal icon As MsgIcon) As MsgResult
-        Return CType(MsgBox(bi.TaskPrompt(instruction, message), CType(buttons, MsgBoxStyle) Or CType(icon, MsgBoxStyle), title), MsgResult)
+        Return CType(MsgBox(AppGlobals.TaskPrompt(instruction, message), CType(buttons, MsgBoxStyle) Or CType(icon, MsgBoxStyle), title), MsgResult)
     End Function
 
     Public Sub ShowMessageBox(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
-        bi.ShowMessage(message, title, owner, caption)
+        AppGlobals.ShowMessage(message, title, owner, caption)
     End Sub
 
     Public Sub ShowMessageBox()
-        bi.ShowErrorMessage()
+        AppGlobals.ShowErrorMessage()
     End Sub
 
     Public Sub ShowAlert(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
-        bi.ShowMessage(message, title, owner, caption)
+        AppGlobals.ShowMessage(message, title, owner, caption)
     End Sub
 
     ''' <summary>
@@ -88,32 +88,32 @@ Partial Module AppCore
 
     Public ReadOnly Property Registered As Boolean
         Get
-            Return bi.UseCustomMsgBox
+            Return AppGlobals.UseCustomMsgBox
         End Get
     End Property
 
     ''' <summary>The report of the open file (LoadPics finds it by the file's MD5); while it is set no other is created for the file.</summary>
     Public Property CurrentReport As cq.ct
         Get
-            Return bi.objTempReport
+            Return AppGlobals.objTempReport
         End Get
         Set(ByVal value As cq.ct)
-            bi.objTempReport = value
+            AppGlobals.objTempReport = value
         End Set
     End Property
 
     Public Property LastOpenDir As String
         Get
-            Return bi.PrefLastPath
+            Return AppGlobals.PrefLastPath
         End Get
         Set(ByVal value As String)
-            bi.PrefLastPath = value
+            AppGlobals.PrefLastPath = value
         End Set
     End Property
 
     Public ReadOnly Property OpenDirMode As Integer
         Get
-            Return bi.PrefOpenLocation
+            Return AppGlobals.PrefOpenLocation
         End Get
     End Property
 End Module
@@ -134,49 +134,49 @@ Partial Module modGlobals
     Public Sub ShowException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
         Dim message As String = ""
         If ex IsNot Nothing Then message = ex.Message
-        bi.WindowMsgBox(bi.TaskPrompt(message, caption), MsgBoxStyle.Critical, bi.BoxTitle)
+        AppGlobals.WindowMsgBox(AppGlobals.TaskPrompt(message, caption), MsgBoxStyle.Critical, AppGlobals.BoxTitle)
     End Sub
 
     Public Sub ShowDatabaseError()
-        bi.ShowErrorMessage()
+        AppGlobals.ShowErrorMessage()
     End Sub
 
     Public ReadOnly Property udtReportEntry As ExportRecord
         Get
-            Return bi.g_ExportMetadata
+            Return AppGlobals.g_ExportMetadata
         End Get
     End Property
 
     Public Property bmpThumb As Image
         Get
-            Return bi.g_Image
+            Return AppGlobals.g_Image
         End Get
         Set(ByVal value As Image)
-            bi.g_Image = value
+            AppGlobals.g_Image = value
         End Set
     End Property
 
     Public Property bytThumbData As Byte()
         Get
-            Return bi.g_ImageBytes
+            Return AppGlobals.g_ImageBytes
         End Get
         Set(ByVal value As Byte())
-            bi.g_ImageBytes = value
+            AppGlobals.g_ImageBytes = value
         End Set
     End Property
 
     Public Property intSelectedIndex As Integer
         Get
-            Return bi.g_SelectedImageIndex
+            Return AppGlobals.g_SelectedImageIndex
         End Get
         Set(ByVal value As Integer)
-            bi.g_SelectedImageIndex = value
+            AppGlobals.g_SelectedImageIndex = value
         End Set
     End Property
 
     Public ReadOnly Property udtCurrentCase As cq.ct
         Get
-            Return bi.vf
+            Return AppGlobals.ActiveReport
         End Get
     End Property
 End Module
@@ -185,12 +185,12 @@ End Module
 Module biThumb
     Public ReadOnly Property gSourceImg As Image
         Get
-            Return bi.g_Image
+            Return AppGlobals.g_Image
         End Get
     End Property
 End Module
 
-''' <summary>Member names the other copies use for the active report (bi.vf).</summary>
+''' <summary>Member names the other copies use for the active report (AppGlobals.ActiveReport).</summary>
 Module ReportNames
     <Runtime.CompilerServices.Extension()>
     Public Function ReportID(ByVal r As cq.ct) As Integer

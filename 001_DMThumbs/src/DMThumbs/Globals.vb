@@ -4,7 +4,7 @@ Namespace DMThumbs
 ''' The program's global module: hidden-string decoders, message boxes, licence flags, settings, folders and the
 ''' state shared by the viewers. Each value has one storage; its other names forward to it.
 ''' </summary>
-Partial Module bi
+Partial Module AppGlobals
 
 #Region "Hidden strings"
     ''' <summary>Receives a hidden string; hands it back unchanged.</summary>
@@ -12,7 +12,7 @@ Partial Module bi
         Return s
     End Function
 
-    Public Function alz(ByVal s As String) As String
+    Public Function DecodeText(ByVal s As String) As String
         Return DecodeString(s)
     End Function
 
@@ -24,12 +24,12 @@ Partial Module bi
         Return DecodeString(s)
     End Function
 
-    Public Function cJP2(ByVal s As String) As String
+    Public Function DecodeMessage(ByVal s As String) As String
         Return DecodeString(s)
     End Function
 
     ''' <summary>Indexed text table; every caller passes a blank text, which is handed back.</summary>
-    Public Function anq(ByVal index As Integer, ByVal s As String) As String
+    Public Function IndexedText(ByVal index As Integer, ByVal s As String) As String
         Return s
     End Function
 
@@ -75,24 +75,24 @@ Partial Module bi
     End Function
 
     ''' <summary>Icons of anh (values of MsgBoxStyle).</summary>
-    Public Enum bn
-        abd = MsgBoxStyle.Question
-        abf = MsgBoxStyle.Information
+    Public Enum DialogIcon
+        Question = MsgBoxStyle.Question
+        Information = MsgBoxStyle.Information
     End Enum
 
     ''' <summary>Buttons of anh (values of MsgBoxStyle).</summary>
-    Public Enum bo
-        abh = MsgBoxStyle.OkOnly
-        abf = MsgBoxStyle.YesNo
-        abj = MsgBoxStyle.YesNo
-        ano = MsgBoxStyle.YesNoCancel
+    Public Enum DialogButtons
+        OkOnly = MsgBoxStyle.OkOnly
+        YesNo = MsgBoxStyle.YesNo
+        YesOrNo = MsgBoxStyle.YesNo
+        YesNoCancel = MsgBoxStyle.YesNoCancel
     End Enum
 
     ''' <summary>Answer of anh (values of MsgBoxResult).</summary>
-    Public Enum bp
-        abi = MsgBoxResult.Yes
-        abj = MsgBoxResult.No
-        abk = MsgBoxResult.Cancel
+    Public Enum DialogOutcome
+        Yes = MsgBoxResult.Yes
+        No = MsgBoxResult.No
+        Cancel = MsgBoxResult.Cancel
     End Enum
 
     Public Enum MsgIcons
@@ -137,7 +137,7 @@ Partial Module bi
         ShowErrorMessage()
     End Sub
 
-    Public Sub alt(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
+    Public Sub ShowError(ByVal message As String, ByVal title As String, ByVal owner As IntPtr, ByVal caption As String)
         ShowMessage(message, title, owner, caption)
     End Sub
 
@@ -155,7 +155,7 @@ Partial Module bi
         Return MsgBox(prompt, buttons, title)
     End Function
 
-    Public Sub alw()
+    Public Sub ShowGenericError()
         ShowErrorMessage()
     End Sub
 
@@ -167,7 +167,7 @@ Partial Module bi
         ShowErrorMessage()
     End Sub
 
-    Public Sub alu(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
+    Public Sub ShowStoreException(ByVal ex As Exception, ByVal owner As IntPtr, ByVal caption As String)
         modGlobals.ShowException(ex, owner, caption)
     End Sub
 
@@ -176,8 +176,8 @@ Partial Module bi
     End Sub
 
     ' Task-dialog boxes (owner, title, instruction, message, buttons, icon): a MsgBox with the same buttons and icon.
-    Public Function anh(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As bo, ByVal icon As bn) As bp
-        Return CType(AppCore.ShowMessageBox(owner, title, instruction, message, CType(buttons, AppCore.MsgButtons), CType(icon, AppCore.MsgIcon)), bp)
+    Public Function ShowTaskDialog(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As DialogButtons, ByVal icon As DialogIcon) As DialogOutcome
+        Return CType(AppCore.ShowMessageBox(owner, title, instruction, message, CType(buttons, AppCore.MsgButtons), CType(icon, AppCore.MsgIcon)), DialogOutcome)
     End Function
 
     Public Function ShowMsgBox(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal buttons As AppCore.MsgButtons, ByVal icon As MsgIcons) As AppCore.MsgResult
@@ -201,7 +201,7 @@ Partial Module bi
         Return 2
     End Function
 
-    Public Function ani(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal content As String, ByVal buttons() As String, ByVal expanderText As String, ByVal expandedText As String, ByVal icon As bn, ByVal extra As Object) As Integer
+    Public Function ShowChoiceDialog(ByVal owner As IntPtr, ByVal title As String, ByVal instruction As String, ByVal message As String, ByVal content As String, ByVal buttons() As String, ByVal expanderText As String, ByVal expandedText As String, ByVal icon As DialogIcon, ByVal extra As Object) As Integer
         Return MsgBoxCustom_Fn(owner, title, instruction, message, content, buttons, expanderText, expandedText, CType(icon, MsgBoxIconType), extra)
     End Function
 #End Region
@@ -250,7 +250,7 @@ Partial Module bi
         End Get
     End Property
 
-    Public ReadOnly Property uv As Boolean
+    Public ReadOnly Property UseCustomDialogs As Boolean
         Get
             Return UseCustomMsgBox
         End Get
@@ -268,7 +268,7 @@ Partial Module bi
         End Get
     End Property
 
-    Public ReadOnly Property zf As Boolean
+    Public ReadOnly Property CacheCopyEnabled As Boolean
         Get
             Return AppCore.ReportsEnabled
         End Get
@@ -343,25 +343,25 @@ Partial Module bi
     ''' <summary>Map file names a second time for entries the first pass left unmapped.</summary>
     Public PrefSearchFreespace As Boolean
 
-    Public ReadOnly Property wh As Integer
+    Public ReadOnly Property StartFolderMode As Integer
         Get
             Return PrefOpenLocation
         End Get
     End Property
 
-    Public ReadOnly Property wi As String
+    Public ReadOnly Property LastFolder As String
         Get
             Return PrefLastPath
         End Get
     End Property
 
-    Public ReadOnly Property wk As Integer
+    Public ReadOnly Property SaveFolderMode As Integer
         Get
             Return PrefSaveLocation
         End Get
     End Property
 
-    Public Property wl As String
+    Public Property LastSaveFolder As String
         Get
             Return PrefLastSavePath
         End Get
@@ -370,7 +370,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public ReadOnly Property wn As Boolean
+    Public ReadOnly Property SearchFreespace As Boolean
         Get
             Return PrefSearchFreespace
         End Get
@@ -417,13 +417,13 @@ Partial Module bi
     ''' <summary>Per-user data folder (reports store, Thumbs folder), as the installer lays it out; SaveSettings records it.</summary>
     Public LastRunInfo As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro\DM Thumbs\2.3")
 
-    Public ReadOnly Property ux As String
+    Public ReadOnly Property AppDataFolder As String
         Get
             Return LastRunInfo
         End Get
     End Property
 
-    Public Property uw As String
+    Public Property CacheFolder As String
         Get
             Return AppCore.WorkingDir
         End Get
@@ -432,14 +432,14 @@ Partial Module bi
         End Set
     End Property
 
-    Public ReadOnly Property xr As String
+    Public ReadOnly Property CancelCaption As String
         Get
             Return AppCore.CancelTextCode
         End Get
     End Property
 
     ''' <summary>Copies a file while the progress form shows how far it got; False when it failed or was cancelled.</summary>
-    Public Function anr(ByVal source As String, ByVal target As String, ByVal dlg As ae) As Boolean
+    Public Function CopyFileWithProgress(ByVal source As String, ByVal target As String, ByVal dlg As ProgressDialog) As Boolean
         Return AppCore.ExportReportDatabase(source, target, dlg)
     End Function
 #End Region
@@ -462,7 +462,7 @@ Partial Module bi
     ''' <summary>The active report as the report panel edits it; "a report is selected" = its source file MD5 (WorkingFolder) is set.</summary>
     Public objCurrentReport As cq.ReportInfo
     ''' <summary>The active report under the store's record type (selecting a report fills it).</summary>
-    Public Property vf As cq.ct
+    Public Property ActiveReport As cq.ct
         Get
             Return objCurrentReport
         End Get
@@ -479,7 +479,7 @@ Partial Module bi
     Public g_IndexBytes() As Byte
     Public g_CacheView As CacheView
 
-    Public Property uy As Byte()
+    Public Property ReadBuffer As Byte()
         Get
             Return TransferArray
         End Get
@@ -488,7 +488,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property uz As Byte()
+    Public Property CurrentImageData As Byte()
         Get
             Return g_ImageBytes
         End Get
@@ -515,7 +515,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property aslbb As Byte()
+    Public Property PreviewImageBytes As Byte()
         Get
             Return g_ImageBytes
         End Get
@@ -524,7 +524,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property va As Image
+    Public Property CurrentImage As Image
         Get
             Return g_Image
         End Get
@@ -533,7 +533,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property aslpic As Image
+    Public Property PreviewImage As Image
         Get
             Return g_Image
         End Get
@@ -542,7 +542,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property ve As Integer
+    Public Property SelectedItemIndex As Integer
         Get
             Return g_SelectedImageIndex
         End Get
@@ -587,7 +587,7 @@ Partial Module bi
         End Set
     End Property
 
-    Public Property vd As Integer
+    Public Property CurrentPage As Integer
         Get
             Return gnCurrentPage
         End Get
@@ -602,7 +602,7 @@ Partial Module bi
         End Get
     End Property
 
-    Public Property yg As Integer
+    Public Property ItemsPerPage As Integer
         Get
             Return ThumbsPerPage
         End Get
@@ -645,7 +645,7 @@ Partial Module bi
         Get
             Dim r As ExportRecord = g_ExportMetadata
             Dim t As cq.sThumbInfo
-            t.ThumbID = vf.aiy
+            t.ThumbID = ActiveReport.aiy
             t.ReportEntryID = r.ReportId
             t.PathFirstLevel = r.EntryHash
             t.LastEntryName = r.FileName
@@ -670,10 +670,10 @@ Partial Module bi
     ' file's thumbnails by it); their members are the extension functions in ReportNames.
     Public Property selectedReport As cq.ct
         Get
-            Return vf
+            Return ActiveReport
         End Get
         Set(ByVal value As cq.ct)
-            vf = value
+            ActiveReport = value
         End Set
     End Property
 
@@ -728,7 +728,7 @@ Partial Module bi
 
     ''' <summary>The image encoded as BMP (what Save › current view names it) in a memory stream; Nothing when there is no
     ''' image or it cannot be encoded.</summary>
-    Public Function amg(ByVal img As Image) As System.IO.MemoryStream
+    Public Function ImageToBmpStream(ByVal img As Image) As System.IO.MemoryStream
         If img Is Nothing Then Return Nothing
         Dim ms As New System.IO.MemoryStream()
         Try

@@ -11,13 +11,13 @@ Public Module Licence
 
     Private ReadOnly Property RegBlockPath As String
         Get
-            Return System.IO.Path.Combine(bi.ux, "licence.dat")
+            Return System.IO.Path.Combine(AppGlobals.AppDataFolder, "licence.dat")
         End Get
     End Property
 
     ''' <summary>Reads the licence block into buf; False when the file is missing or too short to be one.</summary>
     Public Function ReadRegBlock(ByRef buf() As Byte) As Boolean
-        If String.IsNullOrEmpty(bi.ux) OrElse Not System.IO.File.Exists(RegBlockPath) Then Return False
+        If String.IsNullOrEmpty(AppGlobals.AppDataFolder) OrElse Not System.IO.File.Exists(RegBlockPath) Then Return False
         Dim data() As Byte = System.IO.File.ReadAllBytes(RegBlockPath)
         If data.Length < RegBlockSize Then Return False
         buf = data

@@ -2,198 +2,198 @@ Namespace DMThumbs
 
 #Region "Thumbcache index records (IMMM)"
 ''' <summary>FILETIME halves (low, high) of an index record; each copy of the reader names the halves its own way.</summary>
-Public Structure t
-    Public kn As UInteger
-    Public ko As UInteger
+Public Structure EntryFileTime
+    Public LowPart As UInteger
+    Public HighPart As UInteger
 
     Public Property dwLowDateTime As UInteger
         Get
-            Return kn
+            Return LowPart
         End Get
         Set(ByVal value As UInteger)
-            kn = value
+            LowPart = value
         End Set
     End Property
 
     Public Property dwHighDateTime As UInteger
         Get
-            Return ko
+            Return HighPart
         End Get
         Set(ByVal value As UInteger)
-            ko = value
+            HighPart = value
         End Set
     End Property
 
     Public Property LowDateTime As UInteger
         Get
-            Return kn
+            Return LowPart
         End Get
         Set(ByVal value As UInteger)
-            kn = value
+            LowPart = value
         End Set
     End Property
 
     Public Property HighDateTime As UInteger
         Get
-            Return ko
+            Return HighPart
         End Get
         Set(ByVal value As UInteger)
-            ko = value
+            HighPart = value
         End Set
     End Property
 
     Public Property lastModifiedLow As UInteger
         Get
-            Return kn
+            Return LowPart
         End Get
         Set(ByVal value As UInteger)
-            kn = value
+            LowPart = value
         End Set
     End Property
 
     Public Property lastModifiedHigh As UInteger
         Get
-            Return ko
+            Return HighPart
         End Get
         Set(ByVal value As UInteger)
-            ko = value
+            HighPart = value
         End Set
     End Property
 End Structure
 
 ''' <summary>Index file record: hash, FILETIME, flags, offsets into the 32/96/256/1024 files (&amp;H7FFFFFFF = none).</summary>
-Public Structure u
-    Public kp As ULong
-    Public kq As t
-    Public kr As Integer
-    Public ks As Integer
-    Public kt As Integer
-    Public ku As Integer
-    Public kv As Integer
+Public Structure IndexRecord
+    Public PathHash As ULong
+    Public WriteTime As EntryFileTime
+    Public Flags As Integer
+    Public Offset32 As Integer
+    Public Offset96 As Integer
+    Public Offset256 As Integer
+    Public Offset1024 As Integer
 
     ''' <summary>Key and positions in the 32/96/256/1024 files under the names the index page builder reads them by.</summary>
     Public ReadOnly Property lKey As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
     Public ReadOnly Property lT032Pos As Integer
         Get
-            Return ks
+            Return Offset32
         End Get
     End Property
     Public ReadOnly Property lT096Pos As Integer
         Get
-            Return kt
+            Return Offset96
         End Get
     End Property
     Public ReadOnly Property lT256Pos As Integer
         Get
-            Return ku
+            Return Offset256
         End Get
     End Property
     Public ReadOnly Property lT1024Pos As Integer
         Get
-            Return kv
+            Return Offset1024
         End Get
     End Property
     ''' <summary>The key under the name the report colouring of LoadPics reads it by (DataOut).</summary>
     Public ReadOnly Property CachePlacement As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
 
     ''' <summary>The same record under the names the 96 (CacheFileIndex), 32 (SdbIndex32) and 256/1024 (arrCacheList) previews read it by.</summary>
     Public ReadOnly Property itemIndex As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
-    Public ReadOnly Property MSTimestamp As t
+    Public ReadOnly Property MSTimestamp As EntryFileTime
         Get
-            Return kq
+            Return WriteTime
         End Get
     End Property
     Public ReadOnly Property Dat32Offset As Integer
         Get
-            Return ks
+            Return Offset32
         End Get
     End Property
     Public ReadOnly Property Dat96Offset As Integer
         Get
-            Return kt
+            Return Offset96
         End Get
     End Property
     Public ReadOnly Property Dat256Offset As Integer
         Get
-            Return ku
+            Return Offset256
         End Get
     End Property
     Public ReadOnly Property Dat1024Offset As Integer
         Get
-            Return kv
+            Return Offset1024
         End Get
     End Property
     Public ReadOnly Property EntryHash As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
-    Public ReadOnly Property LastModified As t
+    Public ReadOnly Property LastModified As EntryFileTime
         Get
-            Return kq
+            Return WriteTime
         End Get
     End Property
     Public ReadOnly Property CacheOffset As Integer
         Get
-            Return ks
+            Return Offset32
         End Get
     End Property
     Public ReadOnly Property intKeyDataSize As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
-    Public ReadOnly Property udtFileWriteTime As t
+    Public ReadOnly Property udtFileWriteTime As EntryFileTime
         Get
-            Return kq
+            Return WriteTime
         End Get
     End Property
     Public ReadOnly Property intCache256Offset As Integer
         Get
-            Return ku
+            Return Offset256
         End Get
     End Property
     Public ReadOnly Property intCache1024Offset As Integer
         Get
-            Return kv
+            Return Offset1024
         End Get
     End Property
     ''' <summary>The key and offsets under the names Add to Report reads them by (listOfIDXEntries; LastModified above).</summary>
     Public ReadOnly Property thumbFilePathHashVal As ULong
         Get
-            Return kp
+            Return PathHash
         End Get
     End Property
     Public ReadOnly Property thumbs32offset As Integer
         Get
-            Return ks
+            Return Offset32
         End Get
     End Property
     Public ReadOnly Property thumbs96offset As Integer
         Get
-            Return kt
+            Return Offset96
         End Get
     End Property
     Public ReadOnly Property thumbs256offset As Integer
         Get
-            Return ku
+            Return Offset256
         End Get
     End Property
     Public ReadOnly Property thumbs1024offset As Integer
         Get
-            Return kv
+            Return Offset1024
         End Get
     End Property
 End Structure
@@ -202,10 +202,10 @@ End Structure
 #Region "Size cache entry headers (CMMM)"
 ''' <summary>Size cache entry: hash, identifier, data size (&gt; 0: has an image), data offset, extension and the two checksums.</summary>
 Public Structure stuCacheDirs
-    Public dps As ULong
-    Public pdps As Integer
-    Public Dirn As String
-    Public pdt As Integer
+    Public Hash As ULong
+    Public DataLength As Integer
+    Public Identifier As String
+    Public DataStart As Integer
     Public Extension As String
     Public DataChecksum As ULong
     Public HeaderChecksum As ULong
@@ -213,13 +213,13 @@ Public Structure stuCacheDirs
     ''' <summary>The key under the name the report colouring of LoadPics reads it by (p_AryDEV).</summary>
     Public ReadOnly Property CachePlacement As ULong
         Get
-            Return dps
+            Return Hash
         End Get
     End Property
     ''' <summary>The same entry under the names the 96 (CacheFileItems), 32 (SdbIndex), 256/1024 (arrIndexPath) previews and the selection details (patDatabaseThumbs) read it by.</summary>
     Public ReadOnly Property itemIndex As ULong
         Get
-            Return dps
+            Return Hash
         End Get
     End Property
     Public ReadOnly Property Filetype As String
@@ -229,7 +229,7 @@ Public Structure stuCacheDirs
     End Property
     Public ReadOnly Property ParentPath As String
         Get
-            Return Dirn
+            Return Identifier
         End Get
     End Property
     Public ReadOnly Property PictureIndexHigh As ULong
@@ -244,27 +244,27 @@ Public Structure stuCacheDirs
     End Property
     Public ReadOnly Property ThumbOffset As Integer
         Get
-            Return pdt
+            Return DataStart
         End Get
     End Property
     Public ReadOnly Property ThumbSize As Integer
         Get
-            Return pdps
+            Return DataLength
         End Get
     End Property
     Public ReadOnly Property FileName As String
         Get
-            Return Dirn
+            Return Identifier
         End Get
     End Property
     Public ReadOnly Property DataOffset As Integer
         Get
-            Return pdt
+            Return DataStart
         End Get
     End Property
     Public ReadOnly Property DataSize As Integer
         Get
-            Return pdps
+            Return DataLength
         End Get
     End Property
     Public ReadOnly Property chrDataType As String
@@ -274,12 +274,12 @@ Public Structure stuCacheDirs
     End Property
     Public ReadOnly Property intDataOffset As Integer
         Get
-            Return pdt
+            Return DataStart
         End Get
     End Property
     Public ReadOnly Property intDataSize As Integer
         Get
-            Return pdps
+            Return DataLength
         End Get
     End Property
     Public ReadOnly Property intWidth As ULong
@@ -310,12 +310,12 @@ Public Structure stuCacheDirs
     ''' <summary>The entry under the names Add to Report reads it by (listOfDBEntries).</summary>
     Public ReadOnly Property PathHashKey As ULong
         Get
-            Return dps
+            Return Hash
         End Get
     End Property
     Public ReadOnly Property aFileName As String
         Get
-            Return Dirn
+            Return Identifier
         End Get
     End Property
     Public ReadOnly Property aExtension As String
@@ -325,12 +325,12 @@ Public Structure stuCacheDirs
     End Property
     Public ReadOnly Property Filesize As Integer
         Get
-            Return pdps
+            Return DataLength
         End Get
     End Property
     Public ReadOnly Property offsetofFile As Integer
         Get
-            Return pdt
+            Return DataStart
         End Get
     End Property
     Public ReadOnly Property WoWID As ULong
@@ -345,27 +345,27 @@ Public Structure stuCacheDirs
     End Property
     Public ReadOnly Property chrDataLength As String
         Get
-            Return Dirn
+            Return Identifier
         End Get
     End Property
     Public ReadOnly Property lKey As ULong
         Get
-            Return dps
+            Return Hash
         End Get
     End Property
     Public ReadOnly Property sFilename As String
         Get
-            Return Dirn
+            Return Identifier
         End Get
     End Property
     Public ReadOnly Property lDataLen As Integer
         Get
-            Return pdps
+            Return DataLength
         End Get
     End Property
     Public ReadOnly Property lDataAddress As Integer
         Get
-            Return pdt
+            Return DataStart
         End Get
     End Property
 End Structure
@@ -386,56 +386,56 @@ End Structure
 
 #Region "Thumbs.db listing rows"
 ''' <summary>Thumbs.db row: name, catalog time, start sector, size, created, modified.</summary>
-Public Structure w
-    Public le As String
-    Public lf As Date
-    Public lg As Integer
-    Public lh As Integer
-    Public li As Date
-    Public lj As Date
+Public Structure ThumbsDbRow
+    Public ItemName As String
+    Public CatalogTime As Date
+    Public StreamStart As Integer
+    Public StreamLength As Integer
+    Public CreatedDate As Date
+    Public ModifiedDate As Date
 
     ''' <summary>Data size and name under the names the Thumbs.db page builder reads them by.</summary>
-    Public ReadOnly Property dt As Integer
+    Public ReadOnly Property DataSize As Integer
         Get
-            Return lh
+            Return StreamLength
         End Get
     End Property
     Public ReadOnly Property sNameInTag As String
         Get
-            Return le
+            Return ItemName
         End Get
     End Property
 
     ''' <summary>Name, catalog time and dates under the names the preview (CacheFileItemsLoad) reads them by.</summary>
     Public ReadOnly Property FileName As String
         Get
-            Return le
+            Return ItemName
         End Get
     End Property
     Public ReadOnly Property FileDate As Date
         Get
-            Return lf
+            Return CatalogTime
         End Get
     End Property
     Public ReadOnly Property DateCreated As Date
         Get
-            Return li
+            Return CreatedDate
         End Get
     End Property
     Public ReadOnly Property DateModified As Date
         Get
-            Return lj
+            Return ModifiedDate
         End Get
     End Property
     ''' <summary>Name and catalog time under the names Add to Report reads them by (listOfThumbsDBEntries).</summary>
     Public ReadOnly Property ThumbName As String
         Get
-            Return le
+            Return ItemName
         End Get
     End Property
     Public ReadOnly Property ThumbDateTime As Date
         Get
-            Return lf
+            Return CatalogTime
         End Get
     End Property
 End Structure
@@ -484,14 +484,14 @@ End Enum
 
 ''' <summary>Kind of the opened file: mp 32, mp1 256, mp2 compound file, mp3 size cache, mp4 index, mp5 96, mp7 1024.</summary>
 Public Enum MyPicHeader
-    mp = 1
-    mp1
-    mp2
-    mp3
-    mp4
-    mp5
+    Cache32 = 1
+    Cache256
+    CompoundFile
+    SizeCache
+    IndexFile
+    Cache96
     mp6
-    mp7
+    Cache1024
 End Enum
 
 Public Enum SdbEntryType
@@ -779,8 +779,8 @@ End Structure
 #End Region
 
 #Region "Delegates"
-Public Delegate Sub y(ByVal reports() As cq.cw)
-Public Delegate Sub aa()
+Public Delegate Sub ReportsCallback(ByVal reports() As cq.cw)
+Public Delegate Sub VoidCallback()
 Public Delegate Sub InvokeDelegate()
 Public Delegate Sub DelegateNoArgs()
 Public Delegate Sub SelectFirstThumb()

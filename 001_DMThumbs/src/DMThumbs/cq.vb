@@ -1,10 +1,10 @@
 Namespace DMThumbs
 ''' <summary>
 ''' The reports store: reports, their thumbnails and the file-name mappings of cache files, held in one
-''' DataSet that is read from and written to bi.ux\dmthreps.gdb (XML with its schema). The pieces also
+''' DataSet that is read from and written to AppGlobals.AppDataFolder\dmthreps.gdb (XML with its schema). The pieces also
 ''' name it ReportDB, cDirectoryInfo, clsDatabase, clsReportsDB and FileListExif (project import aliases).
 ''' Changes are written when the store is closed. Thumbnail images are kept in the store, or as files
-''' under bi.ux\Thumbs when the report says so (ct.ajo False).
+''' under AppGlobals.AppDataFolder\Thumbs when the report says so (ct.ajo False).
 ''' </summary>
 Public Class cq
 
@@ -65,7 +65,7 @@ Public Class cq
         Public ajl As x             ' source file kind
         Public ajm As String        ' comments
         Public ajn As Integer       ' thumbnail count of the source
-        Public ajo As Boolean       ' thumbnails kept in the store (False: as files under bi.ux\Thumbs)
+        Public ajo As Boolean       ' thumbnails kept in the store (False: as files under AppGlobals.AppDataFolder\Thumbs)
     End Structure
 
     ''' <summary>Report header under the names of ReportDB (≡ ct; converts both ways).</summary>
@@ -164,7 +164,7 @@ Public Class cq
         Public Comments As String
         Public VistaFilename As String      ' mapped file name (Vista Filemapping)
         Public pData As Byte()              ' image bytes
-        Public akf As String                ' image file name under bi.ux\Thumbs when not kept in the store
+        Public akf As String                ' image file name under AppGlobals.AppDataFolder\Thumbs when not kept in the store
     End Structure
 
     ''' <summary>Report thumbnail under the names of ReportDB (≡ cx; converts both ways).</summary>
@@ -335,11 +335,11 @@ Public Class cq
 #Region " Store file "
 
     Private Shared Function StoreFile() As String
-        Return IO.Path.Combine(bi.ux, "dmthreps.gdb")
+        Return IO.Path.Combine(AppGlobals.AppDataFolder, "dmthreps.gdb")
     End Function
 
     Private Shared Function ThumbsFolder() As String
-        Return IO.Path.Combine(bi.ux, "Thumbs")
+        Return IO.Path.Combine(AppGlobals.AppDataFolder, "Thumbs")
     End Function
 
     ''' <summary>Opens the store; key is the caller's opaque store argument (sa(om())).</summary>
@@ -382,7 +382,7 @@ Public Class cq
         Try
             Dim path As String = StoreFile()
             If IO.File.Exists(path) Then Return True
-            IO.Directory.CreateDirectory(bi.ux)
+            IO.Directory.CreateDirectory(AppGlobals.AppDataFolder)
             Dim ds As New DataSet("dmthreps")
             DefineTables(ds)
             Save(ds, path)
@@ -787,7 +787,7 @@ Public Class cq
         End Try
     End Function
 
-    ''' <summary>Stores a thumbnail under the next id; an image not kept in the store goes to bi.ux\Thumbs\&lt;id&gt;.dat
+    ''' <summary>Stores a thumbnail under the next id; an image not kept in the store goes to AppGlobals.AppDataFolder\Thumbs\&lt;id&gt;.dat
     ''' unless the thumbnail already names its file.</summary>
     Private Function AddThumb(ByRef thumb As cx, ByVal inStore As Boolean) As Boolean
         If Not Ready() Then Return False

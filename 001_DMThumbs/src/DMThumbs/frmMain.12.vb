@@ -25,12 +25,12 @@ Partial Public Class frmMain
 
         'set the booleans to determine if the scroll bars need to be displayed
         Dim hScrollBarVisible As Boolean
-        If aslpic.Width * zoomValue > picPanel.Width Then
+        If PreviewImage.Width * zoomValue > picPanel.Width Then
             hScrollBarVisible = True
         End If
 
         Dim vScrollBarVisible As Boolean
-        If aslpic.Height * zoomValue > picPanel.Height Then
+        If PreviewImage.Height * zoomValue > picPanel.Height Then
             vScrollBarVisible = True
         End If
 
@@ -330,11 +330,11 @@ Partial Public Class frmMain
 
 
         'dispose of it if it already exists
-        If aslpic IsNot Nothing Then
-            aslpic.Dispose()
-            aslpic = Nothing
+        If PreviewImage IsNot Nothing Then
+            PreviewImage.Dispose()
+            PreviewImage = Nothing
             picThumb.Image = Nothing
-            aslbb = New Byte(0) {}
+            PreviewImageBytes = New Byte(0) {}
         End If
 
         If rad32.Checked Then
@@ -387,10 +387,10 @@ Partial Public Class frmMain
                             Return
                         Else
                             'get the image data
-                            aslpic = ReturnImage(ThumbFile, VistaInfo.DataOffset, _
+                            PreviewImage = ReturnImage(ThumbFile, VistaInfo.DataOffset, _
                                 VistaInfo.DataSize, fsThumbCache)
 
-                            If aslpic Is Nothing Then
+                            If PreviewImage Is Nothing Then
 
                                 If lblResults.Text <> DecodeString("") Then
                                     lblResults.Text = DecodeString("")
@@ -408,7 +408,7 @@ Partial Public Class frmMain
                             lblPicThumb.Visible = False
 
                             'show it mate
-                            picThumb.Image = aslpic
+                            picThumb.Image = PreviewImage
 
                             'set the zoom amount
                             zoomValue = 1
@@ -458,13 +458,13 @@ Partial Public Class frmMain
                                     SDBObj.FileName = ""
                                 End If
 
-                                If aslpic Is Nothing Then
+                                If PreviewImage Is Nothing Then
                                     SDBObj.ThumbWidth = 0
                                     SDBObj.ThumbHeight = 0
                                 Else
-                                    SDBObj.ThumbWidth = CType(aslpic.Width, Short)
-                                    SDBObj.ThumbHeight = CType(aslpic.Height, Short)
-                                    SDBObj.ThumbData = aslbb
+                                    SDBObj.ThumbWidth = CType(PreviewImage.Width, Short)
+                                    SDBObj.ThumbHeight = CType(PreviewImage.Height, Short)
+                                    SDBObj.ThumbData = PreviewImageBytes
                                 End If
 
                                 SDBObj.DataOffset = VistaInfo.DataOffset
@@ -495,10 +495,10 @@ Partial Public Class frmMain
 
             ElseIf OpenedFile Then
                 'get the image data
-                aslpic = ReturnImage("", SdbIndex(SelectedEntry).DataOffset, _
+                PreviewImage = ReturnImage("", SdbIndex(SelectedEntry).DataOffset, _
                     SdbIndex(SelectedEntry).DataSize, FSVista)
 
-                If aslpic Is Nothing Then
+                If PreviewImage Is Nothing Then
 
                     If lblResults.Text <> DecodeString("") Then
                         lblResults.Text = DecodeString("")
@@ -514,7 +514,7 @@ Partial Public Class frmMain
                 lblPicThumb.Visible = False
 
                 'show it mate
-                picThumb.Image = aslpic
+                picThumb.Image = PreviewImage
 
                 'set the zoom amount
                 zoomValue = 1

@@ -27,9 +27,9 @@ Partial Public Class frmMain
 		
 		If bfv = False Then
 			
-			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
+			CurrentImage.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
-			picThumb.Image = va
+			picThumb.Image = CurrentImage
 			
 			If bfq <> 1 Then qn()
 			
@@ -44,9 +44,9 @@ Partial Public Class frmMain
 				overflow = (picThumb.Image.Height + picThumb.Top) - picPanel.Height
 			End If
 			
-			va.RotateFlip(RotateFlipType.Rotate90FlipNone)
+			CurrentImage.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
-			picThumb.Image = va
+			picThumb.Image = CurrentImage
 			
 			If bfq <> 1 Then qn()
 			
@@ -87,56 +87,56 @@ Partial Public Class frmMain
 			End If
 		Else
 			bgn = bgn + 1
-			FileString = alz("Sru yyj$2+!.""+/#") & bgn
+			FileString = DecodeText("Sru yyj$2+!.""+/#") & bgn
 		End If
 		
 		Dim filter As String
-		If uz(0) = 255 And uz(1) = 216 Then						'JPEG
+		If CurrentImageData(0) = 255 And CurrentImageData(1) = 216 Then						'JPEG
 			filter = "JPEG Files (*.jpg)|*.jpg|All files|*.*"
-		ElseIf uz(0) = 66 And uz(1) = 77 Then						'BMP
-			filter = alz("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
-			If FileString.EndsWith(alz("equ")) = False Then
+		ElseIf CurrentImageData(0) = 66 And CurrentImageData(1) = 77 Then						'BMP
+			filter = DecodeText("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
+			If FileString.EndsWith(DecodeText("equ")) = False Then
 				If FileString.LastIndexOf(".") > 0 Then
 					FileString = FileString.Substring(0, FileString.LastIndexOf("."))
-					FileString = FileString & alz("2gsw")
+					FileString = FileString & DecodeText("2gsw")
 				End If
 			End If
-		ElseIf uz(0) = 137 And uz(1) = 80 Then					'PNG
-			filter = alz("g+%:d.#*)@ILQ982P|SX@?9")
-		ElseIf uz(0) = 215 And uz(1) = 205 Then				'WMF
-			filter = alz("n*$:d.#*)@ILQ@71P|SXG>8")
-		ElseIf uz(0) = 71 And uz(1) = 73 Then					'GIF
-			filter = alz("^&$:d.#*)@ILQ031P|SX7:8")
+		ElseIf CurrentImageData(0) = 137 And CurrentImageData(1) = 80 Then					'PNG
+			filter = DecodeText("g+%:d.#*)@ILQ982P|SX@?9")
+		ElseIf CurrentImageData(0) = 215 And CurrentImageData(1) = 205 Then				'WMF
+			filter = DecodeText("n*$:d.#*)@ILQ@71P|SXG>8")
+		ElseIf CurrentImageData(0) = 71 And CurrentImageData(1) = 73 Then					'GIF
+			filter = DecodeText("^&$:d.#*)@ILQ031P|SX7:8")
 		Else
-			filter = alz("T%&6]&*$3<EHMJJ|MRO")
+			filter = DecodeText("T%&6]&*$3<EHMJJ|MRO")
 		End If
 		
 		With SFD1
 			.Title = ""
 			.FileName = FileString
 			.Filter = filter
-			If wk = 1 Then										'my pics
+			If SaveFolderMode = 1 Then										'my pics
 				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
-			ElseIf wk = 2 Then									'my docs
+			ElseIf SaveFolderMode = 2 Then									'my docs
 				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-			ElseIf wk = 3 Then									'specific folder
-				If My.Computer.FileSystem.DirectoryExists(wl) = True Then
-					.InitialDirectory = wl
+			ElseIf SaveFolderMode = 3 Then									'specific folder
+				If My.Computer.FileSystem.DirectoryExists(LastSaveFolder) = True Then
+					.InitialDirectory = LastSaveFolder
 				Else
 					.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
 				End If
 			End If
 			If .ShowDialog = Windows.Forms.DialogResult.OK Then
-				wl = System.IO.Path.GetDirectoryName(.FileName)
-				txtLastSavePath.Text = wl
+				LastSaveFolder = System.IO.Path.GetDirectoryName(.FileName)
+				txtLastSavePath.Text = LastSaveFolder
 				FileString = .FileName
 				Try
 					outFile = New FileStream(FileString, FileMode.Create)
-					outFile.Write(uz, 0, uz.Length)
+					outFile.Write(CurrentImageData, 0, CurrentImageData.Length)
 					outFile.Close()
 				Catch
 					If Not outFile Is Nothing Then outFile.Close()
-					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+					ShowError(DecodeText("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 				End Try
 			End If
 		End With
@@ -160,32 +160,32 @@ Partial Public Class frmMain
 			End If
 		Else
 			bgn = bgn + 1
-			FileString = alz("_t' qY#szyt") & bgn
+			FileString = DecodeText("_t' qY#szyt") & bgn
 		End If
-		FileString = FileString & alz("2gsw")
-		Dim filter As String = alz("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
+		FileString = FileString & DecodeText("2gsw")
+		Dim filter As String = DecodeText("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
 		
 		With SFD1
-			.Title = alz("p$:*Ae=;<0:AI%96INC;Q E:A@WyQ")
+			.Title = DecodeText("p$:*Ae=;<0:AI%96INC;Q E:A@WyQ")
 			.FileName = FileString
 			.Filter = filter
-			If wk = 1 Then										'my pics
+			If SaveFolderMode = 1 Then										'my pics
 				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
-			ElseIf wk = 2 Then									'my docs
+			ElseIf SaveFolderMode = 2 Then									'my docs
 				.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-			ElseIf wk = 3 Then									'specific folder
-				If My.Computer.FileSystem.DirectoryExists(wl) = True Then
-					.InitialDirectory = wl
+			ElseIf SaveFolderMode = 3 Then									'specific folder
+				If My.Computer.FileSystem.DirectoryExists(LastSaveFolder) = True Then
+					.InitialDirectory = LastSaveFolder
 				Else
 					.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyPictures
 				End If
 			End If
 			If .ShowDialog = Windows.Forms.DialogResult.OK Then
-				wl = System.IO.Path.GetDirectoryName(.FileName)
-				txtLastSavePath.Text = wl
+				LastSaveFolder = System.IO.Path.GetDirectoryName(.FileName)
+				txtLastSavePath.Text = LastSaveFolder
 				FileString = .FileName
 				Try
-					Dim imageStream As MemoryStream = amg(picThumb.Image)
+					Dim imageStream As MemoryStream = ImageToBmpStream(picThumb.Image)
 					If imageStream Is Nothing = False Then
 						outFile = New FileStream(FileString, FileMode.Create)
 						Dim buffer(imageStream.Length - 1) As Byte
@@ -197,11 +197,11 @@ Partial Public Class frmMain
 						outFile.Close()
 						imageStream.Dispose()
 					Else
-						alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+						ShowError(DecodeText("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 					End If
 				Catch
 					If Not outFile Is Nothing Then outFile.Close()
-					alt(alz("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
+					ShowError(DecodeText("z42@4KH3FO6DR=KLJNXQ@VJPJ_YUb\QOfRVZTy"), "RENRITIA Thumbs", Me.Handle, "")
 				End Try
 			End If
 		End With
@@ -213,29 +213,29 @@ Partial Public Class frmMain
 	Private Sub ru(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
 		If bfa = True Then
 			If bfb = x.lk Then
-				If vd < bfn Then
-					oo(vd + 1)
+				If CurrentPage < bfn Then
+					oo(CurrentPage + 1)
 				Else
 					btnNextPage.Enabled = False
 				End If
 			Else
-				If vd < bfo Then
-					oo(vd + 1)
+				If CurrentPage < bfo Then
+					oo(CurrentPage + 1)
 				Else
 					btnNextPage.Enabled = False
 				End If
 			End If
 		Else
-			If vd < bfp Then
-				oo(vd + 1)
+			If CurrentPage < bfp Then
+				oo(CurrentPage + 1)
 			Else
 				btnNextPage.Enabled = False
 			End If
 		End If
 	End Sub
 	Private Sub rv(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPreviousPage.Click
-		If vd > 1 Then
-			oo(vd - 1)
+		If CurrentPage > 1 Then
+			oo(CurrentPage - 1)
 		Else
 			btnPreviousPage.Enabled = False
 		End If
@@ -247,7 +247,7 @@ Partial Public Class frmMain
 		If lvwCacheDetails.Cursor Is Cursors.Help Then
 			heightAdjust = 0
 			With frmToolTip
-				.TextLabel.Text = alz("{47yxqsJ303:!3>=EPT@L2;34\>[QCRA;O;3<?>>;`") & vbCrLf & vbCrLf & alz("G\^ir\Zn\wj_x jpfpzjl(""rp,qo(u1s&x5/%*#:/'=(2980-<E4:HB75L547=;R9G>VBFJDNBOHWn") & vbCrLf & vbCrLf & alz("") & vbCrLf & vbCrLf & alz("Uhpji qwq+m .x)v$3""(6$""0$;8+/0@9,4.-?GA64K4AEF:IGGG>DJDYHMBIH_NTb\QOf`Uc\R_S\`pZ`kif\ux`dlpy1")
+				.TextLabel.Text = DecodeText("{47yxqsJ303:!3>=EPT@L2;34\>[QCRA;O;3<?>>;`") & vbCrLf & vbCrLf & DecodeText("G\^ir\Zn\wj_x jpfpzjl(""rp,qo(u1s&x5/%*#:/'=(2980-<E4:HB75L547=;R9G>VBFJDNBOHWn") & vbCrLf & vbCrLf & DecodeText("") & vbCrLf & vbCrLf & DecodeText("Uhpji qwq+m .x)v$3""(6$""0$;8+/0@9,4.-?GA64K4AEF:IGGG>DJDYHMBIH_NTb\QOf`Uc\R_S\`pZ`kif\ux`dlpy1")
 	
 				If wm = False Then
 					.TextLabel.Text = .TextLabel.Text & vbCrLf & vbCrLf & ye
@@ -273,15 +273,15 @@ Partial Public Class frmMain
 		If lvwCacheDetails.SelectedItems.Count > 0 Then
 			index = lvwCacheDetails.SelectedIndices(0)
 			'get page
-			page = CInt(Int(index / yg)) + 1
-			ve = index
-			If vd <> page Then
+			page = CInt(Int(index / ItemsPerPage)) + 1
+			SelectedItemIndex = index
+			If CurrentPage <> page Then
 				oo(page)
 			Else
 				'get index
-				pageStart = (page - 1) * yg
-				index = ve - pageStart
-				If index < yg Then
+				pageStart = (page - 1) * ItemsPerPage
+				index = SelectedItemIndex - pageStart
+				If index < ItemsPerPage Then
 					If bga = False Then									'prevents going into an inf loop from lvwcache
 						If lvwCacheThumbs.Items(index).Selected = False Then
 							bgb = True									'prevent event from unselecting this listview
@@ -293,7 +293,7 @@ Partial Public Class frmMain
 				End If
 			End If
 			If bga = True Then
-				lvwCacheDetails.Items(ve).EnsureVisible()
+				lvwCacheDetails.Items(SelectedItemIndex).EnsureVisible()
 			Else
 				lvwCacheDetails.Select()
 			End If
@@ -330,9 +330,9 @@ Partial Public Class frmMain
 		Return result
 	End Function
 	Private Sub sb(ByVal forReports As Boolean)
-		Dim reportText As String = alz("")
+		Dim reportText As String = DecodeText("")
 		Dim entryText As String
-		entryText = alz("")
+		entryText = DecodeText("")
 		
 		If forReports = True Then
 			mnuDeleteReport.Text = reportText
@@ -354,7 +354,7 @@ Partial Public Class frmMain
 			mnuDeleteReport.Text = entryText
 			mnuDeleteComment.Visible = True
 			mnuAddComment.Visible = True
-			mnuAddComment.Text = alz("dqrzueY!ep!az")
+			mnuAddComment.Text = DecodeText("dqrzueY!ep!az")
 			mnuSep.Visible = True
 			
 			If dgv1.Rows.Count = 0 Then
@@ -372,7 +372,7 @@ Partial Public Class frmMain
 						mnuDeleteComment.Enabled = False
 						mnuAddComment.Enabled = True
 					Else
-						mnuAddComment.Text = alz("")
+						mnuAddComment.Text = DecodeText("")
 						mnuAddComment.Enabled = True
 						mnuDeleteComment.Enabled = True
 					End If
@@ -386,7 +386,7 @@ Partial Public Class frmMain
 		If lvwReports.Cursor Is Cursors.Help Then
 			heightAdjust = 0
 			With frmToolTip
-				.TextLabel.Text = alz("7YUYMMe=Q]]addmW]hfcYrmv]xjhsu""rj%gst)!p!!%((10'.5#x3#:#3'$8**P") & vbCrLf & vbCrLf & alz("s/6=&%3A*:.+?1H/JB6BBFIQ=GKU<JVYBADJH_\NLVdS_gVaj\`SWYYqgjhpd`bbzticw$f&ymyy""%-r#u)2&(.6x)0$!%;>)=/:<D0:>HB71EM658><a") & vbCrLf & vbCrLf & alz(",LBE\C^VJVVZ]eSM`iQUV`nWg[Xl^^vulszaef#xm tjwktx%.($1+ y5-!--14<$<?7/.0=E.861:9?9NH=;RAF;BAXMM[UJH_9N\UKXLUYaj4Zec`VorYg^v_emnsjpj$,Gkl)#z,_s$$(+:B") & vbCrLf & vbCrLf & alz("qsykGbIp?CM)=HJ8S<;>DBQZTIG^XM[TJWKTXhOSTVVnhdqk`^umammqt!ylpq&im)#sm&.'y0w30""$z%9(3<%867+5<5CF?2:43E77O>DRLA?V,OCUIFY^;NTKW`s")
+				.TextLabel.Text = DecodeText("7YUYMMe=Q]]addmW]hfcYrmv]xjhsu""rj%gst)!p!!%((10'.5#x3#:#3'$8**P") & vbCrLf & vbCrLf & DecodeText("s/6=&%3A*:.+?1H/JB6BBFIQ=GKU<JVYBADJH_\NLVdS_gVaj\`SWYYqgjhpd`bbzticw$f&ymyy""%-r#u)2&(.6x)0$!%;>)=/:<D0:>HB71EM658><a") & vbCrLf & vbCrLf & DecodeText(",LBE\C^VJVVZ]eSM`iQUV`nWg[Xl^^vulszaef#xm tjwktx%.($1+ y5-!--14<$<?7/.0=E.861:9?9NH=;RAF;BAXMM[UJH_9N\UKXLUYaj4Zec`VorYg^v_emnsjpj$,Gkl)#z,_s$$(+:B") & vbCrLf & vbCrLf & DecodeText("qsykGbIp?CM)=HJ8S<;>DBQZTIG^XM[TJWKTXhOSTVVnhdqk`^umammqt!ylpq&im)#sm&.'y0w30""$z%9(3<%867+5<5CF?2:43E77O>DRLA?V,OCUIFY^;NTKW`s")
 		
 				If wm = False Then
 					.TextLabel.Text = .TextLabel.Text & vbCrLf & vbCrLf & ye
@@ -431,13 +431,13 @@ Partial Public Class frmMain
 			
 			If bgg = True Then
 				bgi = True
-				message = alz("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & alz("")
-				If uv = False Then
+				message = DecodeText("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & DecodeText("")
+				If UseCustomDialogs = False Then
 					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
 						sp(sender, New System.EventArgs())
 					End If
 				Else															'modern form
-					If anh(Handle, "RENRITIA Thumbs", "", message, bo.abf, bn.abd) = bp.abi Then
+					If ShowTaskDialog(Handle, "RENRITIA Thumbs", "", message, DialogButtons.YesNo, DialogIcon.Question) = DialogOutcome.Yes Then
 						sp(sender, New System.EventArgs())
 					End If
 				End If
@@ -467,7 +467,7 @@ Partial Public Class frmMain
 			bgd = True
 			Me.Cursor = Cursors.WaitCursor
 			
-			success = reports.ara("", reportId, True, vf)
+			success = reports.ara("", reportId, True, ActiveReport)
 			
 			Me.Cursor = Cursors.Default
 			bgd = False
@@ -486,72 +486,72 @@ Partial Public Class frmMain
 				End If
 			End If
 			
-			If vf.aja <> Nothing Then
-				DTPicker1.Text = vf.aja.ToShortDateString
+			If ActiveReport.aja <> Nothing Then
+				DTPicker1.Text = ActiveReport.aja.ToShortDateString
 			End If
-			txtSubject.Text = vf.ajc
-			txtPreparedBy.Text = vf.ajb
+			txtSubject.Text = ActiveReport.ajc
+			txtPreparedBy.Text = ActiveReport.ajb
 			
-			txtRef1.Text = vf.ajd							'report header
-			txtRef2.Text = vf.aje							'report header
+			txtRef1.Text = ActiveReport.ajd							'report header
+			txtRef2.Text = ActiveReport.aje							'report header
 			
-			If vf.ajf <> "" Then
-				lblRepRef1.Text = vf.ajf
+			If ActiveReport.ajf <> "" Then
+				lblRepRef1.Text = ActiveReport.ajf
 			Else
 				If PrefRef1 <> "" Then
 					lblRepRef1.Text = PrefRef1
 				Else
-					lblRepRef1.Text = alz("")
+					lblRepRef1.Text = DecodeText("")
 				End If
 			End If
 			lblRepRef1.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef1.Width
 			
-			If vf.ajg <> "" Then
-				lblRepRef2.Text = vf.ajg
+			If ActiveReport.ajg <> "" Then
+				lblRepRef2.Text = ActiveReport.ajg
 			Else
 				If PrefRef2 <> "" Then
 					lblRepRef2.Text = PrefRef2
 				Else
-					lblRepRef2.Text = alz("")
+					lblRepRef2.Text = DecodeText("")
 				End If
 			End If
 			lblRepRef2.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef2.Width
-			txtFilename.Text = vf.ajh
-			If vf.ajl = cq.x.lk Then						  '1	  cache index
-				txtFileType.Text = alz("^s&zprqtzx") & "_idx.db"
-			ElseIf vf.ajl = cq.x.ll Then			'2		  thumbs32
-				txtFileType.Text = alz("^s&zprqtzx") & "_32.db"
-			ElseIf vf.ajl = cq.x.lm Then			'3		  thumbs96
-				txtFileType.Text = alz("^s&zprqtzx") & "_96.db"
-			ElseIf vf.ajl = cq.x.ln Then			'4		  thumbs256
-				txtFileType.Text = alz("^s&zprqtzx") & "_256.db"
-			ElseIf vf.ajl = cq.x.lo Then			'5		  thumbs1024
-				txtFileType.Text = alz("^s&zprqtzx") & "_1024.db"
-			ElseIf vf.ajl = cq.x.lp Then			'6		  cache list
-				txtFileType.Text = alz("5Ls 1238&+6""U&8<@")
+			txtFilename.Text = ActiveReport.ajh
+			If ActiveReport.ajl = cq.x.lk Then						  '1	  cache index
+				txtFileType.Text = DecodeText("^s&zprqtzx") & "_idx.db"
+			ElseIf ActiveReport.ajl = cq.x.ll Then			'2		  thumbs32
+				txtFileType.Text = DecodeText("^s&zprqtzx") & "_32.db"
+			ElseIf ActiveReport.ajl = cq.x.lm Then			'3		  thumbs96
+				txtFileType.Text = DecodeText("^s&zprqtzx") & "_96.db"
+			ElseIf ActiveReport.ajl = cq.x.ln Then			'4		  thumbs256
+				txtFileType.Text = DecodeText("^s&zprqtzx") & "_256.db"
+			ElseIf ActiveReport.ajl = cq.x.lo Then			'5		  thumbs1024
+				txtFileType.Text = DecodeText("^s&zprqtzx") & "_1024.db"
+			ElseIf ActiveReport.ajl = cq.x.lp Then			'6		  cache list
+				txtFileType.Text = DecodeText("5Ls 1238&+6""U&8<@")
 			Else
 				txtFileType.Text = ""
 			End If
 			
-			If vf.ajn > 0 Then								'7	  count
-				txtThumbCount.Text = vf.ajn
+			If ActiveReport.ajn > 0 Then								'7	  count
+				txtThumbCount.Text = ActiveReport.ajn
 			Else
 				txtThumbCount.Text = ""
 			End If
 			
-			If vf.ajk <> Nothing Then						'8
-				txtCreationDate.Text = vf.ajk.ToShortDateString & " " & vf.ajk.ToShortTimeString
+			If ActiveReport.ajk <> Nothing Then						'8
+				txtCreationDate.Text = ActiveReport.ajk.ToShortDateString & " " & ActiveReport.ajk.ToShortTimeString
 			Else
 				txtCreationDate.Text = ""
 			End If
 			
-			txtHash.Text = vf.aji						  '9		  hash
-			txtComments.Text = vf.ajm						'10		comments
+			txtHash.Text = ActiveReport.aji						  '9		  hash
+			txtComments.Text = ActiveReport.ajm						'10		comments
 			
-			reports.aqv(vf.aiy, loadFailed, dgv1)
+			reports.aqv(ActiveReport.aiy, loadFailed, dgv1)
 			If loadFailed = True Then
-				message = alz("1NMF]RJ`ZOMd^SaZPbkU[Woceksei\`xnqoqgup#&mw *$tv&/'v''+.D") & vbCrLf & vbCrLf & alz("s-+B<1?8.H48<6ENA6OR:>UHEPQHNHk")
-				alt(message, "RENRITIA Thumbs", Me.Handle, "")
+				message = DecodeText("1NMF]RJ`ZOMd^SaZPbkU[Woceksei\`xnqoqgup#&mw *$tv&/'v''+.D") & vbCrLf & vbCrLf & DecodeText("s-+B<1?8.H48<6ENA6OR:>UHEPQHNHk")
+				ShowError(message, "RENRITIA Thumbs", Me.Handle, "")
 			End If
 			
 			reports.arn()
@@ -563,13 +563,13 @@ Partial Public Class frmMain
 			
 			If bgg = True Then
 				bgi = True
-				message = alz("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & alz("")
-				If uv = False Then
+				message = DecodeText("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & DecodeText("")
+				If UseCustomDialogs = False Then
 					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
 						sp(sender, New System.EventArgs())
 					End If
 				Else							'modern form
-					If anh(Handle, "RENRITIA Thumbs", "", message, bo.abf, bn.abd) = bp.abi Then
+					If ShowTaskDialog(Handle, "RENRITIA Thumbs", "", message, DialogButtons.YesNo, DialogIcon.Question) = DialogOutcome.Yes Then
 						sp(sender, New System.EventArgs())
 					End If
 				End If
@@ -591,21 +591,21 @@ Partial Public Class frmMain
 		DTPicker1.Enabled = False
 		lvwReports.Items.Clear()
 		dgv1.Rows.Clear()
-		txtSubject.Text = alz("")
+		txtSubject.Text = DecodeText("")
 		txtSubject.ReadOnly = True
-		txtPreparedBy.Text = alz("")
+		txtPreparedBy.Text = DecodeText("")
 		txtPreparedBy.ReadOnly = True
-		txtRef1.Text = alz("")
+		txtRef1.Text = DecodeText("")
 		txtRef1.ReadOnly = True
-		txtRef2.Text = alz("")
+		txtRef2.Text = DecodeText("")
 		txtRef2.ReadOnly = True
-		txtFilename.Text = alz("")
-		txtFileType.Text = alz("")
-		txtThumbCount.Text = alz("")
-		txtComments.Text = alz("")
+		txtFilename.Text = DecodeText("")
+		txtFileType.Text = DecodeText("")
+		txtThumbCount.Text = DecodeText("")
+		txtComments.Text = DecodeText("")
 		txtComments.ReadOnly = True
-		txtHash.Text = alz("")
-		txtCreationDate.Text = alz("")
+		txtHash.Text = DecodeText("")
+		txtCreationDate.Text = DecodeText("")
 	End Sub
 
 End Class

@@ -24,11 +24,11 @@ Namespace DMThumbs
             '  to the cache DB
             '=====================================================================
             If bgd = True Then
-                bi.alt(bi.alz("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "DM Thumbs", Me.Handle, bi.alz(""))
+                AppGlobals.ShowError(AppGlobals.DecodeText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "DM Thumbs", Me.Handle, AppGlobals.DecodeText(""))
                 Exit Sub
             End If
 
-            If bi.vj = True Then
+            If AppGlobals.vj = True Then
                 Exit Sub
             End If
 
@@ -52,7 +52,7 @@ Namespace DMThumbs
 
                     Ayol = mgr.arl(dbn)
                     If Ayol = False Then
-                        bi.alw()
+                        AppGlobals.ShowGenericError()
                         ol()
                         bgo = False
                         Exit Sub
@@ -63,23 +63,23 @@ Namespace DMThumbs
                     Ayol = mgr.arb(bez, 0, True, structG)
                     Dim szmsg, szmsg1 As String
                     Dim response As MsgBoxResult
-                    Dim Ans As bi.bp
+                    Dim Ans As AppGlobals.DialogOutcome
 
                     If Ayol = True Then
                         '=============================================================
                         'Format the message for this action and show the user
-                        szmsg1 = bi.alz("Quys/]r'(yy")
-                        szmsg = bi.alz("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(structG.ajt) + bi.alz(")oy%$wt(?") + vbCrLf + vbCrLf & _
-                                bi.alz("")
+                        szmsg1 = AppGlobals.DecodeText("Quys/]r'(yy")
+                        szmsg = AppGlobals.DecodeText("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(structG.ajt) + AppGlobals.DecodeText(")oy%$wt(?") + vbCrLf + vbCrLf & _
+                                AppGlobals.DecodeText("")
 
-                        If bi.uv = False Then
+                        If AppGlobals.UseCustomDialogs = False Then
                             response = MsgBox(szmsg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, szmsg1)   ' Define title.
                             If response = MsgBoxResult.No Then    ' User chose No.
                                 Exit Sub
                             End If
                         Else
-                            Ans = bi.anh(Me.Handle, "DM Thumbs", szmsg1, szmsg, bi.bo.abj, bi.bn.abd)
-                            If Ans = bi.bp.abj Then
+                            Ans = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", szmsg1, szmsg, AppGlobals.DialogButtons.YesOrNo, AppGlobals.DialogIcon.Question)
+                            If Ans = AppGlobals.DialogOutcome.No Then
                                 Exit Sub
                             End If
 
@@ -92,8 +92,8 @@ Namespace DMThumbs
 
                     mgr.arn()
 
-                    FilenameOnly = My.Computer.FileSystem.SpecialDirectories.ProgramFiles.Substring(0, 1) + bi.anq(2, "")
-                    bgz = FilenameOnly + bi.alz("")
+                    FilenameOnly = My.Computer.FileSystem.SpecialDirectories.ProgramFiles.Substring(0, 1) + AppGlobals.IndexedText(2, "")
+                    bgz = FilenameOnly + AppGlobals.DecodeText("")
 
                     If bgy Then
                         If My.Computer.FileSystem.FileExists(bgz) Then
@@ -110,17 +110,17 @@ Namespace DMThumbs
                                 My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                             End If
 
-                            Dim DialogWithProgressBar2 As ae = New ae
-                            DialogWithProgressBar2.Text = bi.alz("^s()#)#8$(,&0$1*9")
-                            DialogWithProgressBar2.printLabel.Text = bi.alz("^02<-3-B?28/;DAX554N:>B<abc")
+                            Dim DialogWithProgressBar2 As ProgressDialog = New ProgressDialog
+                            DialogWithProgressBar2.Text = AppGlobals.DecodeText("^s()#)#8$(,&0$1*9")
+                            DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("^02<-3-B?28/;DAX554N:>B<abc")
                             DialogWithProgressBar2.GeneralUse = True
                             DialogWithProgressBar2.StartPosition = FormStartPosition.CenterScreen
-                            DialogWithProgressBar2.btnCancel.Text = bi.alz(bi.xr)
+                            DialogWithProgressBar2.btnCancel.Text = AppGlobals.DecodeText(AppGlobals.CancelCaption)
                             DialogWithProgressBar2.btnCancel.Enabled = True
                             DialogWithProgressBar2.Show()
                             DialogWithProgressBar2.Refresh()
 
-                            Ayol = bi.anr(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                            Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
                             If Ayol = False Then
                                 If DialogWithProgressBar2.CancelledOp = True Then
                                     'delete the file here FYI
@@ -139,10 +139,10 @@ Namespace DMThumbs
                             End If
                             '======================================================================================
 
-                            DialogWithProgressBar2.printLabel.Text = bi.alz("`)w &,&;b+/)@s,.<STU")
+                            DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                             DialogWithProgressBar2.gspb.Value = 0
 
-                            Dim gfrm As h = New h
+                            Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                             Dim objArray() As String   '  OF CLASS h
                             If bfb = x.lk Then
@@ -184,10 +184,10 @@ Namespace DMThumbs
                             Dim DBFilename() As String
                             ReDim DBFilename(objArray.Length - 1)
 
-                            DialogWithProgressBar2.printLabel.Text = bi.anq(4, "")
+                            DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                             DialogWithProgressBar2.gspb.Value = 0
 
-                            gfrm.au(DeskewImportedFromDBTable)
+                            gfrm.Open(DeskewImportedFromDBTable)
 
                             Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
                             gfrm.GetData(TempFilename, DialogWithProgressBar2)
@@ -197,7 +197,7 @@ Namespace DMThumbs
 
                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                     Try
-                                        gfrm.av()
+                                        gfrm.Close()
                                         My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                     Catch ex As Exception
 
@@ -216,7 +216,7 @@ Namespace DMThumbs
                             Next
 
                             'Try to reinsert the qpw file here - part of the retrieval process as well
-                            If bi.wn = True Then
+                            If AppGlobals.SearchFreespace = True Then
                                 Dim EF As Integer = 0
                                 Dim ArrayObj() As String
                                 ReDim ArrayObj(0)
@@ -235,20 +235,20 @@ Namespace DMThumbs
                                 Next
 
                                 If EF > 0 Then
-                                    DialogWithProgressBar2.printLabel.Text = bi.alz("")
+                                    DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                     DialogWithProgressBar2.gspb.Value = 0
 
                                     TempFilename = New String(ArrayObj.Length - 1) {}
                                     Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                    gfrm.ar(TempFilename, DialogWithProgressBar2)
+                                    gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                     If (DialogWithProgressBar2.CancelledOp = True) Then
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
 
                                         Try
-                                            gfrm.av()
+                                            gfrm.Close()
                                             My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                         Catch ex As Exception
 
@@ -273,7 +273,7 @@ Namespace DMThumbs
                                 End If
 
                             End If
-                            gfrm.av()
+                            gfrm.Close()
 
                             'Now delete the temp working file so things work again the very next time
                             If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -318,7 +318,7 @@ Namespace DMThumbs
                                 If mgr.InternalError = cq.cs.ais Then
                                     Ayol = mgr.aqk(dbn)
                                     If Ayol = False Then
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -327,7 +327,7 @@ Namespace DMThumbs
                                     End If
                                     Ayol = mgr.arl(dbn)
                                     If Ayol = False Then
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -335,7 +335,7 @@ Namespace DMThumbs
                                         Exit Sub
                                     End If
                                 Else
-                                    bi.alw()
+                                    AppGlobals.ShowGenericError()
                                     ol()
                                     bgo = False
                                     DialogWithProgressBar2.Close()
@@ -349,7 +349,7 @@ Namespace DMThumbs
 
                             glast = mgr.aqp()
                             If glast < 0 Then
-                                bi.alw()
+                                AppGlobals.ShowGenericError()
                                 ol()
                                 bgo = False
                                 DialogWithProgressBar2.Close()
@@ -370,7 +370,7 @@ Namespace DMThumbs
                             structG.aji = bez
                             Ayol = mgr.ark(structG)
                             If Ayol = False Then
-                                bi.alw()
+                                AppGlobals.ShowGenericError()
                                 ol()
                                 bgo = False
                                 DialogWithProgressBar2.Close()
@@ -391,7 +391,7 @@ Namespace DMThumbs
 
                                 glast = mgr.aqr()
                                 If glast < 0 Then
-                                    bi.alw()
+                                    AppGlobals.ShowGenericError()
                                     ol()
                                     bgo = False
                                     DialogWithProgressBar2.Close()
@@ -404,7 +404,7 @@ Namespace DMThumbs
                                     Exit Sub
                                 End If
 
-                                DialogWithProgressBar2.printLabel.Text = bi.alz("i*zx1'-'<&$8&((;.STU")        'Processing files
+                                DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("i*zx1'-'<&$8&((;.STU")        'Processing files
                                 DialogWithProgressBar2.gspb.Maximum = indx - 1
 
                                 DialogWithProgressBar2.Refresh()
@@ -431,7 +431,7 @@ Namespace DMThumbs
 
                                 If Ayol = True Then
                                     Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                    If bi.vf.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                    If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
 
                                         dgv1.Rows.Clear()
                                         Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
@@ -445,11 +445,11 @@ Namespace DMThumbs
                             DialogWithProgressBar2.Close()
                             DialogWithProgressBar2.Dispose()
 
-                            Dim msgx As String = bi.anq(8, "") + vbCrLf + vbCrLf + CStr(indx) + bi.anq(8, "")
-                            If bi.uv = False Then
+                            Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                            If AppGlobals.UseCustomDialogs = False Then
                                 MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
                             Else
-                                Dim DoneAns As bi.bp = bi.anh(Me.Handle, "DM Thumbs", bi.anq(8, ""), msgx, bi.bo.abh, bi.bn.abf)
+                                Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                             End If
 
                             mgr.arn()
@@ -468,9 +468,9 @@ Namespace DMThumbs
 
                         Else
 
-                            If bi.wh = 3 Then
-                                If My.Computer.FileSystem.DirectoryExists(bi.wi) Then
-                                    OFD1.InitialDirectory = bi.wi
+                            If AppGlobals.StartFolderMode = 3 Then
+                                If My.Computer.FileSystem.DirectoryExists(AppGlobals.LastFolder) Then
+                                    OFD1.InitialDirectory = AppGlobals.LastFolder
                                 Else
 
                                     OFD1.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
@@ -482,8 +482,8 @@ Namespace DMThumbs
                             End If
 
                             With OFD1
-                                .Title = bi.alz("")
-                                .Filter = bi.alz("v.4+7@=Fl nJq:>8GPY\a>>=`|chEED")
+                                .Title = AppGlobals.DecodeText("")
+                                .Filter = AppGlobals.DecodeText("v.4+7@=Fl nJq:>8GPY\a>>=`|chEED")
                                 .FileName = ""
                                 .Multiselect = False    'False - just one file is expected to be selected at a time.
 
@@ -506,16 +506,16 @@ Namespace DMThumbs
                                         My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                     End If
 
-                                    Dim DialogWithProgressBar2 As ae = New ae
-                                    DialogWithProgressBar2.Text = bi.alz("^s()#)#8$(,&0$1*9")
-                                    DialogWithProgressBar2.printLabel.Text = bi.alz("^02<-3-B?28/;DAX554N:>B<abc")
+                                    Dim DialogWithProgressBar2 As ProgressDialog = New ProgressDialog
+                                    DialogWithProgressBar2.Text = AppGlobals.DecodeText("^s()#)#8$(,&0$1*9")
+                                    DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("^02<-3-B?28/;DAX554N:>B<abc")
                                     DialogWithProgressBar2.GeneralUse = True
                                     DialogWithProgressBar2.StartPosition = FormStartPosition.CenterScreen
-                                    DialogWithProgressBar2.btnCancel.Text = bi.alz("Ihvlow")
+                                    DialogWithProgressBar2.btnCancel.Text = AppGlobals.DecodeText("Ihvlow")
                                     DialogWithProgressBar2.btnCancel.Enabled = True
                                     DialogWithProgressBar2.Show()
 
-                                    Ayol = bi.anr(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                                    Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
                                     If Ayol = False Then
                                         If DialogWithProgressBar2.CancelledOp = True Then
                                             'delete the file here FYI
@@ -534,10 +534,10 @@ Namespace DMThumbs
                                     End If
                                     '======================================================================================
 
-                                    DialogWithProgressBar2.printLabel.Text = bi.alz("`)w &,&;b+/)@s,.<STU")
+                                    DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                                     DialogWithProgressBar2.gspb.Value = 0
 
-                                    Dim gfrm As h = New h
+                                    Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                                     Dim objArray() As String   '  OF CLASS h
                                     If bfb = x.lk Then
@@ -579,10 +579,10 @@ Namespace DMThumbs
                                     Dim DBFilename() As String
                                     ReDim DBFilename(objArray.Length - 1)
 
-                                    DialogWithProgressBar2.printLabel.Text = bi.anq(4, "")
+                                    DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                                     DialogWithProgressBar2.gspb.Value = 0
 
-                                    gfrm.au(DeskewImportedFromDBTable)
+                                    gfrm.Open(DeskewImportedFromDBTable)
 
                                     Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
                                     gfrm.GetData(TempFilename, DialogWithProgressBar2)
@@ -592,7 +592,7 @@ Namespace DMThumbs
 
                                         If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                             Try
-                                                gfrm.av()
+                                                gfrm.Close()
                                                 My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                             Catch ex As Exception
 
@@ -611,7 +611,7 @@ Namespace DMThumbs
                                     Next
 
                                     'Try to reinsert the qpw file here - part of the retrieval process as well
-                                    If bi.wn = True Then
+                                    If AppGlobals.SearchFreespace = True Then
                                         Dim EF As Integer = 0
                                         Dim ArrayObj() As String
                                         ReDim ArrayObj(0)
@@ -630,13 +630,13 @@ Namespace DMThumbs
                                         Next
 
                                         If EF > 0 Then
-                                            DialogWithProgressBar2.printLabel.Text = bi.alz("")
+                                            DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                             DialogWithProgressBar2.gspb.Value = 0
 
                                             TempFilename = New String(ArrayObj.Length - 1) {}
                                             Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                            gfrm.ar(TempFilename, DialogWithProgressBar2)
+                                            gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                             If (DialogWithProgressBar2.CancelledOp = True) Then
                                                 DialogWithProgressBar2.Close()
@@ -644,7 +644,7 @@ Namespace DMThumbs
 
                                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                                     Try
-                                                        gfrm.av()
+                                                        gfrm.Close()
                                                         My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                                     Catch ex As Exception
 
@@ -670,7 +670,7 @@ Namespace DMThumbs
                                         End If
 
                                     End If
-                                    gfrm.av()
+                                    gfrm.Close()
 
                                     'Now delete the temp working file so things work again the very next time
                                     If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -715,7 +715,7 @@ Namespace DMThumbs
                                         If mgr.InternalError = cq.cs.ais Then
                                             Ayol = mgr.aqk(dbn)
                                             If Ayol = False Then
-                                                bi.alw()
+                                                AppGlobals.ShowGenericError()
                                                 ol()
                                                 bgo = False
                                                 DialogWithProgressBar2.Close()
@@ -724,7 +724,7 @@ Namespace DMThumbs
                                             End If
                                             Ayol = mgr.arl(dbn)
                                             If Ayol = False Then
-                                                bi.alw()
+                                                AppGlobals.ShowGenericError()
                                                 ol()
                                                 bgo = False
                                                 DialogWithProgressBar2.Close()
@@ -732,7 +732,7 @@ Namespace DMThumbs
                                                 Exit Sub
                                             End If
                                         Else
-                                            bi.alw()
+                                            AppGlobals.ShowGenericError()
                                             ol()
                                             bgo = False
                                             DialogWithProgressBar2.Close()
@@ -746,7 +746,7 @@ Namespace DMThumbs
 
                                     glast = mgr.aqp()
                                     If glast < 0 Then
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -767,7 +767,7 @@ Namespace DMThumbs
                                     structG.aji = bez
                                     Ayol = mgr.ark(structG)
                                     If Ayol = False Then
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -788,7 +788,7 @@ Namespace DMThumbs
 
                                         glast = mgr.aqr()
                                         If glast < 0 Then
-                                            bi.alw()
+                                            AppGlobals.ShowGenericError()
                                             ol()
                                             bgo = False
                                             DialogWithProgressBar2.Close()
@@ -801,7 +801,7 @@ Namespace DMThumbs
                                             Exit Sub
                                         End If
 
-                                        DialogWithProgressBar2.printLabel.Text = bi.alz("i*zx1'-'<&$8&((;.STU")        'Processing files
+                                        DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("i*zx1'-'<&$8&((;.STU")        'Processing files
                                         DialogWithProgressBar2.gspb.Maximum = indx - 1
 
                                         DialogWithProgressBar2.Refresh()
@@ -828,7 +828,7 @@ Namespace DMThumbs
 
                                         If Ayol = True Then
                                             Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                            If bi.vf.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                            If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
 
                                                 dgv1.Rows.Clear()
                                                 Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
@@ -842,11 +842,11 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
 
-                                    Dim msgx As String = bi.anq(8, "") + vbCrLf + vbCrLf + CStr(indx) + bi.anq(8, "")
-                                    If bi.uv = False Then
+                                    Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                                    If AppGlobals.UseCustomDialogs = False Then
                                         MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
                                     Else
-                                        Dim DoneAns As bi.bp = bi.anh(Me.Handle, "DM Thumbs", bi.anq(8, ""), msgx, bi.bo.abh, bi.bn.abf)
+                                        Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                     End If
 
                                     mgr.arn()
@@ -870,9 +870,9 @@ Namespace DMThumbs
 
                     Else
 
-                        If bi.wh = 3 Then
-                            If My.Computer.FileSystem.DirectoryExists(bi.wi) Then
-                                OFD1.InitialDirectory = bi.wi
+                        If AppGlobals.StartFolderMode = 3 Then
+                            If My.Computer.FileSystem.DirectoryExists(AppGlobals.LastFolder) Then
+                                OFD1.InitialDirectory = AppGlobals.LastFolder
                             Else
 
                                 OFD1.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
@@ -884,8 +884,8 @@ Namespace DMThumbs
                         End If
 
                         With OFD1
-                            .Title = bi.alz("")
-                            .Filter = bi.alz("v.4+7@=Fl nJq:>8GPY\a>>=`|chEED")
+                            .Title = AppGlobals.DecodeText("")
+                            .Filter = AppGlobals.DecodeText("v.4+7@=Fl nJq:>8GPY\a>>=`|chEED")
                             .FileName = ""
                             .Multiselect = False    'False - just one file is expected to be selected at a time.
 
@@ -908,16 +908,16 @@ Namespace DMThumbs
                                     My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                 End If
 
-                                Dim DialogWithProgressBar2 As ae = New ae
-                                DialogWithProgressBar2.Text = bi.alz("^s()#)#8$(,&0$1*9")
-                                DialogWithProgressBar2.printLabel.Text = bi.alz("^02<-3-B?28/;DAX554N:>B<abc")
+                                Dim DialogWithProgressBar2 As ProgressDialog = New ProgressDialog
+                                DialogWithProgressBar2.Text = AppGlobals.DecodeText("^s()#)#8$(,&0$1*9")
+                                DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("^02<-3-B?28/;DAX554N:>B<abc")
                                 DialogWithProgressBar2.GeneralUse = True
                                 DialogWithProgressBar2.StartPosition = FormStartPosition.CenterScreen
-                                DialogWithProgressBar2.btnCancel.Text = bi.alz("Ihvlow")
+                                DialogWithProgressBar2.btnCancel.Text = AppGlobals.DecodeText("Ihvlow")
                                 DialogWithProgressBar2.btnCancel.Enabled = True
                                 DialogWithProgressBar2.Show()
 
-                                Ayol = bi.anr(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                                Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
                                 If Ayol = False Then
                                     If DialogWithProgressBar2.CancelledOp = True Then
                                         'delete the file here FYI
@@ -936,10 +936,10 @@ Namespace DMThumbs
                                 End If
                                 '======================================================================================
 
-                                DialogWithProgressBar2.printLabel.Text = bi.alz("`)w &,&;b+/)@s,.<STU")
+                                DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                                 DialogWithProgressBar2.gspb.Value = 0
 
-                                Dim gfrm As h = New h
+                                Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                                 Dim objArray() As String   '  OF CLASS h
                                 If bfb = x.lk Then
@@ -981,10 +981,10 @@ Namespace DMThumbs
                                 Dim DBFilename() As String
                                 ReDim DBFilename(objArray.Length - 1)
 
-                                DialogWithProgressBar2.printLabel.Text = bi.anq(4, "")
+                                DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                                 DialogWithProgressBar2.gspb.Value = 0
 
-                                gfrm.au(DeskewImportedFromDBTable)
+                                gfrm.Open(DeskewImportedFromDBTable)
 
                                 Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
                                 gfrm.GetData(TempFilename, DialogWithProgressBar2)
@@ -994,7 +994,7 @@ Namespace DMThumbs
 
                                     If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                         Try
-                                            gfrm.av()
+                                            gfrm.Close()
                                             My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                         Catch ex As Exception
 
@@ -1013,7 +1013,7 @@ Namespace DMThumbs
                                 Next
 
                                 'Try to reinsert the qpw file here - part of the retrieval process as well
-                                If bi.wn = True Then
+                                If AppGlobals.SearchFreespace = True Then
                                     Dim EF As Integer = 0
                                     Dim ArrayObj() As String
                                     ReDim ArrayObj(0)
@@ -1032,13 +1032,13 @@ Namespace DMThumbs
                                     Next
 
                                     If EF > 0 Then
-                                        DialogWithProgressBar2.printLabel.Text = bi.alz("")
+                                        DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                         DialogWithProgressBar2.gspb.Value = 0
 
                                         TempFilename = New String(ArrayObj.Length - 1) {}
                                         Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                        gfrm.ar(TempFilename, DialogWithProgressBar2)
+                                        gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                         If (DialogWithProgressBar2.CancelledOp = True) Then
                                             DialogWithProgressBar2.Close()
@@ -1046,7 +1046,7 @@ Namespace DMThumbs
 
                                             If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                                 Try
-                                                    gfrm.av()
+                                                    gfrm.Close()
                                                     My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                                 Catch ex As Exception
 
@@ -1072,7 +1072,7 @@ Namespace DMThumbs
                                     End If
 
                                 End If
-                                gfrm.av()
+                                gfrm.Close()
 
                                 'Now delete the temp working file so things work again the very next time
                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -1117,7 +1117,7 @@ Namespace DMThumbs
                                     If mgr.InternalError = cq.cs.ais Then
                                         Ayol = mgr.aqk(dbn)
                                         If Ayol = False Then
-                                            bi.alw()
+                                            AppGlobals.ShowGenericError()
                                             ol()
                                             bgo = False
                                             DialogWithProgressBar2.Close()
@@ -1126,7 +1126,7 @@ Namespace DMThumbs
                                         End If
                                         Ayol = mgr.arl(dbn)
                                         If Ayol = False Then
-                                            bi.alw()
+                                            AppGlobals.ShowGenericError()
                                             ol()
                                             bgo = False
                                             DialogWithProgressBar2.Close()
@@ -1134,7 +1134,7 @@ Namespace DMThumbs
                                             Exit Sub
                                         End If
                                     Else
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -1148,7 +1148,7 @@ Namespace DMThumbs
 
                                 glast = mgr.aqp()
                                 If glast < 0 Then
-                                    bi.alw()
+                                    AppGlobals.ShowGenericError()
                                     ol()
                                     bgo = False
                                     DialogWithProgressBar2.Close()
@@ -1169,7 +1169,7 @@ Namespace DMThumbs
                                 structG.aji = bez
                                 Ayol = mgr.ark(structG)
                                 If Ayol = False Then
-                                    bi.alw()
+                                    AppGlobals.ShowGenericError()
                                     ol()
                                     bgo = False
                                     DialogWithProgressBar2.Close()
@@ -1190,7 +1190,7 @@ Namespace DMThumbs
 
                                     glast = mgr.aqr()
                                     If glast < 0 Then
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                         ol()
                                         bgo = False
                                         DialogWithProgressBar2.Close()
@@ -1203,7 +1203,7 @@ Namespace DMThumbs
                                         Exit Sub
                                     End If
 
-                                    DialogWithProgressBar2.printLabel.Text = bi.alz("i*zx1'-'<&$8&((;.STU")        'Processing files
+                                    DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("i*zx1'-'<&$8&((;.STU")        'Processing files
                                     DialogWithProgressBar2.gspb.Maximum = indx - 1
 
                                     DialogWithProgressBar2.Refresh()
@@ -1230,7 +1230,7 @@ Namespace DMThumbs
 
                                     If Ayol = True Then
                                         Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                        If bi.vf.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                        If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
 
                                             dgv1.Rows.Clear()
                                             Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
@@ -1244,11 +1244,11 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
 
-                                Dim msgx As String = bi.anq(8, "") + vbCrLf + vbCrLf + CStr(indx) + bi.anq(8, "")
-                                If bi.uv = False Then
+                                Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                                If AppGlobals.UseCustomDialogs = False Then
                                     MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
                                 Else
-                                    Dim DoneAns As bi.bp = bi.anh(Me.Handle, "DM Thumbs", bi.anq(8, ""), msgx, bi.bo.abh, bi.bn.abf)
+                                    Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                 End If
 
                                 mgr.arn()

@@ -31,7 +31,7 @@ Partial Public Class frmMain
         Dim strFinalFileName As String
         Dim strFileNameNum As String
         If g_bUpdate Then
-            Dim strMsg As String = cJP2("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbNewLine & vbNewLine & cJP2("l=JI@GNK>I?SMIVO>TD[UJHQ`HLNX\PgPZ^cZ`Z3")
+            Dim strMsg As String = DecodeMessage("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbNewLine & vbNewLine & DecodeMessage("l=JI@GNK>I?SMIVO>TD[UJHQ`HLNX\PgPZ^cZ`Z3")
             If Not g_bShowIcons Then
                 Dim objRetVal As MsgBoxResult = MsgBox(strMsg, vbYesNoCancel Or vbQuestion, "RENRITIA Thumbs")
                 If objRetVal = MsgBoxResult.Cancel Then
@@ -42,7 +42,7 @@ Partial Public Class frmMain
                     Call mnuSavePreset_Click(sender, New System.EventArgs)
                 End If
             Else
-                Select Case ShowYesNoCancel(Me.Handle, "RENRITIA Thumbs", cJP2(""), strMsg, TDButtons.YesNoCancel, TDIcon.Question)
+                Select Case ShowYesNoCancel(Me.Handle, "RENRITIA Thumbs", DecodeMessage(""), strMsg, TDButtons.YesNoCancel, TDIcon.Question)
                     Case TDResult.Cancel
                         e.Cancel = True
                         Exit Sub
@@ -56,7 +56,7 @@ Partial Public Class frmMain
         Dim sTempName As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\" & "gstpr"
         For cNum = 1 To 200
             strFileNameNum = cNum
-            strFinalFileName = sTempName & strFileNameNum & cJP2("2ysw")
+            strFinalFileName = sTempName & strFileNameNum & DecodeMessage("2ysw")
             If My.Computer.FileSystem.FileExists(strFinalFileName) Then
                 Try
                     My.Application.DoEvents()

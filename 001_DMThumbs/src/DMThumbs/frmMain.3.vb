@@ -37,29 +37,29 @@ Partial Public Class frmMain
         ' Set program icon bitmap
         MyBase.Icon = My.Resources.cube32h
         ' Initialise startup form title
-        If bi.vj = False Then
-            If bgp <> bi.vc Then
+        If AppGlobals.vj = False Then
+            If bgp <> AppGlobals.vc Then
                 bgp = False
-                bi.vc = False
+                AppGlobals.vc = False
             End If
             If bgp = False Then
-                MyBase.Text = MyBase.Text & bi.alz("")
+                MyBase.Text = MyBase.Text & AppGlobals.DecodeText("")
             End If
         Else
             qv()
         End If
 
-        If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & bi.alz("")) Then
-            bi.uw = My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & bi.alz("")
+        If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & AppGlobals.DecodeText("")) Then
+            AppGlobals.CacheFolder = My.Computer.FileSystem.SpecialDirectories.MyDocuments.Substring(0, My.Computer.FileSystem.SpecialDirectories.MyDocuments.Length - 9) & AppGlobals.DecodeText("")
         Else
-            bi.uw = ""
+            AppGlobals.CacheFolder = ""
         End If
         ' Initialise thumbnail pane labels
-        Me.lblPicThumb.Text = bi.alz("")
-        Me.lblThumbPreview.Text = bi.alz("")
+        Me.lblPicThumb.Text = AppGlobals.DecodeText("")
+        Me.lblThumbPreview.Text = AppGlobals.DecodeText("")
         ' Update Colour scheme
         ti()
-        If bi.uv = False Then
+        If AppGlobals.UseCustomDialogs = False Then
             Me.lblThumbPreview.BackColor = Color.FromArgb(229, 240, 255)
             TS1.ColorScheme = GSToolStrip.ColorSchemes.Blue
             PB1.ColorScheme = GSProgressBar.ColorSchemes.Blue
@@ -96,14 +96,14 @@ Partial Public Class frmMain
         Me.btnPreviousPage.Image = Me.ILGen16.Images(1)
 
         ' Initialise thumbnail page display size (max thumbnails on page)
-        bi.yg = 15
+        AppGlobals.ItemsPerPage = 15
         pi()
         [on]()
         ' Select the first program tab
         Me.TabPage1.Select()
         qf()
 
-        If bi.vj = True Then Return
+        If AppGlobals.vj = True Then Return
 
         My.Application.DoEvents()
 
@@ -124,14 +124,14 @@ Partial Public Class frmMain
         bgw = Me.Width
         bgx = Me.Height
 
-        If bi.uv = True Then
-            If bi.zf = True Then
-                TS1.btn1copy.Text = bi.alz("")
+        If AppGlobals.UseCustomDialogs = True Then
+            If AppGlobals.CacheCopyEnabled = True Then
+                TS1.btn1copy.Text = AppGlobals.DecodeText("")
                 TS1.btn1copy.Enabled = True
                 TS1.btn1copy.Visible = True
                 TS1.btn1sep.Visible = True
             Else
-                TS1.btn1copy.Text = bi.alz("i;=GJ$9G@687:@>MV_KCDDT]DHROUQ\^]Ma]at")
+                TS1.btn1copy.Text = AppGlobals.DecodeText("i;=GJ$9G@687:@>MV_KCDDT]DHROUQ\^]Ma]at")
                 TS1.btn1copy.Enabled = False     ' Disable the toolstrip item
                 TS1.btn1copy.Visible = True
                 TS1.btn1sep.Visible = True
@@ -196,17 +196,17 @@ Partial Public Class frmMain
         Dim LastPage As String
 
         Dim RegistryKey_Path As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser
-        RegistryKey_Name_Thumbs = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True) ' True to Open registry with right to read/write
-        RegistryKey_Name_Page = RegistryKey_Path.OpenSubKey(bi.alz("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olo"), True)
+        RegistryKey_Name_Thumbs = RegistryKey_Path.OpenSubKey(AppGlobals.DecodeText("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr"), True) ' True to Open registry with right to read/write
+        RegistryKey_Name_Page = RegistryKey_Path.OpenSubKey(AppGlobals.DecodeText("s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olo"), True)
         If Not RegistryKey_Name_Page Is Nothing Then RegistryKey_Name_Page.Close()
 
         If Not RegistryKey_Name_Thumbs Is Nothing Then
-            LastPage = CStr(RegistryKey_Name_Thumbs.GetValue(bi.alz("Xp(V!')r#$"), ""))
+            LastPage = CStr(RegistryKey_Name_Thumbs.GetValue(AppGlobals.DecodeText("Xp(V!')r#$"), ""))
             If LastPage = "True" Then
-                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(bi.alz(""), 6))
+                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(AppGlobals.DecodeText(""), 6))
                 Dim checkImport As Boolean = False
                 If LastPageNo = 6 Then
-                    RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 0, Microsoft.Win32.RegistryValueKind.DWord)
+                    RegistryKey_Name_Thumbs.SetValue(AppGlobals.DecodeText(""), 0, Microsoft.Win32.RegistryValueKind.DWord)
                     checkImport = True
                 ElseIf LastPageNo = 0 Then
                     checkImport = True
@@ -214,20 +214,20 @@ Partial Public Class frmMain
 
                 Dim ghi As Boolean = False
                 Dim pgHistDbName As String = ""
-                Dim root As String = bi.ux.Substring(0, bi.ux.Length - 1)
+                Dim root As String = AppGlobals.AppDataFolder.Substring(0, AppGlobals.AppDataFolder.Length - 1)
                 Dim tempFileName_DBTransit As String
 
                 ' Look for an earlier database file
-                tempFileName_DBTransit = root & bi.alz("")
+                tempFileName_DBTransit = root & AppGlobals.DecodeText("")
 
                 If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
                     ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                 Else
-                    tempFileName_DBTransit = root & bi.alz("")
+                    tempFileName_DBTransit = root & AppGlobals.DecodeText("")
                     If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
                         ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                     Else
-                        tempFileName_DBTransit = root & bi.alz("")
+                        tempFileName_DBTransit = root & AppGlobals.DecodeText("")
                         If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
                             ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                         End If
@@ -248,9 +248,9 @@ Partial Public Class frmMain
 
                             Dim performImportTranit As Boolean = False, cancelImportTransit As Boolean = False
                             ' Ask the user if he wants to import thumbs from this file
-                            Dim msg As String = bi.alz(""), msgboxmsg As String = bi.alz("") & vbNewLine & vbNewLine & bi.alz(":fsripwt_mt!vr$yxhv!pp#-'wu1)xw)- 09(.<6+%9A+)=+--@3JD@MG<:QE=PU-AMMQTT]'EYGII\O*")
+                            Dim msg As String = AppGlobals.DecodeText(""), msgboxmsg As String = AppGlobals.DecodeText("") & vbNewLine & vbNewLine & AppGlobals.DecodeText(":fsripwt_mt!vr$yxhv!pp#-'wu1)xw)- 09(.<6+%9A+)=+--@3JD@MG<:QE=PU-AMMQTT]'EYGII\O*")
 
-                            If bi.uv = False Then
+                            If AppGlobals.UseCustomDialogs = False Then
                                 Dim tempResult As MsgBoxResult = WindowMsgBox(msgboxmsg, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                                 If tempResult = MsgBoxResult.Yes Then
                                     performImportTranit = True
@@ -258,18 +258,18 @@ Partial Public Class frmMain
                                     cancelImportTransit = True
                                 End If
                             Else
-                                Dim result As bi.bp = bi.anh(Me.Handle, "RENRITIA Thumbs", msg, msgboxmsg, bi.bo.ano, bi.bn.abd)
-                                If result = bi.bp.abi Then
+                                Dim result As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "RENRITIA Thumbs", msg, msgboxmsg, AppGlobals.DialogButtons.YesNoCancel, AppGlobals.DialogIcon.Question)
+                                If result = AppGlobals.DialogOutcome.Yes Then
                                     performImportTranit = True
-                                ElseIf result = bi.bp.abk Then
+                                ElseIf result = AppGlobals.DialogOutcome.Cancel Then
                                     cancelImportTransit = True
                                 End If
                             End If
                             If performImportTranit = True Then
-                                RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 2, Microsoft.Win32.RegistryValueKind.DWord)
+                                RegistryKey_Name_Thumbs.SetValue(AppGlobals.DecodeText(""), 2, Microsoft.Win32.RegistryValueKind.DWord)
                                 Dim transitConversionOK As Boolean = False
 
-                                KeyName = bi.ux & bi.alz("")
+                                KeyName = AppGlobals.AppDataFolder & AppGlobals.DecodeText("")
 
                                 ' If the reports database does not exist, then create it
                                 If My.Computer.FileSystem.FileExists(KeyName) = False Then
@@ -306,15 +306,15 @@ Partial Public Class frmMain
                                     Dim maxCount As Integer = thCount
                                     Dim rp As New cq.ct
                                     Dim lastRecordNo As Integer
-                                    Dim progressForm As New ae()
+                                    Dim progressForm As New ProgressDialog()
 
                                     Try
                                         With progressForm
-                                            .Text = bi.alz("")
+                                            .Text = AppGlobals.DecodeText("")
                                             .gspb.Minimum = 0
                                             .gspb.Maximum = maxCount
                                             .StartPosition = FormStartPosition.CenterScreen
-                                            .btnCancel.Text = bi.alz("")
+                                            .btnCancel.Text = AppGlobals.DecodeText("")
                                             .btnCancel.Enabled = False
                                             .Show()
                                         End With
@@ -354,7 +354,7 @@ Partial Public Class frmMain
                                                                     tempFilePath = ""
                                                                     tempCopyToPath = ""
                                                                     If rp.ajo = False AndAlso xrf.akf <> "" Then
-                                                                        tempFilePath = pgHistDbName & bi.alz("") & xrf.akf
+                                                                        tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & xrf.akf
                                                                         If My.Computer.FileSystem.FileExists(tempFilePath) = True Then
                                                                             performIfFileThumbsCopy = True
                                                                         End If
@@ -363,9 +363,9 @@ Partial Public Class frmMain
                                                                     ' Save the retrieved thumbnail in the new database
                                                                     prr = hi1.aqs(xrf, rp)
                                                                     If performIfFileThumbsCopy = True Then
-                                                                        tempCopyToPath = bi.ux & bi.alz("") & xrf.akf
-                                                                        If My.Computer.FileSystem.DirectoryExists(bi.ux & "\Thumbs") = False Then
-                                                                            My.Computer.FileSystem.CreateDirectory(bi.ux & "\Thumbs")
+                                                                        tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & xrf.akf
+                                                                        If My.Computer.FileSystem.DirectoryExists(AppGlobals.AppDataFolder & "\Thumbs") = False Then
+                                                                            My.Computer.FileSystem.CreateDirectory(AppGlobals.AppDataFolder & "\Thumbs")
                                                                             My.Application.DoEvents()
                                                                         End If
                                                                         My.Computer.FileSystem.CopyFile(tempFilePath, tempCopyToPath, True)
@@ -382,7 +382,7 @@ Partial Public Class frmMain
 
                                         Next
                                         ' Enable the progressform's cancel button
-                                        progressForm.btnCancel.Text = bi.alz("")
+                                        progressForm.btnCancel.Text = AppGlobals.DecodeText("")
                                         progressForm.btnCancel.Enabled = True
                                         progressForm.Close()
                                         progressForm.Dispose()
@@ -401,13 +401,13 @@ Partial Public Class frmMain
                                         hi1.arn()
                                         ' Instantiate a new DB instance
                                         hi1 = New cq
-                                        bi.alw()
+                                        AppGlobals.ShowGenericError()
                                     End Try
                                 End If
                             Else
                                 ' Unless cancelled, ask again on the next run
                                 If cancelImportTransit = False Then
-                                    RegistryKey_Name_Thumbs.SetValue(bi.alz(""), 1, Microsoft.Win32.RegistryValueKind.DWord)
+                                    RegistryKey_Name_Thumbs.SetValue(AppGlobals.DecodeText(""), 1, Microsoft.Win32.RegistryValueKind.DWord)
                                 End If
                             End If
                         End If
@@ -417,10 +417,10 @@ Partial Public Class frmMain
                     End If
 
                 End If
-                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(bi.alz(""), 6))
+                LastPageNo = CInt(RegistryKey_Name_Thumbs.GetValue(AppGlobals.DecodeText(""), 6))
 
                 If LastPageNo <> 0 Then
-                    RegistryKey_Name_Thumbs.DeleteValue(bi.alz("Xp(V!')r#$"))
+                    RegistryKey_Name_Thumbs.DeleteValue(AppGlobals.DecodeText("Xp(V!')r#$"))
                 End If
 
             End If
@@ -429,7 +429,7 @@ Partial Public Class frmMain
         End If
         '-------------------------------------------------------------------------
 
-        KeyName = bi.ux & bi.alz("")
+        KeyName = AppGlobals.AppDataFolder & AppGlobals.DecodeText("")
 
         prr = True
         If My.Computer.FileSystem.FileExists(KeyName) = False Then
@@ -442,9 +442,9 @@ Partial Public Class frmMain
                 bgo = False
                 ol()
                 If hi1.InternalError = cq.cs.air Then
-                    bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                    AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                 Else
-                    bi.alw()
+                    AppGlobals.ShowGenericError()
                 End If
             End If
         End If
@@ -459,12 +459,12 @@ Partial Public Class frmMain
                 ol()
                 If hi1.InternalError = cq.cs.air Then
                     Try
-                        bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                        AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Catch
-                        bi.alw()
+                        AppGlobals.ShowGenericError()
                     End Try
                 Else
-                    bi.alw()
+                    AppGlobals.ShowGenericError()
                 End If
             Else
                 prr = hi1.aqt(asr)
@@ -472,13 +472,13 @@ Partial Public Class frmMain
                     bgo = False
                     ol()
                     If hi1.InternalError = cq.cs.air Then
-                        bi.alu(hi1.InternalException, Me.Handle, bi.alz(""))
+                        AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Else
-                        bi.alw()
+                        AppGlobals.ShowGenericError()
                     End If
                 ElseIf asr IsNot Nothing AndAlso asr.Length <> 0 Then
                     If Me.lvwReports.InvokeRequired Then
-                        Dim updater As New y(AddressOf oj)
+                        Dim updater As New ReportsCallback(AddressOf oj)
                         Me.lvwReports.Invoke(updater, New Object() {asr})
                     Else
                         oj(asr)
@@ -487,9 +487,9 @@ Partial Public Class frmMain
             End If
         End If
 
-        If bi.vc = True Then
+        If AppGlobals.vc = True Then
             dynTimer = New System.Timers.Timer
-            Dim interval As Integer = bi.ang(4, 12)
+            Dim interval As Integer = AppGlobals.ang(4, 12)
             interval = interval * 1000
             dynTimer.Interval = interval
             dynTimer.Start()
@@ -500,7 +500,7 @@ Partial Public Class frmMain
         hi1 = Nothing
 
         If Me.lvwReports.InvokeRequired Then
-            Dim e1 As New aa(AddressOf sj)
+            Dim e1 As New VoidCallback(AddressOf sj)
             Me.lvwReports.Invoke(e1)
         Else
             sj()
@@ -539,7 +539,7 @@ Partial Public Class frmMain
 
     End Sub
     Friend Function om() As String
-        Return bi.alz("")
+        Return AppGlobals.DecodeText("")
     End Function
 
     Private Sub [on]()
@@ -547,13 +547,13 @@ Partial Public Class frmMain
 
         ' Reports listview columns
         With Me.lvwReports.Columns
-            .Add(bi.alz("Hfzl"), 90, HorizontalAlignment.Left)
-            .Add(bi.alz("Z""ktpo&"), 160, HorizontalAlignment.Left)
-            .Add(bi.alz(""), 80, HorizontalAlignment.Left)
-            .Add(bi.alz("Zo""vl#"), 60, HorizontalAlignment.Center)
+            .Add(AppGlobals.DecodeText("Hfzl"), 90, HorizontalAlignment.Left)
+            .Add(AppGlobals.DecodeText("Z""ktpo&"), 160, HorizontalAlignment.Left)
+            .Add(AppGlobals.DecodeText(""), 80, HorizontalAlignment.Left)
+            .Add(AppGlobals.DecodeText("Zo""vl#"), 60, HorizontalAlignment.Center)
         End With
 
-        If bi.uv = False Then
+        If AppGlobals.UseCustomDialogs = False Then
             Me.txtFilename.BackColor = Color.FromArgb(229, 240, 255)
             Me.txtFileType.BackColor = Color.FromArgb(229, 240, 255)
             Me.txtThumbCount.BackColor = Color.FromArgb(229, 240, 255)
@@ -586,41 +586,41 @@ Partial Public Class frmMain
         If bfa And bfb = x.lk Then
             prr = po(pageNo)
             If prr = False Then
-                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
                 qf()
                 Return
             Else
-                bi.vd = pageNo
+                AppGlobals.CurrentPage = pageNo
                 op()
-                lblPage.Text = bi.alz("Wipo+F-") & pageNo & " of " & bfn
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & " of " & bfn
             End If
         ElseIf bfa Then
             prr = pm(pageNo)
             If prr = False Then
-                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
                 qf()
                 Return
             Else
-                bi.vd = pageNo
+                AppGlobals.CurrentPage = pageNo
                 ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
                 op()
-                lblPage.Text = bi.alz("Wipo+F-") & pageNo & bi.alz("$tl'") & bfo
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & bfo
             End If
         Else
             prr = pn(pageNo)
             If prr = False Then
-                bi.alt(bi.alz("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, bi.alz(""))
+                AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
                 qf()
                 Return
             Else
-                bi.vd = pageNo
+                AppGlobals.CurrentPage = pageNo
                 ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
                 op()
-                lblPage.Text = bi.alz("Wipo+F-") & pageNo & bi.alz("$tl'") & bfp
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & bfp
             End If
         End If
 
-        If bi.ve = -1 Then
+        If AppGlobals.SelectedItemIndex = -1 Then
             qd()
             pe()
         Else
@@ -629,17 +629,17 @@ Partial Public Class frmMain
 
             Dim newRolover As Integer
             ' Get the range of thumbnail indexes shown on the new page
-            newFinish = (pageNo - 1) * bi.yg
+            newFinish = (pageNo - 1) * AppGlobals.ItemsPerPage
             newRolover = newFinish + lvwCacheThumbs.Items.Count - 1
 
             ' Keep the selected thumbnail selected if it is on this page
-            If bi.ve <= newRolover And bi.ve >= newFinish Then
-                tempindex = bi.ve - newFinish
+            If AppGlobals.SelectedItemIndex <= newRolover And AppGlobals.SelectedItemIndex >= newFinish Then
+                tempindex = AppGlobals.SelectedItemIndex - newFinish
                 lvwCacheThumbs.Items.Item(tempindex).Selected = True
                 lvwCacheThumbs.Select()
                 Return
             Else
-                bi.ve = -1
+                AppGlobals.SelectedItemIndex = -1
                 qd()
                 pe()
             End If
@@ -652,16 +652,16 @@ Partial Public Class frmMain
 
         If bfa And bfb = x.lk Then
             If lvwCacheThumbs.Items.Count > 0 Then
-                If bi.vd = 1 Then
+                If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
                     If bfn > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
-                ElseIf bi.vd > 1 Then
+                ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfn > bi.vd Then
+                    If bfn > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
@@ -676,16 +676,16 @@ Partial Public Class frmMain
             End If
         ElseIf bfa Then
             If lvwCacheThumbs.Items.Count > 0 Then
-                If bi.vd = 1 Then
+                If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
                     If bfo > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
-                ElseIf bi.vd > 1 Then
+                ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfo > bi.vd Then
+                    If bfo > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
@@ -700,16 +700,16 @@ Partial Public Class frmMain
             End If
         Else
             If lvwCacheThumbs.Items.Count > 0 Then
-                If bi.vd = 1 Then
+                If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
                     If bfp > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
-                ElseIf bi.vd > 1 Then
+                ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfp > bi.vd Then
+                    If bfp > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False

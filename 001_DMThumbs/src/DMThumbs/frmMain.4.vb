@@ -310,7 +310,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
             p_Ver4 = True
-            p_MyPicHeader = MyPicHeader.mp4
+            p_MyPicHeader = MyPicHeader.IndexFile
 
         ElseIf AppCore.HeaderBytes(0) = 67 Then          'third version of MyPic document
             If AppCore.HeaderBytes(1) = 77 And AppCore.HeaderBytes(2) = 77 And AppCore.HeaderBytes(3) = 77 Then
@@ -320,7 +320,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
             p_Ver4 = True
-            p_MyPicHeader = MyPicHeader.mp3
+            p_MyPicHeader = MyPicHeader.SizeCache
 
         ElseIf AppCore.HeaderBytes(0) = 208 Then         'prior version of MyPic document
             Dim tmpCheck As Integer = AppCore.GetDuplicateFiles()
@@ -334,7 +334,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
             p_Ver4 = False
-            p_MyPicHeader = MyPicHeader.mp2
+            p_MyPicHeader = MyPicHeader.CompoundFile
         Else
             AppCore.ShowAlert(AppCore.DecodeStr(""), AppCore.DecodeStr(""), Me.Handle, AppCore.DecodeStr(""))
             SetFormCancelBtnTextState()
@@ -342,7 +342,7 @@ Partial Public Class frmMain
         End If
         Dim t As Thread
         If p_Ver4 = True Then
-            If p_MyPicHeader = MyPicHeader.mp4 Then
+            If p_MyPicHeader = MyPicHeader.IndexFile Then
                 UpDate_lblFN()
                 Set_pnlHOverView()
                 If p_cmdCancel = True Then
@@ -365,13 +365,13 @@ Partial Public Class frmMain
                 End If
             Else
                 If p_FullPath.IndexOf(AppCore.DecodeStr("558;")) > 0 Then
-                    p_MyPicHeader = MyPicHeader.mp7
+                    p_MyPicHeader = MyPicHeader.Cache1024
                 ElseIf p_FullPath.IndexOf(AppCore.DecodeStr("59;")) > 0 Then
-                    p_MyPicHeader = MyPicHeader.mp1
+                    p_MyPicHeader = MyPicHeader.Cache256
                 ElseIf p_FullPath.IndexOf(AppCore.DecodeStr(";9")) > 0 Then
-                    p_MyPicHeader = MyPicHeader.mp5
+                    p_MyPicHeader = MyPicHeader.Cache96
                 ElseIf p_FullPath.IndexOf(AppCore.DecodeStr("55")) > 0 Then
-                    p_MyPicHeader = MyPicHeader.mp
+                    p_MyPicHeader = MyPicHeader.Cache32
                 End If
                 UpDate_DEL()
                 ReDimDelimEntryArray()
@@ -461,7 +461,7 @@ Partial Public Class frmMain
             Draw_lvwCacheThumbsColor()
         End If
 
-        If Not (p_MyPicHeader = MyPicHeader.mp2) And Not (p_MyPicHeader = MyPicHeader.mp3) Then
+        If Not (p_MyPicHeader = MyPicHeader.CompoundFile) And Not (p_MyPicHeader = MyPicHeader.SizeCache) Then
             Dim blnRes As Boolean
             Dim dcp As clsReportsDB.ParentResult
             Dim objReports As New clsReportsDB
@@ -498,7 +498,7 @@ Partial Public Class frmMain
     End Sub
     Private Sub Draw_lvwCacheThumbsColor()
         Dim x As Integer
-        If p_MyPicHeader = MyPicHeader.mp2 Then
+        If p_MyPicHeader = MyPicHeader.CompoundFile Then
             Dim thumbCount As Integer
             If Me.lvwCacheThumbs.Items.Count > 0 Then
                 For x = 0 To lvwCacheThumbs.Items.Count - 1
@@ -517,7 +517,7 @@ Partial Public Class frmMain
                     End If
                 Next
             End If
-        ElseIf p_MyPicHeader = MyPicHeader.mp4 Then
+        ElseIf p_MyPicHeader = MyPicHeader.IndexFile Then
             Dim thumbCount As Integer
             If Me.lvwCacheThumbs.Items.Count > 0 Then
                 For x = 0 To lvwCacheThumbs.Items.Count - 1

@@ -10,9 +10,9 @@ Partial Public Class frmMain
 
 
     Private bfc As Integer
-    Private bfd() As u
+    Private bfd() As IndexRecord
     Private bfe As Integer
-    Private bfh() As w
+    Private bfh() As ThumbsDbRow
     Private bfi As Integer
     Private bfj As Boolean
     Private bfk As Boolean
@@ -33,16 +33,16 @@ Partial Public Class frmMain
 
         Dim ok As Boolean
         Dim headerOk As Boolean
-        bi.vp = 0
-        bi.vr = 0
-        ReDim bi.vl(0)
-        ReDim bi.vs(0)
-        ReDim bi.vo(0)
+        AppGlobals.DirectoryEntryCount = 0
+        AppGlobals.CatalogEntryCount = 0
+        ReDim AppGlobals.SectorTable(0)
+        ReDim AppGlobals.CatalogEntries(0)
+        ReDim AppGlobals.DirectoryEntries(0)
 
         Dim showProgress As Boolean
         If bey.Length >= 512000 Then
             showProgress = True
-            lblLoadIndex.Text = bi.alz("")
+            lblLoadIndex.Text = AppGlobals.DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
@@ -53,16 +53,16 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        ok = bi.amb(bey)
+        ok = AppGlobals.ReadHeader(bey)
         If ok = False Then
-            bi.alt(bi.alz(".CAOCZWBU^ESaLZ[Y]gY]PTZ`ZoYWkYt`mkjyshf""imqk'pnkoq$<"), bi.alz(""), Me.Handle, bi.alz(""))
+            AppGlobals.ShowError(AppGlobals.DecodeText(".CAOCZWBU^ESaLZ[Y]gY]PTZ`ZoYWkYt`mkjyshf""imqk'pnkoq$<"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
             Me.qf()
             Exit Sub
         End If
 
-        headerOk = bi.amm(bey)
+        headerOk = AppGlobals.ReadAllocationTable(bey)
         If headerOk = False Then
-            bi.alt(bi.alz(""), bi.alz(""), Me.Handle, bi.alz(""))
+            AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
             Me.qf()
             Exit Sub
         End If
@@ -72,16 +72,16 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        bi.amn(bey)
+        AppGlobals.ReadExtendedTable(bey)
 
         If showProgress = True Then
             PB1.Value = 15
             PB1.Refresh()
         End If
 
-        ok = bi.amx(bey)
+        ok = AppGlobals.ReadMiniAllocationTable(bey)
         If ok = False Then
-            bi.alt(bi.alz("6KIWKb_J]fM[iTbcaeoaeX\bhbwqfd Tjrvy&Zml#z#-O !%ut-#**8m ""-'L"), bi.alz(""), Me.Handle, bi.alz(""))
+            AppGlobals.ShowError(AppGlobals.DecodeText("6KIWKb_J]fM[iTbcaeoaeX\bhbwqfd Tjrvy&Zml#z#-O !%ut-#**8m ""-'L"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
             Me.qf()
             Exit Sub
         End If
@@ -91,9 +91,9 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        ok = bi.amy(bey)
+        ok = AppGlobals.ReadDirectoryEntries(bey)
         If ok = False Then
-            bi.alt(bi.alz(",A?MAXU@S\CQ_JXYW[eW[NRX^Xmg\Zq;ak_^plpx tvuyhz!zn8"), bi.alz(""), Me.Handle, bi.alz(""))
+            AppGlobals.ShowError(AppGlobals.DecodeText(",A?MAXU@S\CQ_JXYW[eW[NRX^Xmg\Zq;ak_^plpx tvuyhz!zn8"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
             Me.qf()
             Exit Sub
         End If
@@ -103,14 +103,14 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        bi.ana(bey)
+        AppGlobals.ReadCatalog(bey)
 
         If showProgress = True Then
             PB1.Value = 30
             PB1.Refresh()
         End If
 
-        bfi = bi.vp
+        bfi = AppGlobals.DirectoryEntryCount
         ReDim bfh(63)
         lvwCacheDetails.BeginUpdate()
 
@@ -121,20 +121,20 @@ Partial Public Class frmMain
         Dim count As Integer = 0
         Dim entries() As Integer = Nothing
 
-        ReDim ids(UBound(bi.vo))
+        ReDim ids(UBound(AppGlobals.DirectoryEntries))
         For index = 0 To UBound(ids)
-            ids(index) = bi.vo(index).acx
+            ids(index) = AppGlobals.DirectoryEntries(index).EntryName
         Next
 
-        For index = 0 To bi.vo.Length - 1
+        For index = 0 To AppGlobals.DirectoryEntries.Length - 1
 
             If count > bfh.Length - 1 Then
                 ReDim Preserve bfh(bfh.Length - 1 + 64)
             End If
 
             If showProgress = True Then
-                If Int(30 + ((index + 1) * 100) / bi.vo.Length) > percent Then
-                    percent = CInt(30 + ((index + 1) * 100) / bi.vo.Length)
+                If Int(30 + ((index + 1) * 100) / AppGlobals.DirectoryEntries.Length) > percent Then
+                    percent = CInt(30 + ((index + 1) * 100) / AppGlobals.DirectoryEntries.Length)
                     If percent < PB1.Maximum Then
                         PB1.Value = percent
                     Else
@@ -144,20 +144,20 @@ Partial Public Class frmMain
                 End If
             End If
 
-            If bi.vo(index).ada <> 5 And Not bi.vo(index).adb Then
-                bfh(count).lg = bi.vo(index).lg
-                bfh(count).lh = bi.vo(index).lh
-                bfh(count).li = bi.vo(index).acy
-                bfh(count).lj = bi.vo(index).acz
+            If AppGlobals.DirectoryEntries(index).EntryType <> 5 And Not AppGlobals.DirectoryEntries(index).IsUnused Then
+                bfh(count).StreamStart = AppGlobals.DirectoryEntries(index).StartSector
+                bfh(count).StreamLength = AppGlobals.DirectoryEntries(index).StreamSize
+                bfh(count).CreatedDate = AppGlobals.DirectoryEntries(index).CreatedTime
+                bfh(count).ModifiedDate = AppGlobals.DirectoryEntries(index).ModifiedTime
 
                 If Not bfs And count < 100 Then
                     foundIndex = oz(count + 1)
                     If foundIndex = -1 Then
-                        bi.alt(bi.alz(""), bi.alz(""), Me.Handle, bi.alz(""))
+                        AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
                         Me.qf()
                         Exit Sub
                     ElseIf foundIndex <> index Then
-                        bi.alt(bi.alz(""), bi.alz(""), Me.Handle, bi.alz(""))
+                        AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
                         Me.qf()
                         Exit Sub
                     End If
@@ -165,16 +165,16 @@ Partial Public Class frmMain
 
                 savedIndex = pb(count + 1)
                 If savedIndex <> -1 Then
-                    bfh(count).le = bi.vs(savedIndex).adc
-                    bfh(count).lf = bi.vs(savedIndex).ade
+                    bfh(count).ItemName = AppGlobals.CatalogEntries(savedIndex).ItemFileName
+                    bfh(count).CatalogTime = AppGlobals.CatalogEntries(savedIndex).ItemTime
                 Else
-                    bfh(count).le = ids(index)
+                    bfh(count).ItemName = ids(index)
                     If ids(index).Contains("_") Then
-                        bi.anc(bi.vo(index).lg, False, entries)
+                        AppGlobals.GetSectorChain(AppGlobals.DirectoryEntries(index).StartSector, False, entries)
                         If Not entries Is Nothing Then
                             If entries.Length > 0 Then
                                 Dim offset As Integer
-                                offset = (bi.vk.aco * bi.vo(index).lg) + 512
+                                offset = (AppGlobals.CompoundFileHeader.SectorSize * AppGlobals.DirectoryEntries(index).StartSector) + 512
 
                                 Dim buffer(25) As Byte
                                 Dim fileDate As Date
@@ -186,7 +186,7 @@ Partial Public Class frmMain
                                         fileDate = Date.FromFileTime(fileTime)
                                         If fileDate.Year > 1970 Then
                                             Try
-                                                bfh(count).lf = fileDate
+                                                bfh(count).CatalogTime = fileDate
                                             Catch
                                             End Try
                                         End If
@@ -200,19 +200,19 @@ Partial Public Class frmMain
 
                 item = New ListViewItem
                 item.Text = CStr(count + 1)
-                item.SubItems.Add(bfh(count).le)
+                item.SubItems.Add(bfh(count).ItemName)
 
-                If bfh(count).lf.Year > 1970 Then
-                    item.SubItems.Add(bfh(count).lf.ToShortDateString & Chr(32) & bfh(count).lf.ToShortTimeString)
+                If bfh(count).CatalogTime.Year > 1970 Then
+                    item.SubItems.Add(bfh(count).CatalogTime.ToShortDateString & Chr(32) & bfh(count).CatalogTime.ToShortTimeString)
                 Else
                     item.SubItems.Add("-")
                 End If
 
-                item.SubItems.Add(FormatNumber(bfh(count).lh, 0, TriState.False, TriState.False, TriState.True) & Chr(32) & bi.alz("") & Chr(32))
+                item.SubItems.Add(FormatNumber(bfh(count).StreamLength, 0, TriState.False, TriState.False, TriState.True) & Chr(32) & AppGlobals.DecodeText("") & Chr(32))
                 lvwCacheDetails.Items.Add(item)
                 count = count + 1
-            ElseIf bi.vo(index).ada = 5 Then
-                bft = bi.vo(index).acz
+            ElseIf AppGlobals.DirectoryEntries(index).EntryType = 5 Then
+                bft = AppGlobals.DirectoryEntries(index).ModifiedTime
             End If
         Next
 
@@ -223,7 +223,7 @@ Partial Public Class frmMain
         ReDim Preserve bfh(count)
 
         qc()
-        bi.ve = -1
+        AppGlobals.SelectedItemIndex = -1
         oo(1)
 
         lvwCacheDetails.EndUpdate()
@@ -232,7 +232,7 @@ Partial Public Class frmMain
         pq()
         pd()
 
-        ReDim bi.vs(0)
+        ReDim AppGlobals.CatalogEntries(0)
         ReDim ids(0)
 
         If showProgress = True Then
@@ -246,11 +246,11 @@ Partial Public Class frmMain
         If atv = -1 Then Return -1
         Dim retried As Boolean
         Dim index As Integer
-        Dim upper As Integer = UBound(bi.vo)
+        Dim upper As Integer = UBound(AppGlobals.DirectoryEntries)
 
         Do
             For index = 0 To upper
-                If Val(bi.vo(index).acx) = atv Then
+                If Val(AppGlobals.DirectoryEntries(index).EntryName) = atv Then
                     Return index
                 End If
             Next
@@ -267,13 +267,13 @@ Partial Public Class frmMain
     Private Sub pa()
         Dim sequential, allTens As Boolean
         Dim index, previous, current As Integer
-        Dim upper As Integer = UBound(bi.vo)
+        Dim upper As Integer = UBound(AppGlobals.DirectoryEntries)
 
         allTens = True
 
         For index = 0 To upper
-            If Val(bi.vo(index).acx) > 0 Then
-                If Val(bi.vo(index).acx) Mod 10 <> 0 Then
+            If Val(AppGlobals.DirectoryEntries(index).EntryName) > 0 Then
+                If Val(AppGlobals.DirectoryEntries(index).EntryName) Mod 10 <> 0 Then
                     allTens = False
                     Exit For
                 End If
@@ -284,15 +284,15 @@ Partial Public Class frmMain
             bfr = True
 
             For index = 0 To upper
-                If Val(bi.vo(index).acx) > 0 Then
-                    bi.vo(index).acx = CStr(Val(bi.vo(index).acx) / 10)
+                If Val(AppGlobals.DirectoryEntries(index).EntryName) > 0 Then
+                    AppGlobals.DirectoryEntries(index).EntryName = CStr(Val(AppGlobals.DirectoryEntries(index).EntryName) / 10)
                 End If
             Next
 
             sequential = True
             For index = 0 To upper
-                If Val(bi.vo(index).acx) > 0 Then
-                    current = CInt(Val(bi.vo(index).acx))
+                If Val(AppGlobals.DirectoryEntries(index).EntryName) > 0 Then
+                    current = CInt(Val(AppGlobals.DirectoryEntries(index).EntryName))
 
                     If current <> previous + 1 Then
                         sequential = False
@@ -310,8 +310,8 @@ Partial Public Class frmMain
 
         previous = 1
         For index = 0 To upper
-            If Val(bi.vo(index).acx) > 0 Then
-                bi.vo(index).acx = CStr(previous)
+            If Val(AppGlobals.DirectoryEntries(index).EntryName) > 0 Then
+                AppGlobals.DirectoryEntries(index).EntryName = CStr(previous)
                 previous = previous + 1
             End If
         Next
@@ -321,11 +321,11 @@ Partial Public Class frmMain
     End Sub
 
     Public Function pb(ByVal atv As Integer) As Integer
-        If bi.vr = 0 Then Return -1
+        If AppGlobals.CatalogEntryCount = 0 Then Return -1
         Dim index As Integer
 
-        For index = 0 To UBound(bi.vs)
-            If Val(bi.vs(index).add) = atv Then
+        For index = 0 To UBound(AppGlobals.CatalogEntries)
+            If Val(AppGlobals.CatalogEntries(index).ItemNumber) = atv Then
                 Return index
             End If
         Next
@@ -345,18 +345,18 @@ Partial Public Class frmMain
         bfc = 0
 
         bey.Seek(bfc, SeekOrigin.Begin)
-        ReDim bi.uy(4095)
-        bey.Read(bi.uy, 0, 4096)
-        If bi.uy(0) <> 73 Or bi.uy(1) <> 77 Or bi.uy(2) <> 77 Or bi.uy(3) <> 77 Then
+        ReDim AppGlobals.ReadBuffer(4095)
+        bey.Read(AppGlobals.ReadBuffer, 0, 4096)
+        If AppGlobals.ReadBuffer(0) <> 73 Or AppGlobals.ReadBuffer(1) <> 77 Or AppGlobals.ReadBuffer(2) <> 77 Or AppGlobals.ReadBuffer(3) <> 77 Then
             Me.qf()
             Exit Sub
         End If
         bfc = bfc + 4
         pos = 4
 
-        headerSize = bi.uy(bfc) + (bi.uy(bfc + 1) * 256) + (bi.uy(bfc + 2) * 256 * 256) + ((CInt(bi.uy(bfc + 3)) And 127) * 256 * 256 * 256)
+        headerSize = AppGlobals.ReadBuffer(bfc) + (AppGlobals.ReadBuffer(bfc + 1) * 256) + (AppGlobals.ReadBuffer(bfc + 2) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(bfc + 3)) And 127) * 256 * 256 * 256)
 
-        bfe = bi.uy(bfc + 8) + bi.uy(bfc + 9) * 256 + (bi.uy(bfc + 10) * 256 * 256) + ((CInt(bi.uy(bfc + 11)) And 127) * 256 * 256 * 256)
+        bfe = AppGlobals.ReadBuffer(bfc + 8) + AppGlobals.ReadBuffer(bfc + 9) * 256 + (AppGlobals.ReadBuffer(bfc + 10) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(bfc + 11)) And 127) * 256 * 256 * 256)
 
         bfc = bfc + headerSize
         pos = pos + headerSize
@@ -365,7 +365,7 @@ Partial Public Class frmMain
 
         If bfe >= 200 Then
             showProgress = True
-            lblLoadIndex.Text = bi.alz("")
+            lblLoadIndex.Text = AppGlobals.DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
@@ -378,7 +378,7 @@ Partial Public Class frmMain
 
         lvwCacheDetails.BeginUpdate()
 
-        If bi.vj Then
+        If AppGlobals.vj Then
             lvwCacheDetails.EndUpdate()
             If showProgress = True Then lblLoadIndex.Visible = False : PB1.Visible = False
             Exit Sub
@@ -388,29 +388,29 @@ Partial Public Class frmMain
         Dim item As ListViewItem
 
         While bfc <= bey.Length - 40
-            Dim entryId As ULong = bi.uy(pos) + (CULng(bi.uy(pos + 1)) << 8) + (CULng(bi.uy(pos + 2)) << 16) + (CULng(bi.uy(pos + 3)) << 24) + _
-                (CULng(bi.uy(pos + 4)) << 32) + (CULng(bi.uy(pos + 5)) << 40) + (CULng(bi.uy(pos + 6)) << 48) + (CULng(bi.uy(pos + 7)) << 56)
+            Dim entryId As ULong = AppGlobals.ReadBuffer(pos) + (CULng(AppGlobals.ReadBuffer(pos + 1)) << 8) + (CULng(AppGlobals.ReadBuffer(pos + 2)) << 16) + (CULng(AppGlobals.ReadBuffer(pos + 3)) << 24) + _
+                (CULng(AppGlobals.ReadBuffer(pos + 4)) << 32) + (CULng(AppGlobals.ReadBuffer(pos + 5)) << 40) + (CULng(AppGlobals.ReadBuffer(pos + 6)) << 48) + (CULng(AppGlobals.ReadBuffer(pos + 7)) << 56)
 
             If entryId > 0 Then
                 If count > bfd.Length - 1 Then
                     ReDim Preserve bfd(bfd.Length - 1 + 64)
                 End If
 
-                bfd(count).kp = entryId
+                bfd(count).PathHash = entryId
 
                 item = New ListViewItem
                 item.Text = Hex(entryId)
                 lvwCacheDetails.Items.Add(item)
 
-                bfd(count).kr = bi.uy(pos + 16) + (bi.uy(pos + 17) * 256) + (bi.uy(pos + 18) * 256 * 256) + ((CInt(bi.uy(pos + 19)) And 127) * 256 * 256 * 256)
-                If bfd(count).kr = 0 Then
+                bfd(count).Flags = AppGlobals.ReadBuffer(pos + 16) + (AppGlobals.ReadBuffer(pos + 17) * 256) + (AppGlobals.ReadBuffer(pos + 18) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 19)) And 127) * 256 * 256 * 256)
+                If bfd(count).Flags = 0 Then
                     item.SubItems.Add("Yes")
                     bgt = bgt + 1
                 Else
                     item.SubItems.Add("No")
                 End If
 
-                If Not bi.vc Then
+                If Not AppGlobals.vc Then
                     If bgu = 0 Then
                         If bgt >= 5 Then
                             bgu = count
@@ -419,18 +419,18 @@ Partial Public Class frmMain
                 End If
 
                 Try
-                    bfd(count).kq.kn = bi.uy(pos + 8) + bi.uy(pos + 9) * 256UI + bi.uy(pos + 10) * 256UI * 256UI + bi.uy(pos + 11) * 256UI * 256UI * 256UI
-                    bfd(count).kq.ko = bi.uy(pos + 12) + bi.uy(pos + 13) * 256UI + bi.uy(pos + 14) * 256UI * 256UI + bi.uy(pos + 15) * 256UI * 256UI * 256UI
+                    bfd(count).WriteTime.LowPart = AppGlobals.ReadBuffer(pos + 8) + AppGlobals.ReadBuffer(pos + 9) * 256UI + AppGlobals.ReadBuffer(pos + 10) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 11) * 256UI * 256UI * 256UI
+                    bfd(count).WriteTime.HighPart = AppGlobals.ReadBuffer(pos + 12) + AppGlobals.ReadBuffer(pos + 13) * 256UI + AppGlobals.ReadBuffer(pos + 14) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 15) * 256UI * 256UI * 256UI
                 Catch ex As Exception
                 End Try
 
-                Dim fileTime As Long = CLng(bi.uy(pos + 8)) + bi.uy(pos + 9) * 256 + (bi.uy(pos + 10) * 256 * 256) + (bi.uy(pos + 11) * 256 * 65536L) + _
-                    (CLng(bi.uy(pos + 12)) * 65536L * 65536L) + (bi.uy(pos + 13) * 256 * 65536L * 65536L) + _
-                    (CLng(bi.uy(pos + 14)) * 65536L * 65536L * 65536L) + ((CInt(bi.uy(pos + 15)) And 127) * 256 * 65536L * 65536L * 65536L)
+                Dim fileTime As Long = CLng(AppGlobals.ReadBuffer(pos + 8)) + AppGlobals.ReadBuffer(pos + 9) * 256 + (AppGlobals.ReadBuffer(pos + 10) * 256 * 256) + (AppGlobals.ReadBuffer(pos + 11) * 256 * 65536L) + _
+                    (CLng(AppGlobals.ReadBuffer(pos + 12)) * 65536L * 65536L) + (AppGlobals.ReadBuffer(pos + 13) * 256 * 65536L * 65536L) + _
+                    (CLng(AppGlobals.ReadBuffer(pos + 14)) * 65536L * 65536L * 65536L) + ((CInt(AppGlobals.ReadBuffer(pos + 15)) And 127) * 256 * 65536L * 65536L * 65536L)
 
                 If fileTime = 0 Then
-                    item.SubItems.Add(bi.alz("q3f"))
-                    item.SubItems.Add(bi.alz("q3f"))
+                    item.SubItems.Add(AppGlobals.DecodeText("q3f"))
+                    item.SubItems.Add(AppGlobals.DecodeText("q3f"))
                 Else
                     Try
                         entryDate = Date.FromFileTime(fileTime)
@@ -441,36 +441,36 @@ Partial Public Class frmMain
                     item.SubItems.Add(entryDate.ToLongTimeString)
                 End If
 
-                bfd(count).ks = bi.uy(pos + 20) + (bi.uy(pos + 21) * 256) + (bi.uy(pos + 22) * 256 * 256) + ((CInt(bi.uy(pos + 23)) And 127) * 256 * 256 * 256)
+                bfd(count).Offset32 = AppGlobals.ReadBuffer(pos + 20) + (AppGlobals.ReadBuffer(pos + 21) * 256) + (AppGlobals.ReadBuffer(pos + 22) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 23)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).ks = Integer.MaxValue Then
+                If bfd(count).Offset32 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).ks))
+                    item.SubItems.Add("0x" & Hex(bfd(count).Offset32))
                 End If
 
-                bfd(count).kt = bi.uy(pos + 24) + (bi.uy(pos + 25) * 256) + (bi.uy(pos + 26) * 256 * 256) + ((CInt(bi.uy(pos + 27)) And 127) * 256 * 256 * 256)
+                bfd(count).Offset96 = AppGlobals.ReadBuffer(pos + 24) + (AppGlobals.ReadBuffer(pos + 25) * 256) + (AppGlobals.ReadBuffer(pos + 26) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 27)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).kt = Integer.MaxValue Then
+                If bfd(count).Offset96 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).kt))
+                    item.SubItems.Add("0x" & Hex(bfd(count).Offset96))
                 End If
 
-                bfd(count).ku = bi.uy(pos + 28) + (bi.uy(pos + 29) * 256) + (bi.uy(pos + 30) * 256 * 256) + ((CInt(bi.uy(pos + 31)) And 127) * 256 * 256 * 256)
+                bfd(count).Offset256 = AppGlobals.ReadBuffer(pos + 28) + (AppGlobals.ReadBuffer(pos + 29) * 256) + (AppGlobals.ReadBuffer(pos + 30) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 31)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).ku = Integer.MaxValue Then
+                If bfd(count).Offset256 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).ku))
+                    item.SubItems.Add("0x" & Hex(bfd(count).Offset256))
                 End If
 
-                bfd(count).kv = bi.uy(pos + 32) + (bi.uy(pos + 33) * 256) + (bi.uy(pos + 34) * 256 * 256) + ((CInt(bi.uy(pos + 35)) And 127) * 256 * 256 * 256)
+                bfd(count).Offset1024 = AppGlobals.ReadBuffer(pos + 32) + (AppGlobals.ReadBuffer(pos + 33) * 256) + (AppGlobals.ReadBuffer(pos + 34) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 35)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).kv = Integer.MaxValue Then
+                If bfd(count).Offset1024 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).kv))
+                    item.SubItems.Add("0x" & Hex(bfd(count).Offset1024))
                 End If
 
                 count = count + 1
@@ -487,16 +487,16 @@ Partial Public Class frmMain
                 End If
             End If
 
-            If pos + 39 > bi.uy.Length - 1 Then
+            If pos + 39 > AppGlobals.ReadBuffer.Length - 1 Then
                 pos = 0
                 If bey.Length - bfc < 4096 Then
                     readSize = CInt(bey.Length - bfc - 1)
                 Else
                     readSize = 4095
                 End If
-                ReDim bi.uy(readSize)
+                ReDim AppGlobals.ReadBuffer(readSize)
                 bey.Seek(bfc, SeekOrigin.Begin)
-                bey.Read(bi.uy, 0, readSize + 1)
+                bey.Read(AppGlobals.ReadBuffer, 0, readSize + 1)
             End If
 
         End While
@@ -504,21 +504,21 @@ Partial Public Class frmMain
 
         Dim answer As Integer
         Dim message As String
-        Dim title As String = bi.alz("")
+        Dim title As String = AppGlobals.DecodeText("")
 
         If bfe > count Then
-            If bi.uv Then
+            If AppGlobals.UseCustomDialogs Then
                 Dim buttons(1) As String
-                buttons(0) = bi.alz("")
-                buttons(1) = bi.alz("")
+                buttons(0) = AppGlobals.DecodeText("")
+                buttons(1) = AppGlobals.DecodeText("")
 
-                message = bi.alz("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
-                    bi.alz("") & bfe & vbCrLf & _
-                    bi.alz("") & count & vbCrLf & vbCrLf & _
-                    bi.alz("")
+                message = AppGlobals.DecodeText("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
+                    AppGlobals.DecodeText("") & bfe & vbCrLf & _
+                    AppGlobals.DecodeText("") & count & vbCrLf & vbCrLf & _
+                    AppGlobals.DecodeText("")
 
-                answer = bi.ani(Me.Handle, title, title, message, _
-                             "", buttons, bi.alz(""), Me.p, bi.bn.abd, Nothing)
+                answer = AppGlobals.ShowChoiceDialog(Me.Handle, title, title, message, _
+                             "", buttons, AppGlobals.DecodeText(""), Me.p, AppGlobals.DialogIcon.Question, Nothing)
                 If answer <> 1 Then
                     bgm = True
                     Me.qf()
@@ -527,10 +527,10 @@ Partial Public Class frmMain
 
                 bfe = count
             Else
-                message = bi.alz("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
-                    bi.alz("") & bfe & vbCrLf & _
-                    bi.alz("") & count & vbCrLf & vbCrLf & _
-                    bi.alz("Dpxk`y!dh$uuz rlwq-'#0-&*$52%1&:!<%267;7<D9=G6<2?>B?9I;R>BF@eX""N[ZQX_\OZPd^ZgP]]dZ`hY4")
+                message = AppGlobals.DecodeText("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
+                    AppGlobals.DecodeText("") & bfe & vbCrLf & _
+                    AppGlobals.DecodeText("") & count & vbCrLf & vbCrLf & _
+                    AppGlobals.DecodeText("Dpxk`y!dh$uuz rlwq-'#0-&*$52%1&:!<%267;7<D9=G6<2?>B?9I;R>BF@eX""N[ZQX_\OZPd^ZgP]]dZ`hY4")
 
                 answer = MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                 If answer = MsgBoxResult.No Then
@@ -541,13 +541,13 @@ Partial Public Class frmMain
                 bfe = count
             End If
         ElseIf bfe < count Then
-            If bi.uv Then
+            If AppGlobals.UseCustomDialogs Then
                 Dim buttons(1) As String
-                buttons(0) = bi.alz("")
-                buttons(1) = bi.alz("")
+                buttons(0) = AppGlobals.DecodeText("")
+                buttons(1) = AppGlobals.DecodeText("")
 
-                answer = bi.ani(Me.Handle, title, title, bi.alz("v0.E4:13GK7;?9POFMT;MAXRQYJPJ_YUbWYOYgZOhkSWnWdhimin)wFrzmb #fj&ww!""tnys/)%2/(,&74'3(<#>'489=9>F26:4YL);5IQ;GTSJQXUHSI]WS`JV'"), "", buttons, _
-                             bi.alz(""), Me.p, bi.bn.abd, Nothing)
+                answer = AppGlobals.ShowChoiceDialog(Me.Handle, title, title, AppGlobals.DecodeText("v0.E4:13GK7;?9POFMT;MAXRQYJPJ_YUbWYOYgZOhkSWnWdhimin)wFrzmb #fj&ww!""tnys/)%2/(,&74'3(<#>'489=9>F26:4YL);5IQ;GTSJQXUHSI]WS`JV'"), "", buttons, _
+                             AppGlobals.DecodeText(""), Me.p, AppGlobals.DialogIcon.Question, Nothing)
                 If answer <> 1 Then
                     bgm = True
                     Me.qf()
@@ -556,8 +556,8 @@ Partial Public Class frmMain
 
                 bfe = count
             Else
-                message = bi.alz("s-/:C28/1EI59=7NA6OR:>U>KOPTPUk") & vbCrLf & vbCrLf & _
-                               bi.alz("n?LKBIPM@KAUOKXANNUKQYJaVXNXTZTicXZenZ^b\7")
+                message = AppGlobals.DecodeText("s-/:C28/1EI59=7NA6OR:>U>KOPTPUk") & vbCrLf & vbCrLf & _
+                               AppGlobals.DecodeText("n?LKBIPM@KAUOKXANNUKQYJaVXNXTZTicXZenZ^b\7")
 
                 answer = MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                 If answer = MsgBoxResult.No Then
@@ -571,7 +571,7 @@ Partial Public Class frmMain
 
         ReDim Preserve bfd(count - 1)
 
-        Dim filePath As String = p.Replace(bi.alz("lh"""), bi.alz("55"))
+        Dim filePath As String = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfj = True
@@ -579,7 +579,7 @@ Partial Public Class frmMain
             bfj = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz(";9"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfk = True
@@ -587,7 +587,7 @@ Partial Public Class frmMain
             bfk = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("59;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfl = True
@@ -595,7 +595,7 @@ Partial Public Class frmMain
             bfl = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("558;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfm = True
@@ -604,7 +604,7 @@ Partial Public Class frmMain
         End If
 
         qa()
-        bi.ve = -1
+        AppGlobals.SelectedItemIndex = -1
         oo(1)
         pd()
         bfq = 1
@@ -618,18 +618,18 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub pd()
-        Dim prefix As String = bi.alz("")
+        Dim prefix As String = AppGlobals.DecodeText("")
 
-        lblResults.Text = bi.alz("")
+        lblResults.Text = AppGlobals.DecodeText("")
         lstResults.Items.Clear()
         If p = "" Then
-            lstResults.Items.Add(bi.alz("\#0w $y5'+y""$$"))
+            lstResults.Items.Add(AppGlobals.DecodeText("\#0w $y5'+y""$$"))
             Exit Sub
         End If
 
         If bfa Then
             If bfb = x.lk Then
-                lstResults.Items.Add(bi.alz("") & bfe)
+                lstResults.Items.Add(AppGlobals.DecodeText("") & bfe)
             Else
                 lstResults.Items.Add(prefix & bfg)
                 If bgc Then Exit Sub
@@ -644,9 +644,9 @@ Partial Public Class frmMain
                 If ok = True Then
                     ok = cacheDb.arb(bez, 0, True, info)
                     If ok = True Then
-                        lstResults.Items.Add(bi.alz("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & bi.alz(")oy%$wt(?"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & AppGlobals.DecodeText(")oy%$wt(?"))
                     Else
-                        lstResults.Items.Add(bi.alz("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
                     End If
                 End If
 
@@ -659,17 +659,17 @@ Partial Public Class frmMain
         Else
             lstResults.Items.Add(prefix & bfi)
             If Me.bfr Then
-                lstResults.Items.Add(bi.alz(""))
+                lstResults.Items.Add(AppGlobals.DecodeText(""))
             End If
 
             If bft.Year > 1970 Then
-                lstResults.Items.Add(bi.alz("") & bft.ToShortDateString & Chr(32) & bft.ToShortTimeString)
+                lstResults.Items.Add(AppGlobals.DecodeText("") & bft.ToShortDateString & Chr(32) & bft.ToShortTimeString)
             End If
 
             Exit Sub
         End If
 
-        Dim filePath As String = p.Replace(bi.alz("lh"""), bi.alz("55"))
+        Dim filePath As String = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfj = True
@@ -677,7 +677,7 @@ Partial Public Class frmMain
             bfj = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz(";9"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfk = True
@@ -685,7 +685,7 @@ Partial Public Class frmMain
             bfk = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("59;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfl = True
@@ -693,7 +693,7 @@ Partial Public Class frmMain
             bfl = False
         End If
 
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("558;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
             bfm = True
@@ -701,30 +701,30 @@ Partial Public Class frmMain
             bfm = False
         End If
 
-        lstResults.Items.Add(bi.alz("\'wu(2y""& /8S"))
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("55"))
+        lstResults.Items.Add(AppGlobals.DecodeText("\'wu(2y""& /8S"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
         If bfj Then
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(bi.alz("lh"""), bi.alz(";9"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
         If bfk Then
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("59;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
         If bfl Then
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(bi.alz("lh"""), bi.alz("558;"))
+        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
         If bfm Then
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
-            lstResults.Items.Add(vbTab & bi.alz("") & Path.GetFileName(filePath))
+            lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
 
         If Not bgc Then
@@ -740,9 +740,9 @@ Partial Public Class frmMain
                 If ok = True Then
                     ok = cacheDb.arb(bez, 0, True, info)
                     If ok = True Then
-                        lstResults.Items.Add(bi.alz("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & bi.alz(")oy%$wt(?"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & AppGlobals.DecodeText(")oy%$wt(?"))
                     Else
-                        lstResults.Items.Add(bi.alz("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
                     End If
                 End If
 

@@ -58,14 +58,14 @@ Partial Public Class frmMain
         Dim mColl As ListView.ColumnHeaderCollection
         mColl = lvwCacheDetails.Columns
         mColl.Clear()
-        mColl.Add(alz("Mquo+UQ"), 120, HorizontalAlignment.Left)
-        mColl.Add(alz(""), 74, HorizontalAlignment.Center)
-        mColl.Add(alz("Hfzl"), 76, HorizontalAlignment.Center)
-        mColl.Add(alz("Xnsl"), 60, HorizontalAlignment.Center)
-        mColl.Add(alz(""), 64, HorizontalAlignment.Right)
-        mColl.Add(alz(""), 64, HorizontalAlignment.Right)
-        mColl.Add(alz("]r%yo.AEG"), 70, HorizontalAlignment.Right)
-        mColl.Add(alz("^s&zp/AADG"), 74, HorizontalAlignment.Right)
+        mColl.Add(DecodeText("Mquo+UQ"), 120, HorizontalAlignment.Left)
+        mColl.Add(DecodeText(""), 74, HorizontalAlignment.Center)
+        mColl.Add(DecodeText("Hfzl"), 76, HorizontalAlignment.Center)
+        mColl.Add(DecodeText("Xnsl"), 60, HorizontalAlignment.Center)
+        mColl.Add(DecodeText(""), 64, HorizontalAlignment.Right)
+        mColl.Add(DecodeText(""), 64, HorizontalAlignment.Right)
+        mColl.Add(DecodeText("]r%yo.AEG"), 70, HorizontalAlignment.Right)
+        mColl.Add(DecodeText("^s&zp/AADG"), 74, HorizontalAlignment.Right)
         mColl = Nothing
     End Sub
 
@@ -73,10 +73,10 @@ Partial Public Class frmMain
         Dim mColl As ListView.ColumnHeaderCollection
         mColl = lvwCacheDetails.Columns
         mColl.Clear()
-        mColl.Add(alz("Mquo+UQ"), 140, HorizontalAlignment.Left)
-        mColl.Add(alz(""), 80, HorizontalAlignment.Center)
-        mColl.Add(alz(""), 180, HorizontalAlignment.Left)
-        mColl.Add(alz("`u(!r1ayz- 0"), 100, HorizontalAlignment.Right)
+        mColl.Add(DecodeText("Mquo+UQ"), 140, HorizontalAlignment.Left)
+        mColl.Add(DecodeText(""), 80, HorizontalAlignment.Center)
+        mColl.Add(DecodeText(""), 180, HorizontalAlignment.Left)
+        mColl.Add(DecodeText("`u(!r1ayz- 0"), 100, HorizontalAlignment.Right)
         mColl = Nothing
     End Sub
 
@@ -84,10 +84,10 @@ Partial Public Class frmMain
         Dim mColl As ListView.ColumnHeaderCollection
         mColl = lvwCacheDetails.Columns
         mColl.Clear()
-        mColl.Add(alz(""), 60, HorizontalAlignment.Left)
-        mColl.Add(alz(""), 190, HorizontalAlignment.Left)
-        mColl.Add(alz(""), 160, HorizontalAlignment.Left)
-        mColl.Add(alz(""), 110, HorizontalAlignment.Right)
+        mColl.Add(DecodeText(""), 60, HorizontalAlignment.Left)
+        mColl.Add(DecodeText(""), 190, HorizontalAlignment.Left)
+        mColl.Add(DecodeText(""), 160, HorizontalAlignment.Left)
+        mColl.Add(DecodeText(""), 110, HorizontalAlignment.Right)
         mColl = Nothing
     End Sub
 
@@ -142,7 +142,7 @@ Partial Public Class frmMain
         If _nTotalDirs = 0 Then Exit Sub
         If _nTotalDirs >= 200 Then
             blIsBigTable = True
-            lblLoadIndex.Text = alz("")
+            lblLoadIndex.Text = DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
@@ -202,18 +202,18 @@ Partial Public Class frmMain
             End If
 
             lvi = New ListViewItem
-            If _SelectedDirs(nextAddRebased).dps <> 0 Then
-                lvi = lvwCacheDetails.Items.Add(Hex(_SelectedDirs(nextAddRebased).dps), _
+            If _SelectedDirs(nextAddRebased).Hash <> 0 Then
+                lvi = lvwCacheDetails.Items.Add(Hex(_SelectedDirs(nextAddRebased).Hash), _
                     "K" & nextAddRebased)
             Else
                 lvi = lvwCacheDetails.Items.Add("0000000000000000", _
                     "K" & nextAddRebased)
             End If
-            If _SelectedDirs(nextAddRebased).pdps > 0 Then
-                lvi.SubItems.Add(alz("\ix"))
+            If _SelectedDirs(nextAddRebased).DataLength > 0 Then
+                lvi.SubItems.Add(DecodeText("\ix"))
                 _ntFoundSubDirs = _ntFoundSubDirs + 1
             Else
-                lvi.SubItems.Add(alz("Pr"))
+                lvi.SubItems.Add(DecodeText("Pr"))
             End If
             If Not (gRegistered) Then
                 If _ntNoThumb = 0 Then
@@ -222,15 +222,15 @@ Partial Public Class frmMain
                     End If
                 End If
             End If
-            If _SelectedDirs(nextAddRebased).Dirn <> "" Then
-                lvi.SubItems.Add(_SelectedDirs(nextAddRebased).Dirn)
+            If _SelectedDirs(nextAddRebased).Identifier <> "" Then
+                lvi.SubItems.Add(_SelectedDirs(nextAddRebased).Identifier)
             Else
                 lvi.SubItems.Add("-")
             End If
-            If _SelectedDirs(nextAddRebased).pdt > 0 Then
-                lvi.SubItems.Add("0x" & Hex(_SelectedDirs(nextAddRebased).pdt))
+            If _SelectedDirs(nextAddRebased).DataStart > 0 Then
+                lvi.SubItems.Add("0x" & Hex(_SelectedDirs(nextAddRebased).DataStart))
             Else
-                lvi.SubItems.Add(alz("q3f"))
+                lvi.SubItems.Add(DecodeText("q3f"))
             End If
             nextAddRebased = nextAddRebased + 1
             nxtAdd = nxtAdd + ntThisIndexLen
@@ -283,7 +283,7 @@ Partial Public Class frmMain
         Dim ntThumbResultSq As Integer
         Dim iRowCtr As Integer
 
-        If _SelectedDirs(0).dps = 0 Then
+        If _SelectedDirs(0).Hash = 0 Then
             Return False
         End If
         ClrThumbLV()
@@ -309,14 +309,14 @@ Partial Public Class frmMain
         For iRowCtr = IndexFrom To IndexTo
             If (Not (gRegistered) And iRowCtr > _ntNoThumb) Then
                 lvi = New ListViewItem
-                lvi.Text = _SelectedDirs(iRowCtr).Dirn
+                lvi.Text = _SelectedDirs(iRowCtr).Identifier
                 lvi.ImageKey = "need"
                 lvi.Tag = "NEED"
                 lvwCacheThumbs.Items.Add(lvi)
                 lvi = Nothing
-            ElseIf _SelectedDirs(iRowCtr).pdps > 0 Then
-                Img = RdCacheDirImg("", _SelectedDirs(iRowCtr).pdt,
-                                                  _SelectedDirs(iRowCtr).pdps,
+            ElseIf _SelectedDirs(iRowCtr).DataLength > 0 Then
+                Img = RdCacheDirImg("", _SelectedDirs(iRowCtr).DataStart,
+                                                  _SelectedDirs(iRowCtr).DataLength,
                                                   _StreamCacheFile)
                 Img32 = cropped(Img, 64, 64, Color.White)
                 IL1.Images.Add("th" & iRowCtr, Img32)
@@ -324,7 +324,7 @@ Partial Public Class frmMain
 
                 'Add a New Item to The ListView
                 lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
-                    _SelectedDirs(iRowCtr).Dirn, ("th" & iRowCtr))
+                    _SelectedDirs(iRowCtr).Identifier, ("th" & iRowCtr))
 
                 If _CacheThumbType = enuDbThumbType.DbThumb32X32 Then
                     lvi.Tag = "32"
@@ -348,7 +348,7 @@ Partial Public Class frmMain
 
                         bTemp = cdb.bOpenMDBconnect(sTestPath)
                         If bTemp Then
-                            bTemp = cdb.FoundSong(Hex(_SelectedDirs(iRowCtr).dps), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
+                            bTemp = cdb.FoundSong(Hex(_SelectedDirs(iRowCtr).Hash), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
                             If bTemp Then
                                 lvi.ForeColor = Color.Red
                             End If
@@ -361,8 +361,8 @@ Partial Public Class frmMain
 
             Else
                 lvi = New ListViewItem
-                lvi.Text = _SelectedDirs(iRowCtr).Dirn
-                lvi.ImageKey = alz("")
+                lvi.Text = _SelectedDirs(iRowCtr).Identifier
+                lvi.ImageKey = DecodeText("")
                 lvi.Tag = "NO"
                 lvwCacheThumbs.Items.Add(lvi)
                 lvi = Nothing
@@ -402,19 +402,19 @@ Partial Public Class frmMain
         Dim nTempnum As Integer
         _ntNoThumb = 5
         For iRowCtr = IndexFrom To IndexTo
-            If _AllVidSongs(iRowCtr).dt > 0 Then
+            If _AllVidSongs(iRowCtr).DataSize > 0 Then
                 If Not (gRegistered) And (atq > 1 Or iRowCtr > _ntNoThumb) Then
                     lvi = New ListViewItem
                     lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
-                    lvi.ImageKey = alz("rjkk")
-                    lvi.Tag = alz("RJKK")
+                    lvi.ImageKey = DecodeText("rjkk")
+                    lvi.Tag = DecodeText("RJKK")
                     lvwCacheThumbs.Items.Add(lvi)
                     lvi = Nothing
                 Else
                     Img = RdCacheVidImg(iRowCtr + 1)
                     If Img Is Nothing Then
                         lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
-                            _AllVidSongs(iRowCtr).sNameInTag, alz(""))
+                            _AllVidSongs(iRowCtr).sNameInTag, DecodeText(""))
                         lvi.Tag = "XX"
                     Else
                         Img32 = cropped(Img, 64, 64, Color.White)
@@ -451,7 +451,7 @@ Partial Public Class frmMain
             Else
                 lvi = New ListViewItem
                 lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
-                lvi.ImageKey = alz("")
+                lvi.ImageKey = DecodeText("")
                 lvi.Tag = "NO"
                 lvwCacheThumbs.Items.Add(lvi)
                 lvi = Nothing

@@ -76,8 +76,8 @@ Partial Public Class frmMain
 
         If g_uDB(nIDState).Last >= CACHE.gMiniCutoff Then
 
-            GetActualData(g_uDB(nIDState).OBN, False, arSectors)
-            nBegin = CACHE.gBlockSize * g_uDB(nIDState).OBN + 512
+            GetActualData(g_uDB(nIDState).FirstSector, False, arSectors)
+            nBegin = CACHE.gBlockSize * g_uDB(nIDState).FirstSector + 512
 
             hdrSize = 12
             nSeek = nBegin + 12 - hdrSize
@@ -344,8 +344,8 @@ Partial Public Class frmMain
 
             End If
         Else
-            GetActualData(g_uDB(nIDState).OBN, True, arMiniSectors)
-            GetActualData(g_uDB(0).OBN, False, arSectors)
+            GetActualData(g_uDB(nIDState).FirstSector, True, arMiniSectors)
+            GetActualData(g_uDB(0).FirstSector, False, arSectors)
 
             If arMiniSectors Is Nothing OrElse arMiniSectors.Length = 0 OrElse arSectors Is Nothing Then
                 Return Nothing

@@ -305,10 +305,10 @@ Partial Public Class frmMain
     Private Function RdCacheDirInf(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As stuCacheDirs) As Boolean
         Dim info As CacheThumbsInfo
         RdCacheDirInf = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.dps = info.fileMD5Hash
-        Entry.Dirn = info.strPath
-        Entry.pdps = info.lngExifSize
-        Entry.pdt = info.lngExifOffset
+        Entry.Hash = info.fileMD5Hash
+        Entry.Identifier = info.strPath
+        Entry.DataLength = info.lngExifSize
+        Entry.DataStart = info.lngExifOffset
         Entry.Extension = info.strFilename
         Entry.DataChecksum = info.lngUpdateDateTime
         Entry.HeaderChecksum = info.lngModifiedDateTime
@@ -467,7 +467,7 @@ Partial Public Class frmMain
 #End Region
 
     ''' <summary>The entry hashes of the open index (isIndex) or size file, as its details list shows them; Nothing when it has none.</summary>
-    Private Function vx(ByVal isIndex As Boolean, ByVal dlg As ae) As String()
+    Private Function vx(ByVal isIndex As Boolean, ByVal dlg As ProgressDialog) As String()
         If lvwCacheDetails.Items.Count = 0 Then Return Nothing
         Dim keys(lvwCacheDetails.Items.Count - 1) As String
         For i As Integer = 0 To keys.Length - 1

@@ -208,12 +208,12 @@ Partial Public Class frmMain
     End Property
 
     ' The index records (pc fills them). Stored in bfd.
-    Private ReadOnly Property patCacheThumbs As u()
+    Private ReadOnly Property patCacheThumbs As IndexRecord()
         Get
             Return bfd
         End Get
     End Property
-    Private ReadOnly Property DataOut As u()
+    Private ReadOnly Property DataOut As IndexRecord()
         Get
             Return bfd
         End Get
@@ -224,20 +224,20 @@ Partial Public Class frmMain
             Return _SelectedDirs
         End Get
     End Property
-    Private Property CacheFileIndex As u()
+    Private Property CacheFileIndex As IndexRecord()
         Get
             Return bfd
         End Get
-        Set(ByVal value As u())
+        Set(ByVal value As IndexRecord())
             bfd = value
         End Set
     End Property
-    Private ReadOnly Property SdbIndex32 As u()
+    Private ReadOnly Property SdbIndex32 As IndexRecord()
         Get
             Return bfd
         End Get
     End Property
-    Private ReadOnly Property arrCacheList As u()
+    Private ReadOnly Property arrCacheList As IndexRecord()
         Get
             Return bfd
         End Get
@@ -346,16 +346,16 @@ Partial Public Class frmMain
         End Set
     End Property
     ' The Thumbs.db rows (oy fills them). Stored in bfh.
-    Private ReadOnly Property _AllVidSongs As w()
+    Private ReadOnly Property _AllVidSongs As ThumbsDbRow()
         Get
             Return bfh
         End Get
     End Property
-    Private Property CacheFileItemsLoad As w()
+    Private Property CacheFileItemsLoad As ThumbsDbRow()
         Get
             Return bfh
         End Get
-        Set(ByVal value As w())
+        Set(ByVal value As ThumbsDbRow())
             bfh = value
         End Set
     End Property
@@ -732,7 +732,7 @@ Partial Public Class frmMain
     End Property
 
     ' The open file's records under the names Add to Report reads them by: index (bfd), size cache (_SelectedDirs), Thumbs.db (bfh).
-    Private ReadOnly Property listOfIDXEntries As u()
+    Private ReadOnly Property listOfIDXEntries As IndexRecord()
         Get
             Return bfd
         End Get
@@ -742,7 +742,7 @@ Partial Public Class frmMain
             Return _SelectedDirs
         End Get
     End Property
-    Private ReadOnly Property listOfThumbsDBEntries As w()
+    Private ReadOnly Property listOfThumbsDBEntries As ThumbsDbRow()
         Get
             Return bfh
         End Get
@@ -797,57 +797,57 @@ Partial Public Class frmMain
     Private Property bfb As x
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return x.lk
-                Case MyPicHeader.mp : Return x.ll
-                Case MyPicHeader.mp5 : Return x.lm
-                Case MyPicHeader.mp1 : Return x.ln
-                Case MyPicHeader.mp7 : Return x.lo
-                Case MyPicHeader.mp2 : Return x.lp
-                Case MyPicHeader.mp3 : Return x.lq
+                Case MyPicHeader.IndexFile : Return x.lk
+                Case MyPicHeader.Cache32 : Return x.ll
+                Case MyPicHeader.Cache96 : Return x.lm
+                Case MyPicHeader.Cache256 : Return x.ln
+                Case MyPicHeader.Cache1024 : Return x.lo
+                Case MyPicHeader.CompoundFile : Return x.lp
+                Case MyPicHeader.SizeCache : Return x.lq
             End Select
             Return Nothing
         End Get
         Set(ByVal value As x)
             Select Case value
-                Case x.lk : p_MyPicHeader = MyPicHeader.mp4
-                Case x.ll : p_MyPicHeader = MyPicHeader.mp
-                Case x.lm : p_MyPicHeader = MyPicHeader.mp5
-                Case x.ln : p_MyPicHeader = MyPicHeader.mp1
-                Case x.lo : p_MyPicHeader = MyPicHeader.mp7
-                Case x.lp : p_MyPicHeader = MyPicHeader.mp2
-                Case x.lq : p_MyPicHeader = MyPicHeader.mp3
+                Case x.lk : p_MyPicHeader = MyPicHeader.IndexFile
+                Case x.ll : p_MyPicHeader = MyPicHeader.Cache32
+                Case x.lm : p_MyPicHeader = MyPicHeader.Cache96
+                Case x.ln : p_MyPicHeader = MyPicHeader.Cache256
+                Case x.lo : p_MyPicHeader = MyPicHeader.Cache1024
+                Case x.lp : p_MyPicHeader = MyPicHeader.CompoundFile
+                Case x.lq : p_MyPicHeader = MyPicHeader.SizeCache
             End Select
         End Set
     End Property
     Private Property _CacheThumbType As enuDbThumbType
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp : Return enuDbThumbType.DbThumb32X32
-                Case MyPicHeader.mp5 : Return enuDbThumbType.DbThumb96X96
-                Case MyPicHeader.mp1 : Return enuDbThumbType.DbThumb256X256
-                Case MyPicHeader.mp7 : Return enuDbThumbType.DbThumb1024X1024
-                Case MyPicHeader.mp3 : Return enuDbThumbType.NoThumbType
+                Case MyPicHeader.Cache32 : Return enuDbThumbType.DbThumb32X32
+                Case MyPicHeader.Cache96 : Return enuDbThumbType.DbThumb96X96
+                Case MyPicHeader.Cache256 : Return enuDbThumbType.DbThumb256X256
+                Case MyPicHeader.Cache1024 : Return enuDbThumbType.DbThumb1024X1024
+                Case MyPicHeader.SizeCache : Return enuDbThumbType.NoThumbType
             End Select
             Return enuDbThumbType.NoThumbType
         End Get
         Set(ByVal value As enuDbThumbType)
             Select Case value
-                Case enuDbThumbType.DbThumb32X32 : p_MyPicHeader = MyPicHeader.mp
-                Case enuDbThumbType.DbThumb96X96 : p_MyPicHeader = MyPicHeader.mp5
-                Case enuDbThumbType.DbThumb256X256 : p_MyPicHeader = MyPicHeader.mp1
-                Case enuDbThumbType.DbThumb1024X1024 : p_MyPicHeader = MyPicHeader.mp7
-                Case enuDbThumbType.NoThumbType : p_MyPicHeader = MyPicHeader.mp3
+                Case enuDbThumbType.DbThumb32X32 : p_MyPicHeader = MyPicHeader.Cache32
+                Case enuDbThumbType.DbThumb96X96 : p_MyPicHeader = MyPicHeader.Cache96
+                Case enuDbThumbType.DbThumb256X256 : p_MyPicHeader = MyPicHeader.Cache256
+                Case enuDbThumbType.DbThumb1024X1024 : p_MyPicHeader = MyPicHeader.Cache1024
+                Case enuDbThumbType.NoThumbType : p_MyPicHeader = MyPicHeader.SizeCache
             End Select
         End Set
     End Property
     Private ReadOnly Property ptoAddInfo As frmMain.udtOpenInfo
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return udtOpenInfo.FromIndex
-                Case MyPicHeader.mp : Return udtOpenInfo.From32
-                Case MyPicHeader.mp5 : Return udtOpenInfo.From96
-                Case MyPicHeader.mp1 : Return udtOpenInfo.From256
-                Case MyPicHeader.mp7 : Return udtOpenInfo.From1024
+                Case MyPicHeader.IndexFile : Return udtOpenInfo.FromIndex
+                Case MyPicHeader.Cache32 : Return udtOpenInfo.From32
+                Case MyPicHeader.Cache96 : Return udtOpenInfo.From96
+                Case MyPicHeader.Cache256 : Return udtOpenInfo.From256
+                Case MyPicHeader.Cache1024 : Return udtOpenInfo.From1024
             End Select
             Return Nothing
         End Get
@@ -855,8 +855,8 @@ Partial Public Class frmMain
     Private ReadOnly Property SourceCacheLoadState As enuSourceCache
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return enuSourceCache.slCacheFile
-                Case MyPicHeader.mp2 : Return enuSourceCache.slImageFiles
+                Case MyPicHeader.IndexFile : Return enuSourceCache.slCacheFile
+                Case MyPicHeader.CompoundFile : Return enuSourceCache.slImageFiles
             End Select
             Return Nothing
         End Get
@@ -864,7 +864,7 @@ Partial Public Class frmMain
     Private ReadOnly Property ThumbType As CacheFileType
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return CacheFileType.VistaIndex
+                Case MyPicHeader.IndexFile : Return CacheFileType.VistaIndex
             End Select
             Return Nothing
         End Get
@@ -872,9 +872,9 @@ Partial Public Class frmMain
     Private ReadOnly Property udtReadingMode As enuReadingMode
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return enuReadingMode.Details
-                Case MyPicHeader.mp2 : Return enuReadingMode.Thumbnail
-                Case MyPicHeader.mp3 : Return enuReadingMode.Recovered
+                Case MyPicHeader.IndexFile : Return enuReadingMode.Details
+                Case MyPicHeader.CompoundFile : Return enuReadingMode.Thumbnail
+                Case MyPicHeader.SizeCache : Return enuReadingMode.Recovered
             End Select
             Return Nothing
         End Get
@@ -882,8 +882,8 @@ Partial Public Class frmMain
     Private ReadOnly Property listOfIDX As ListSource
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.mp4 : Return ListSource.ThumbCache
-                Case MyPicHeader.mp2 : Return ListSource.ThumbsDB
+                Case MyPicHeader.IndexFile : Return ListSource.ThumbCache
+                Case MyPicHeader.CompoundFile : Return ListSource.ThumbsDB
             End Select
             Return Nothing
         End Get

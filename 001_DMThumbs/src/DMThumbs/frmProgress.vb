@@ -38,7 +38,7 @@ Public Class frmProgress
 End Class
 
 ''' <summary>The progress dialog of the import and file-name mapping jobs.</summary>
-Public Class ae
+Public Class ProgressDialog
     Inherits frmProgress
 End Class
 End Namespace

@@ -6,8 +6,8 @@ Namespace My
         Private Shared WindowThread As System.Threading.Thread
 
         Protected Overrides Sub OnCreateMainForm()
-            Global.DMThumbs.bi.vc = Global.DMThumbs.Licence.StartLicState()
-            Global.DMThumbs.frmMain.LicState = Global.DMThumbs.bi.vc
+            Global.DMThumbs.AppGlobals.vc = Global.DMThumbs.Licence.StartLicState()
+            Global.DMThumbs.frmMain.LicState = Global.DMThumbs.AppGlobals.vc
             Me.MainForm = Global.DMThumbs.frmMain
             Window = Me.MainForm
             WindowThread = System.Threading.Thread.CurrentThread

@@ -19,7 +19,7 @@ Namespace App.Settings
 
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
     Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
-        If AppHost.O.SaveMySettingsOnExit Then
+        If My.Application.SaveMySettingsOnExit Then
             MySettings.Settings.Save()
         End If
     End Sub
@@ -31,7 +31,7 @@ Namespace App.Settings
                If Not addedHandler Then
                     SyncLock addedHandlerLockObject
                         If Not addedHandler Then
-                            AddHandler AppHost.O.Shutdown, AddressOf AutoSaveSettings
+                            AddHandler My.Application.Shutdown, AddressOf AutoSaveSettings
                             addedHandler = True
                         End If
                     End SyncLock
