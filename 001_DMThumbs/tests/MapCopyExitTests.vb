@@ -49,17 +49,17 @@ Public Class MapCopyExitTests
 
     ''' <summary>The mapped name of entry i stored under the open file's mapping header (Nothing when none); count gets the header's count.</summary>
     Private Shared Function Stored(ByVal f As frmMain, ByVal i As Integer, ByRef count As Integer) As String
-        Dim db As New cq
-        Dim hdr As cq.cu
+        Dim db As New ReportStore
+        Dim hdr As ReportStore.MappingHeader
         Dim name As String = Nothing
-        Assert.True(db.arl(""))
+        Assert.True(db.OpenStore(""))
         Try
-            If Not db.arb(CStr(Program.Field(f, "p_MD5HashStr")), 0, True, hdr) Then Return Nothing
-            count = hdr.ajt
-            If db.GetThumbFileName(hdr.ajq, Hex(CacheFiles.Hash(i)), name) Then Return name
+            If Not db.FindMappingHeader(CStr(Program.Field(f, "p_MD5HashStr")), 0, True, hdr) Then Return Nothing
+            count = hdr.EntryCount
+            If db.GetThumbFileName(hdr.HeaderId, Hex(CacheFiles.Hash(i)), name) Then Return name
             Return Nothing
         Finally
-            db.arn()
+            db.CloseStore()
         End Try
     End Function
 

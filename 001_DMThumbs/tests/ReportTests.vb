@@ -161,9 +161,9 @@ Public Class ReportTests
             Assert.Single(shown)                                 ' the confirmation
             Assert.Equal(0, f.lvwReports.Items.Count)
             Assert.True(f.btnCreateReport.Enabled)               ' the file has no report again
-            Dim store As New cq, reports() As cq.cw = Nothing
-            Assert.True(store.arl("") AndAlso store.aqt(reports))
-            store.arn()
+            Dim store As New ReportStore, reports() As ReportStore.ReportListItem = Nothing
+            Assert.True(store.OpenStore("") AndAlso store.GetReportList(reports))
+            store.CloseStore()
             Assert.Empty(reports)
         Finally
             Finish(f)
@@ -171,10 +171,10 @@ Public Class ReportTests
     End Sub
 
     Private Shared Function Subjects() As String()
-        Dim store As New cq, reports() As cq.cw = Nothing
-        Assert.True(store.arl("") AndAlso store.aqt(reports))
-        store.arn()
-        Return reports.Select(Function(r) r.ajc).ToArray()
+        Dim store As New ReportStore, reports() As ReportStore.ReportListItem = Nothing
+        Assert.True(store.OpenStore("") AndAlso store.GetReportList(reports))
+        store.CloseStore()
+        Return reports.Select(Function(r) r.ItemSubject).ToArray()
     End Function
 
     <Fact>
@@ -206,9 +206,9 @@ Public Class ReportTests
             Reselect(f)
             Assert.Equal({"pic0.jpg", "pic1.jpg", "pic6.jpg"}, Cells(f, 2))
             Assert.Equal({"256 x 256", "1024 x 1024", ""}, Cells(f, 5))    ' the first at the shown size
-            Dim store As New cq, ids() As Integer = Nothing, t As New cq.cx
-            Assert.True(store.arl("") AndAlso store.aqu(1, ids) AndAlso store.aqx(ids(2), True, True, t))
-            store.arn()
+            Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.cx
+            Assert.True(store.OpenStore("") AndAlso store.GetReportThumbIds(1, ids) AndAlso store.GetReportThumb(ids(2), True, True, t))
+            store.CloseStore()
             Assert.Equal("pic6.jpg", t.LastEntryName)
             Assert.True(t.pData.Length <= 1)
         Finally
@@ -250,17 +250,17 @@ Public Class ReportTests
                     Assert.Equal({"pic0.jpg", "pic1.jpg"}, Cells(f, 2))
                     Assert.Equal({"256 x 256", "1024 x 1024"}, Cells(f, 5))
                 Next
-                Dim store As New cq, ids() As Integer = Nothing, t As New cq.cx
-                Assert.True(store.arl(""))
+                Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.cx
+                Assert.True(store.OpenStore(""))
                 For Each report In {1, 2}                        ' each report holds its own two, with their pictures
-                    Assert.True(store.aqu(report, ids))
+                    Assert.True(store.GetReportThumbIds(report, ids))
                     Assert.Equal(2, ids.Length)
                     For Each id In ids
-                        Assert.True(store.aqx(id, True, True, t))
-                        Assert.True(If(mode = 3, t.pData.Length > 1, File.Exists(Path.Combine(dir, "data", "Thumbs", t.akf))))
+                        Assert.True(store.GetReportThumb(id, True, True, t))
+                        Assert.True(If(mode = 3, t.pData.Length > 1, File.Exists(Path.Combine(dir, "data", "Thumbs", t.ImageFileName))))
                     Next
                 Next
-                store.arn()
+                store.CloseStore()
                 Finish(f)
                 If mode = 3 Then File.Delete(Path.Combine(dir, "data", "dmthreps.gdb")) : f = StartWith(a)
             Next
@@ -291,10 +291,10 @@ Public Class ReportTests
             Program.Run(f, "btnCreateReport_Click", f.btnCreateReport, EventArgs.Empty)
             Program.Run(f, "mnuAddToReport_Click", f.mnuAddToReport, EventArgs.Empty)
             Assert.Equal(0, f.lvwReports.Items.Count)
-            Dim store As New cq
-            Assert.True(store.arl(""))
-            Assert.Equal(0, store.aqo())
-            store.arn()
+            Dim store As New ReportStore
+            Assert.True(store.OpenStore(""))
+            Assert.Equal(0, store.GetLastReportId())
+            store.CloseStore()
             Finish(f)
 
             f = StartWith(idx)                                   ' the store is gone when a report is selected

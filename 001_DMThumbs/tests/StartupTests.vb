@@ -11,13 +11,13 @@ Public Class StartupTests
     ''' and one thumbnail kept in the store whose key and bytes are that subject.</summary>
     Private Shared Sub WriteStore(dir As String, ParamArray subjects() As String)
         AppGlobals.LastRunInfo = dir
-        Dim s As New cq
-        Assert.True(s.aqk("") AndAlso s.arl(""))
+        Dim s As New ReportStore
+        Assert.True(s.CreateStore("") AndAlso s.OpenStore(""))
         For i = 1 To subjects.Length
-            Dim r As New cq.ct With {.aiy = i, .aja = New Date(2020, 1, i), .ajb = "by" & i, .ajc = subjects(i - 1), .ajn = 10 * i, .ajo = True}
-            Assert.True(s.arh(r) AndAlso s.aqs(New cq.cx With {.ajx = i, .PathFirstLevel = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
+            Dim r As New ReportStore.ReportHeader With {.Id = i, .ReportDate = New Date(2020, 1, i), .PreparedBy = "by" & i, .Subject = subjects(i - 1), .ThumbCount = 10 * i, .ThumbsInStore = True}
+            Assert.True(s.AddReport(r) AndAlso s.AddThumbToReport(New ReportStore.cx With {.OwnerReportId = i, .PathFirstLevel = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
         Next
-        s.arn()
+        s.CloseStore()
     End Sub
 
     ''' <summary>Pumps messages until done holds and the loader thread ok has ended (bgd False), twice in a row.</summary>
@@ -63,9 +63,9 @@ Public Class StartupTests
         Try
             WaitLoader(f, Function() File.Exists(Path.Combine(dir, "dmthreps.gdb")))
             Assert.Empty(prompts)
-            Dim s As New cq, reports() As cq.cw = Nothing
-            Assert.True(s.arl("") AndAlso s.aqt(reports))
-            s.arn()
+            Dim s As New ReportStore, reports() As ReportStore.ReportListItem = Nothing
+            Assert.True(s.OpenStore("") AndAlso s.GetReportList(reports))
+            s.CloseStore()
             Assert.Empty(reports)
             Assert.Empty(f.lvwReports.Items)
         Finally
@@ -93,9 +93,9 @@ Public Class StartupTests
             Assert.Single(prompts)
             Assert.Equal(0, boxes.OffThread)   ' the loader's question, on the window's thread
             Assert.Equal({Row(1, "New case", 1), Row(1, "Old case", 2)}, Rows(f))
-            Dim s As New cq, ids() As Integer = Nothing, t As cq.cx
-            Assert.True(s.arl("") AndAlso s.aqu(2, ids) AndAlso ids.Length = 1 AndAlso s.aqx(ids(0), True, True, t))
-            s.arn()
+            Dim s As New ReportStore, ids() As Integer = Nothing, t As ReportStore.cx
+            Assert.True(s.OpenStore("") AndAlso s.GetReportThumbIds(2, ids) AndAlso ids.Length = 1 AndAlso s.GetReportThumb(ids(0), True, True, t))
+            s.CloseStore()
             Assert.Equal("Old case", Text.Encoding.ASCII.GetString(t.pData))
             Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(ProgKey)
                 Assert.Null(key.GetValue(NewInstall))

@@ -93,11 +93,11 @@ Partial Module AppCore
     End Property
 
     ''' <summary>The report of the open file (LoadPics finds it by the file's MD5); while it is set no other is created for the file.</summary>
-    Public Property CurrentReport As cq.ct
+    Public Property CurrentReport As ReportStore.ReportHeader
         Get
             Return AppGlobals.objTempReport
         End Get
-        Set(ByVal value As cq.ct)
+        Set(ByVal value As ReportStore.ReportHeader)
             AppGlobals.objTempReport = value
         End Set
     End Property
@@ -174,7 +174,7 @@ Partial Module modGlobals
         End Set
     End Property
 
-    Public ReadOnly Property udtCurrentCase As cq.ct
+    Public ReadOnly Property udtCurrentCase As ReportStore.ReportHeader
         Get
             Return AppGlobals.ActiveReport
         End Get
@@ -193,50 +193,50 @@ End Module
 ''' <summary>Member names the other copies use for the active report (AppGlobals.ActiveReport).</summary>
 Module ReportNames
     <Runtime.CompilerServices.Extension()>
-    Public Function ReportID(ByVal r As cq.ct) As Integer
-        Return r.aiy
+    Public Function ReportID(ByVal r As ReportStore.ReportHeader) As Integer
+        Return r.Id
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function intCaseId(ByVal r As cq.ct) As Integer
-        Return r.aiy
+    Public Function intCaseId(ByVal r As ReportStore.ReportHeader) As Integer
+        Return r.Id
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function dsType(ByVal r As cq.ct) As Integer
-        Return r.aiy
+    Public Function dsType(ByVal r As ReportStore.ReportHeader) As Integer
+        Return r.Id
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function MatchDirCol(ByVal r As cq.ct) As Integer
-        Return r.aiy
+    Public Function MatchDirCol(ByVal r As ReportStore.ReportHeader) As Integer
+        Return r.Id
     End Function
 
     ''' <summary>Source file name of the report; set when a report is selected.</summary>
     <Runtime.CompilerServices.Extension()>
-    Public Function dsFrom(ByVal r As cq.ct) As String
-        Return r.ajh
+    Public Function dsFrom(ByVal r As ReportStore.ReportHeader) As String
+        Return r.SourceFileName
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function LibDbPath(ByVal r As cq.ct) As String
-        Return r.ajh
+    Public Function LibDbPath(ByVal r As ReportStore.ReportHeader) As String
+        Return r.SourceFileName
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function ReportName(ByVal r As cq.ct) As String
-        Return r.ajh
+    Public Function ReportName(ByVal r As ReportStore.ReportHeader) As String
+        Return r.SourceFileName
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function MetaDatatypeDate(ByVal r As cq.ct) As String
-        Return r.ajh
+    Public Function MetaDatatypeDate(ByVal r As ReportStore.ReportHeader) As String
+        Return r.SourceFileName
     End Function
 
     ''' <summary>MD5 of the report's source file.</summary>
     <Runtime.CompilerServices.Extension()>
-    Public Function ReportTitle(ByVal r As cq.ct) As String
-        Return r.aji
+    Public Function ReportTitle(ByVal r As ReportStore.ReportHeader) As String
+        Return r.SourceHash
     End Function
 End Module
 

@@ -460,18 +460,18 @@ Partial Module AppGlobals
     ''' <summary>Thumbnails per page.</summary>
     Public ThumbsPerPage As Integer = 15
     ''' <summary>The active report as the report panel edits it; "a report is selected" = its source file MD5 (WorkingFolder) is set.</summary>
-    Public objCurrentReport As cq.ReportInfo
+    Public objCurrentReport As ReportStore.ReportInfo
     ''' <summary>The active report under the store's record type (selecting a report fills it).</summary>
-    Public Property ActiveReport As cq.ct
+    Public Property ActiveReport As ReportStore.ReportHeader
         Get
             Return objCurrentReport
         End Get
-        Set(ByVal value As cq.ct)
+        Set(ByVal value As ReportStore.ReportHeader)
             objCurrentReport = value
         End Set
     End Property
     ''' <summary>The report of the open file: created for it, or found when it was opened (AppCore.CurrentReport).</summary>
-    Public objTempReport As cq.ReportInfo
+    Public objTempReport As ReportStore.ReportInfo
     ''' <summary>Demo report row (set once, never read).</summary>
     Public objCurrentDemo As DemoReport
     Private ExportMetadata As New ExportRecord
@@ -641,11 +641,11 @@ Partial Module AppGlobals
     End Property
 
     ''' <summary>The shown thumbnail as a report thumbnail of the active report; setting it keeps the id the store gave it (ReportId).</summary>
-    Public Property selectedFile As cq.sThumbInfo
+    Public Property selectedFile As ReportStore.sThumbInfo
         Get
             Dim r As ExportRecord = g_ExportMetadata
-            Dim t As cq.sThumbInfo
-            t.ThumbID = ActiveReport.aiy
+            Dim t As ReportStore.sThumbInfo
+            t.ThumbID = ActiveReport.Id
             t.ReportEntryID = r.ReportId
             t.PathFirstLevel = r.EntryHash
             t.LastEntryName = r.FileName
@@ -661,39 +661,39 @@ Partial Module AppGlobals
             t.pData = r.ThumbData
             Return t
         End Get
-        Set(ByVal value As cq.sThumbInfo)
+        Set(ByVal value As ReportStore.sThumbInfo)
             g_ExportMetadata.ReportId = value.ReportEntryID
         End Set
     End Property
 
     ' Other names of the active report (vf) and of the open file's report (gOptions, AppDefault: the listing colours the
     ' file's thumbnails by it); their members are the extension functions in ReportNames.
-    Public Property selectedReport As cq.ct
+    Public Property selectedReport As ReportStore.ReportHeader
         Get
             Return ActiveReport
         End Get
-        Set(ByVal value As cq.ct)
+        Set(ByVal value As ReportStore.ReportHeader)
             ActiveReport = value
         End Set
     End Property
 
-    Public ReadOnly Property gOptions As cq.ct
+    Public ReadOnly Property gOptions As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get
     End Property
 
     ''' <summary>The report of the open file (AppCore.CurrentReport), not the one shown: closing a file clears it.</summary>
-    Public Property g_CurrentTypeIndex1 As cq.ct
+    Public Property g_CurrentTypeIndex1 As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get
-        Set(ByVal value As cq.ct)
+        Set(ByVal value As ReportStore.ReportHeader)
             AppCore.CurrentReport = value
         End Set
     End Property
 
-    Public ReadOnly Property AppDefault As cq.ct
+    Public ReadOnly Property AppDefault As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get

@@ -779,7 +779,7 @@ End Structure
 #End Region
 
 #Region "Delegates"
-Public Delegate Sub ReportsCallback(ByVal reports() As cq.cw)
+Public Delegate Sub ReportsCallback(ByVal reports() As ReportStore.ReportListItem)
 Public Delegate Sub VoidCallback()
 Public Delegate Sub InvokeDelegate()
 Public Delegate Sub DelegateNoArgs()
@@ -790,14 +790,14 @@ Public Delegate Sub DelegateAddlstParentFilesResults(ByVal s As String)
 #Region "frmMain nested types"
 Partial Class frmMain
     ''' <summary>Kind of the loaded file: lk index, ll 32, lm 96, ln 256, lo 1024, lp Thumbs.db, lq other size cache.</summary>
-    Public Enum x
-        lk = 1
-        ll
-        lm
-        ln
-        lo
-        lp
-        lq
+    Public Enum OpenFileKind
+        CacheIndex = 1
+        Thumbs32
+        Thumbs96
+        Thumbs256
+        Thumbs1024
+        ThumbsDb
+        OtherSizeCache
     End Enum
 
     Public Enum udtOpenInfo

@@ -4,44 +4,44 @@ Namespace DMThumbs
 ''' DataSet that is read from and written to AppGlobals.AppDataFolder\dmthreps.gdb (XML with its schema). The pieces also
 ''' name it ReportDB, cDirectoryInfo, clsDatabase, clsReportsDB and FileListExif (project import aliases).
 ''' Changes are written when the store is closed. Thumbnail images are kept in the store, or as files
-''' under AppGlobals.AppDataFolder\Thumbs when the report says so (ct.ajo False).
+''' under AppGlobals.AppDataFolder\Thumbs when the report says so (ReportHeader.ThumbsInStore False).
 ''' </summary>
-Public Class cq
+Public Class ReportStore
 
 #Region " Types "
 
     ''' <summary>Kind of the report's source file.</summary>
-    Public Enum x
-        lk = 1      ' cache index
-        ll = 2      ' thumbs32
-        lm = 3      ' thumbs96
-        ln = 4      ' thumbs256
-        lo = 5      ' thumbs1024
-        lp = 6      ' cache list (Thumbs.db)
-        lq = 7      ' other size cache file
+    Public Enum SourceFileKind
+        CacheIndex = 1      ' cache index
+        Thumbs32 = 2      ' thumbs32
+        Thumbs96 = 3      ' thumbs96
+        Thumbs256 = 4      ' thumbs256
+        Thumbs1024 = 5      ' thumbs1024
+        ThumbsDb = 6      ' cache list (Thumbs.db)
+        OtherSizeCache = 7      ' other size cache file
     End Enum
 
     ''' <summary>State of the last call: aiw none or not found, air exception (InternalException), ais no store open / no store file.</summary>
-    Public Enum cs
-        aiw = 0
-        air = 1
-        ais = 2
+    Public Enum StoreStatus
+        NoError = 0
+        ExceptionCaught = 1
+        NoStore = 2
     End Enum
 
     Public Enum ErrorCode
-        Database_Error = cs.air
-        Table_Does_Not_Exist = cs.ais
+        Database_Error = StoreStatus.ExceptionCaught
+        Table_Does_Not_Exist = StoreStatus.NoStore
     End Enum
 
     Public Enum ErrorNumbers
-        ERR_NUM_CLEAN_DIR_VAL = cs.aiw
-        ERR_NUM_CLEAN_DIR_CRITICAL_VAL = cs.air
+        ERR_NUM_CLEAN_DIR_VAL = StoreStatus.NoError
+        ERR_NUM_CLEAN_DIR_CRITICAL_VAL = StoreStatus.ExceptionCaught
     End Enum
 
     ''' <summary>AlreadyOpen is never set: opening an open store succeeds.</summary>
     Public Enum enuDbError
-        RecordNotFound = cs.aiw
-        ExceptionThrown = cs.air
+        RecordNotFound = StoreStatus.NoError
+        ExceptionThrown = StoreStatus.ExceptionCaught
         AlreadyOpen = 3
     End Enum
 
@@ -50,22 +50,22 @@ Public Class cq
     End Enum
 
     ''' <summary>Report header (≡ ReportInfo).</summary>
-    Public Structure ct
-        Public aiy As Integer       ' report id
-        Public aja As Date          ' report date
-        Public ajb As String        ' prepared by
-        Public ajc As String        ' subject
-        Public ajd As String        ' reference 1
-        Public aje As String        ' reference 2
-        Public ajf As String        ' reference 1 caption
-        Public ajg As String        ' reference 2 caption
-        Public ajh As String        ' source file name
-        Public aji As String        ' source file MD5
-        Public ajk As Date          ' source file creation date
-        Public ajl As x             ' source file kind
-        Public ajm As String        ' comments
-        Public ajn As Integer       ' thumbnail count of the source
-        Public ajo As Boolean       ' thumbnails kept in the store (False: as files under AppGlobals.AppDataFolder\Thumbs)
+    Public Structure ReportHeader
+        Public Id As Integer       ' report id
+        Public ReportDate As Date          ' report date
+        Public PreparedBy As String        ' prepared by
+        Public Subject As String        ' subject
+        Public Reference1 As String        ' reference 1
+        Public Reference2 As String        ' reference 2
+        Public Reference1Caption As String        ' reference 1 caption
+        Public Reference2Caption As String        ' reference 2 caption
+        Public SourceFileName As String        ' source file name
+        Public SourceHash As String        ' source file MD5
+        Public SourceCreated As Date          ' source file creation date
+        Public SourceKind As SourceFileKind             ' source file kind
+        Public Comments As String        ' comments
+        Public ThumbCount As Integer       ' thumbnail count of the source
+        Public ThumbsInStore As Boolean       ' thumbnails kept in the store (False: as files under AppGlobals.AppDataFolder\Thumbs)
     End Structure
 
     ''' <summary>Report header under the names of ReportDB (≡ ct; converts both ways).</summary>
@@ -80,56 +80,56 @@ Public Class cq
         Public Ref1Title As String
         Public Ref2Title As String
         Public ShortReportFilename As String
-        Public WorkingFolder As String              ' the source file's MD5 (ct.aji)
+        Public WorkingFolder As String              ' the source file's MD5 (ReportHeader.SourceHash)
         Public ReportOriginalCreationDate As Date
         Public ReportOriginalCreationOADate As Double
-        Public ReportSourceFileTypeLength As Integer ' the source file kind (ct.ajl)
+        Public ReportSourceFileTypeLength As Integer ' the source file kind (ReportHeader.SourceKind)
         Public ReportHasSourceFileType As Boolean
         Public Comments As String
         Public ReportThumbCount As Integer
-        Public IncludePathInFilename As Boolean      ' thumbnails kept in the store (ct.ajo)
+        Public IncludePathInFilename As Boolean      ' thumbnails kept in the store (ReportHeader.ThumbsInStore)
         Public ReportLocationType As LocationType    ' not kept by the store
 
-        Public Shared Widening Operator CType(ByVal r As ReportInfo) As ct
-            Dim h As ct
-            h.aiy = r.ReportRowID
-            h.aja = r.ReportCreatedDate
-            h.ajb = r.PreparedBy
-            h.ajc = r.Subject
-            h.ajd = r.Ref1
-            h.aje = r.Ref2
-            h.ajf = r.Ref1Title
-            h.ajg = r.Ref2Title
-            h.ajh = r.ShortReportFilename
-            h.aji = r.WorkingFolder
-            h.ajk = r.ReportOriginalCreationDate
-            h.ajl = CType(r.ReportSourceFileTypeLength, x)
-            h.ajm = r.Comments
-            h.ajn = r.ReportThumbCount
-            h.ajo = r.IncludePathInFilename
+        Public Shared Widening Operator CType(ByVal r As ReportInfo) As ReportHeader
+            Dim h As ReportHeader
+            h.Id = r.ReportRowID
+            h.ReportDate = r.ReportCreatedDate
+            h.PreparedBy = r.PreparedBy
+            h.Subject = r.Subject
+            h.Reference1 = r.Ref1
+            h.Reference2 = r.Ref2
+            h.Reference1Caption = r.Ref1Title
+            h.Reference2Caption = r.Ref2Title
+            h.SourceFileName = r.ShortReportFilename
+            h.SourceHash = r.WorkingFolder
+            h.SourceCreated = r.ReportOriginalCreationDate
+            h.SourceKind = CType(r.ReportSourceFileTypeLength, SourceFileKind)
+            h.Comments = r.Comments
+            h.ThumbCount = r.ReportThumbCount
+            h.ThumbsInStore = r.IncludePathInFilename
             Return h
         End Operator
 
-        Public Shared Widening Operator CType(ByVal h As ct) As ReportInfo
+        Public Shared Widening Operator CType(ByVal h As ReportHeader) As ReportInfo
             Dim r As ReportInfo
-            r.ReportRowID = h.aiy
-            r.ReportCreatedDate = h.aja
-            r.ReportCreatedOADate = h.aja.ToOADate
-            r.PreparedBy = h.ajb
-            r.Subject = h.ajc
-            r.Ref1 = h.ajd
-            r.Ref2 = h.aje
-            r.Ref1Title = h.ajf
-            r.Ref2Title = h.ajg
-            r.ShortReportFilename = h.ajh
-            r.WorkingFolder = h.aji
-            r.ReportOriginalCreationDate = h.ajk
-            r.ReportOriginalCreationOADate = h.ajk.ToOADate
-            r.ReportSourceFileTypeLength = h.ajl
-            r.ReportHasSourceFileType = (h.ajl <> 0)
-            r.Comments = h.ajm
-            r.ReportThumbCount = h.ajn
-            r.IncludePathInFilename = h.ajo
+            r.ReportRowID = h.Id
+            r.ReportCreatedDate = h.ReportDate
+            r.ReportCreatedOADate = h.ReportDate.ToOADate
+            r.PreparedBy = h.PreparedBy
+            r.Subject = h.Subject
+            r.Ref1 = h.Reference1
+            r.Ref2 = h.Reference2
+            r.Ref1Title = h.Reference1Caption
+            r.Ref2Title = h.Reference2Caption
+            r.ShortReportFilename = h.SourceFileName
+            r.WorkingFolder = h.SourceHash
+            r.ReportOriginalCreationDate = h.SourceCreated
+            r.ReportOriginalCreationOADate = h.SourceCreated.ToOADate
+            r.ReportSourceFileTypeLength = h.SourceKind
+            r.ReportHasSourceFileType = (h.SourceKind <> 0)
+            r.Comments = h.Comments
+            r.ReportThumbCount = h.ThumbCount
+            r.IncludePathInFilename = h.ThumbsInStore
             Return r
         End Operator
     End Structure
@@ -140,17 +140,17 @@ Public Class cq
     End Structure
 
     ''' <summary>One line of the reports list.</summary>
-    Public Structure cw
-        Public aiy As Integer       ' report id
-        Public aja As Date          ' report date
-        Public ajb As String        ' prepared by
-        Public ajc As String        ' subject
-        Public ajn As Integer       ' thumbnail count
+    Public Structure ReportListItem
+        Public ItemId As Integer       ' report id
+        Public ItemDate As Date          ' report date
+        Public ItemPreparedBy As String        ' prepared by
+        Public ItemSubject As String        ' subject
+        Public ItemThumbCount As Integer       ' thumbnail count
     End Structure
 
     ''' <summary>Report thumbnail (≡ ThumbInfo ≡ sThumbInfo); the fields fill the report grid dgv1.</summary>
     Public Structure cx
-        Public ajx As Integer               ' report id
+        Public OwnerReportId As Integer               ' report id
         Public ReportEntryID As Integer     ' thumbnail id
         Public PathFirstLevel As String     ' entry key (File ID)
         Public LastEntryName As String      ' entry name (File Ref)
@@ -164,7 +164,7 @@ Public Class cq
         Public Comments As String
         Public VistaFilename As String      ' mapped file name (Vista Filemapping)
         Public pData As Byte()              ' image bytes
-        Public akf As String                ' image file name under AppGlobals.AppDataFolder\Thumbs when not kept in the store
+        Public ImageFileName As String                ' image file name under AppGlobals.AppDataFolder\Thumbs when not kept in the store
     End Structure
 
     ''' <summary>Report thumbnail under the names of ReportDB (≡ cx; converts both ways).</summary>
@@ -189,7 +189,7 @@ Public Class cq
         Public Shared Widening Operator CType(ByVal t As ThumbInfo) As cx
             Dim c As cx
             c.ReportEntryID = t.ThumbID
-            c.ajx = t.ReportRowID
+            c.OwnerReportId = t.ReportRowID
             c.PathFirstLevel = t.FullFilenamePath
             c.LastEntryName = t.NewFilename
             c.LastEntryExt = t.NewDescription
@@ -199,14 +199,14 @@ Public Class cq
             c.fileSize = t.OrigFileLength
             c.Comments = t.NewComments
             c.pData = t.NewThumb
-            c.akf = t.ShortFilenamePath
+            c.ImageFileName = t.ShortFilenamePath
             Return c
         End Operator
 
         Public Shared Widening Operator CType(ByVal t As cx) As ThumbInfo
             Dim i As ThumbInfo
             i.ThumbID = t.ReportEntryID
-            i.ReportRowID = t.ajx
+            i.ReportRowID = t.OwnerReportId
             i.FullFilenamePath = t.PathFirstLevel
             i.NewFilename = t.LastEntryName
             i.NewDescription = t.LastEntryExt
@@ -216,7 +216,7 @@ Public Class cq
             i.OrigFileLength = t.fileSize
             i.NewComments = t.Comments
             i.NewThumb = t.pData
-            i.ShortFilenamePath = t.akf
+            i.ShortFilenamePath = t.ImageFileName
             Return i
         End Operator
     End Structure
@@ -240,7 +240,7 @@ Public Class cq
 
         Public Shared Widening Operator CType(ByVal s As sThumbInfo) As cx
             Dim t As cx
-            t.ajx = s.ThumbID
+            t.OwnerReportId = s.ThumbID
             t.ReportEntryID = s.ReportEntryID
             t.PathFirstLevel = s.PathFirstLevel
             t.LastEntryName = s.LastEntryName
@@ -258,7 +258,7 @@ Public Class cq
 
         Public Shared Widening Operator CType(ByVal t As cx) As sThumbInfo
             Dim s As sThumbInfo
-            s.ThumbID = t.ajx
+            s.ThumbID = t.OwnerReportId
             s.ReportEntryID = t.ReportEntryID
             s.PathFirstLevel = t.PathFirstLevel
             s.LastEntryName = t.LastEntryName
@@ -277,20 +277,20 @@ Public Class cq
     End Structure
 
     ''' <summary>File-name mapping header of a cache file.</summary>
-    Public Structure cu
-        Public aji As String        ' cache file MD5
-        Public ajq As Integer       ' header id
-        Public ajr As Date          ' mapping date
-        Public ajs As Double        ' mapping date (OADate)
-        Public ajt As Integer       ' number of mapped entries
+    Public Structure MappingHeader
+        Public CacheFileHash As String        ' cache file MD5
+        Public HeaderId As Integer       ' header id
+        Public MapDate As Date          ' mapping date
+        Public MapOADate As Double        ' mapping date (OADate)
+        Public EntryCount As Integer       ' number of mapped entries
     End Structure
 
     ''' <summary>One mapped entry: entry key to file name.</summary>
-    Public Structure cv
-        Public ajh As String        ' file name
-        Public ajv As String        ' entry key
-        Public ajq As Integer       ' header id
-        Public aju As Integer       ' row id
+    Public Structure MappingRow
+        Public MappedFileName As String        ' file name
+        Public EntryKey As String        ' entry key
+        Public ParentHeaderId As Integer       ' header id
+        Public RowId As Integer       ' row id
     End Structure
 
     ''' <summary>Mapping header found by FindParentFiles: the number of mapped entries.</summary>
@@ -322,7 +322,7 @@ Public Class cq
     Private changed As Boolean
 
     ''' <summary>State of the last call.</summary>
-    Public InternalError As cs
+    Public InternalError As StoreStatus
     ''' <summary>Exception of the last call when InternalError is air.</summary>
     Public InternalException As Exception
 
@@ -348,17 +348,17 @@ Public Class cq
     End Function
 
     ''' <summary>Opens a store of an earlier version kept in file (import, J18).</summary>
-    Public Function arm(ByVal file As String, ByVal key As String) As Boolean
+    Public Function OpenStoreFile(ByVal file As String, ByVal key As String) As Boolean
         Return OpenFile(file)
     End Function
 
     Private Function OpenFile(ByVal path As String) As Boolean
-        InternalError = cs.aiw
+        InternalError = StoreStatus.NoError
         InternalException = Nothing
         If IsOpen Then Return True
         Try
             If Not IO.File.Exists(path) Then
-                InternalError = cs.ais
+                InternalError = StoreStatus.NoStore
                 Return False
             End If
             Dim ds As New DataSet()
@@ -377,7 +377,7 @@ Public Class cq
 
     ''' <summary>Creates the store file with its tables unless it exists; does not open it.</summary>
     Public Function CoreCreateNewReportTable(ByVal key As String) As Boolean
-        InternalError = cs.aiw
+        InternalError = StoreStatus.NoError
         InternalException = Nothing
         Try
             Dim path As String = StoreFile()
@@ -448,20 +448,20 @@ Public Class cq
 #Region " Helpers "
 
     Private Function Ready() As Boolean
-        InternalError = cs.aiw
+        InternalError = StoreStatus.NoError
         InternalException = Nothing
-        If data Is Nothing Then InternalError = cs.ais : Return False
+        If data Is Nothing Then InternalError = StoreStatus.NoStore : Return False
         Return True
     End Function
 
     Private Function Failed(ByVal ex As Exception) As Boolean
-        InternalError = cs.air
+        InternalError = StoreStatus.ExceptionCaught
         InternalException = ex
         Return False
     End Function
 
     Private Function NotFound() As Boolean
-        InternalError = cs.aiw
+        InternalError = StoreStatus.NoError
         Return False
     End Function
 
@@ -503,48 +503,48 @@ Public Class cq
         Return bytes IsNot Nothing AndAlso bytes.Length > 1
     End Function
 
-    Private Shared Function ReadReport(ByVal r As DataRow) As ct
-        Dim h As ct
-        h.aiy = Num(r, "Id")
-        h.aja = Dat(r, "ReportDate")
-        h.ajb = Txt(r, "PreparedBy")
-        h.ajc = Txt(r, "Subject")
-        h.ajd = Txt(r, "Ref1")
-        h.aje = Txt(r, "Ref2")
-        h.ajf = Txt(r, "Ref1Title")
-        h.ajg = Txt(r, "Ref2Title")
-        h.ajh = Txt(r, "SourceFile")
-        h.aji = Txt(r, "SourceHash")
-        h.ajk = Dat(r, "SourceCreated")
-        h.ajl = CType(Num(r, "SourceKind"), x)
-        h.ajm = Txt(r, "Comments")
-        h.ajn = Num(r, "ThumbCount")
-        h.ajo = Not r.IsNull("ThumbsInStore") AndAlso CBool(r("ThumbsInStore"))
+    Private Shared Function ReadReport(ByVal r As DataRow) As ReportHeader
+        Dim h As ReportHeader
+        h.Id = Num(r, "Id")
+        h.ReportDate = Dat(r, "ReportDate")
+        h.PreparedBy = Txt(r, "PreparedBy")
+        h.Subject = Txt(r, "Subject")
+        h.Reference1 = Txt(r, "Ref1")
+        h.Reference2 = Txt(r, "Ref2")
+        h.Reference1Caption = Txt(r, "Ref1Title")
+        h.Reference2Caption = Txt(r, "Ref2Title")
+        h.SourceFileName = Txt(r, "SourceFile")
+        h.SourceHash = Txt(r, "SourceHash")
+        h.SourceCreated = Dat(r, "SourceCreated")
+        h.SourceKind = CType(Num(r, "SourceKind"), SourceFileKind)
+        h.Comments = Txt(r, "Comments")
+        h.ThumbCount = Num(r, "ThumbCount")
+        h.ThumbsInStore = Not r.IsNull("ThumbsInStore") AndAlso CBool(r("ThumbsInStore"))
         Return h
     End Function
 
-    Private Shared Sub WriteReport(ByVal r As DataRow, ByVal h As ct)
-        r("Id") = h.aiy
-        r("ReportDate") = h.aja
-        If h.ajb Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = h.ajb
-        If h.ajc Is Nothing Then r("Subject") = "" Else r("Subject") = h.ajc
-        If h.ajd Is Nothing Then r("Ref1") = "" Else r("Ref1") = h.ajd
-        If h.aje Is Nothing Then r("Ref2") = "" Else r("Ref2") = h.aje
-        If h.ajf Is Nothing Then r("Ref1Title") = "" Else r("Ref1Title") = h.ajf
-        If h.ajg Is Nothing Then r("Ref2Title") = "" Else r("Ref2Title") = h.ajg
-        If h.ajh Is Nothing Then r("SourceFile") = "" Else r("SourceFile") = h.ajh
-        If h.aji Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = h.aji
-        r("SourceCreated") = h.ajk
-        r("SourceKind") = CInt(h.ajl)
-        If h.ajm Is Nothing Then r("Comments") = "" Else r("Comments") = h.ajm
-        r("ThumbCount") = h.ajn
-        r("ThumbsInStore") = h.ajo
+    Private Shared Sub WriteReport(ByVal r As DataRow, ByVal h As ReportHeader)
+        r("Id") = h.Id
+        r("ReportDate") = h.ReportDate
+        If h.PreparedBy Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = h.PreparedBy
+        If h.Subject Is Nothing Then r("Subject") = "" Else r("Subject") = h.Subject
+        If h.Reference1 Is Nothing Then r("Ref1") = "" Else r("Ref1") = h.Reference1
+        If h.Reference2 Is Nothing Then r("Ref2") = "" Else r("Ref2") = h.Reference2
+        If h.Reference1Caption Is Nothing Then r("Ref1Title") = "" Else r("Ref1Title") = h.Reference1Caption
+        If h.Reference2Caption Is Nothing Then r("Ref2Title") = "" Else r("Ref2Title") = h.Reference2Caption
+        If h.SourceFileName Is Nothing Then r("SourceFile") = "" Else r("SourceFile") = h.SourceFileName
+        If h.SourceHash Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = h.SourceHash
+        r("SourceCreated") = h.SourceCreated
+        r("SourceKind") = CInt(h.SourceKind)
+        If h.Comments Is Nothing Then r("Comments") = "" Else r("Comments") = h.Comments
+        r("ThumbCount") = h.ThumbCount
+        r("ThumbsInStore") = h.ThumbsInStore
     End Sub
 
     Private Shared Function ReadThumb(ByVal r As DataRow, ByVal withImage As Boolean) As cx
         Dim t As cx
         t.ReportEntryID = Num(r, "Id")
-        t.ajx = Num(r, "ReportId")
+        t.OwnerReportId = Num(r, "ReportId")
         t.PathFirstLevel = Txt(r, "EntryKey")
         t.LastEntryName = Txt(r, "EntryName")
         t.LastEntryExt = Txt(r, "EntryType")
@@ -556,14 +556,14 @@ Public Class cq
         t.PageID = Txt(r, "TData2")
         t.Comments = Txt(r, "Comments")
         t.VistaFilename = Txt(r, "VistaFilename")
-        t.akf = Txt(r, "ThumbFile")
+        t.ImageFileName = Txt(r, "ThumbFile")
         If withImage AndAlso Not r.IsNull("ThumbData") Then t.pData = CType(r("ThumbData"), Byte())
         Return t
     End Function
 
     Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As cx)
         r("Id") = t.ReportEntryID
-        r("ReportId") = t.ajx
+        r("ReportId") = t.OwnerReportId
         If t.PathFirstLevel Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = t.PathFirstLevel
         If t.LastEntryName Is Nothing Then r("EntryName") = "" Else r("EntryName") = t.LastEntryName
         If t.LastEntryExt Is Nothing Then r("EntryType") = "" Else r("EntryType") = t.LastEntryExt
@@ -575,7 +575,7 @@ Public Class cq
         If t.PageID Is Nothing Then r("TData2") = "" Else r("TData2") = t.PageID
         If t.Comments Is Nothing Then r("Comments") = "" Else r("Comments") = t.Comments
         If t.VistaFilename Is Nothing Then r("VistaFilename") = "" Else r("VistaFilename") = t.VistaFilename
-        If t.akf Is Nothing Then r("ThumbFile") = "" Else r("ThumbFile") = t.akf
+        If t.ImageFileName Is Nothing Then r("ThumbFile") = "" Else r("ThumbFile") = t.ImageFileName
         If t.pData IsNot Nothing Then r("ThumbData") = t.pData Else r("ThumbData") = DBNull.Value
     End Sub
 
@@ -595,18 +595,18 @@ Public Class cq
     End Function
 
     ''' <summary>The reports list, in id order.</summary>
-    Public Function aqt(ByRef reports() As cw) As Boolean
+    Public Function GetReportList(ByRef reports() As ReportListItem) As Boolean
         If Not Ready() Then Return False
         Try
-            Dim list As New List(Of cw)
+            Dim list As New List(Of ReportListItem)
             For Each r As DataRow In Ordered(TReports)
-                Dim h As ct = ReadReport(r)
-                Dim item As cw
-                item.aiy = h.aiy
-                item.aja = h.aja
-                item.ajb = h.ajb
-                item.ajc = h.ajc
-                item.ajn = h.ajn
+                Dim h As ReportHeader = ReadReport(r)
+                Dim item As ReportListItem
+                item.ItemId = h.Id
+                item.ItemDate = h.ReportDate
+                item.ItemPreparedBy = h.PreparedBy
+                item.ItemSubject = h.Subject
+                item.ItemThumbCount = h.ThumbCount
                 list.Add(item)
             Next
             reports = list.ToArray()
@@ -617,7 +617,7 @@ Public Class cq
     End Function
 
     ''' <summary>The report at position index (1 = first, in id order).</summary>
-    Public Function arc(ByVal index As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+    Public Function GetReportAt(ByVal index As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
         If Not Ready() Then Return False
         Try
             Dim all() As DataRow = Ordered(TReports)
@@ -630,7 +630,7 @@ Public Class cq
     End Function
 
     ''' <summary>The first report of the source file whose MD5 is key, or when key is empty the report with that id (fill: blank when none).</summary>
-    Public Function FindSession(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+    Public Function FindSession(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
         If fill Then report = Nothing
         If Not Ready() Then Return False
         Try
@@ -649,14 +649,14 @@ Public Class cq
     End Function
 
     Public Function CoreGetReportRow(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef row As ReportRow) As Boolean
-        Dim h As ct
+        Dim h As ReportHeader
         If Not FindSession(key, id, True, h) Then Return False
-        If fill Then row.ReportParentFileTypeLength = h.ajl
+        If fill Then row.ReportParentFileTypeLength = h.SourceKind
         Return True
     End Function
 
     ''' <summary>Adds a report under its id (report.aiy).</summary>
-    Public Function CoreAddNewReportRecord(ByVal report As ct) As Boolean
+    Public Function CoreAddNewReportRecord(ByVal report As ReportHeader) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TReports).NewRow()
@@ -670,17 +670,17 @@ Public Class cq
     End Function
 
     ''' <summary>Writes the fields the report panel edits (date, prepared by, subject, references, comments).</summary>
-    Public Function CoreUpdateReportRecord(ByVal report As ct) As Boolean
+    Public Function CoreUpdateReportRecord(ByVal report As ReportHeader) As Boolean
         If Not Ready() Then Return False
         Try
-            Dim r As DataRow = data.Tables(TReports).Rows.Find(report.aiy)
+            Dim r As DataRow = data.Tables(TReports).Rows.Find(report.Id)
             If r Is Nothing Then Return NotFound()
-            r("ReportDate") = report.aja
-            If report.ajb Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = report.ajb
-            If report.ajc Is Nothing Then r("Subject") = "" Else r("Subject") = report.ajc
-            If report.ajd Is Nothing Then r("Ref1") = "" Else r("Ref1") = report.ajd
-            If report.aje Is Nothing Then r("Ref2") = "" Else r("Ref2") = report.aje
-            If report.ajm Is Nothing Then r("Comments") = "" Else r("Comments") = report.ajm
+            r("ReportDate") = report.ReportDate
+            If report.PreparedBy Is Nothing Then r("PreparedBy") = "" Else r("PreparedBy") = report.PreparedBy
+            If report.Subject Is Nothing Then r("Subject") = "" Else r("Subject") = report.Subject
+            If report.Reference1 Is Nothing Then r("Ref1") = "" Else r("Ref1") = report.Reference1
+            If report.Reference2 Is Nothing Then r("Ref2") = "" Else r("Ref2") = report.Reference2
+            If report.Comments Is Nothing Then r("Comments") = "" Else r("Comments") = report.Comments
             changed = True
             Return True
         Catch ex As Exception
@@ -714,7 +714,7 @@ Public Class cq
 #Region " Thumbnails "
 
     ''' <summary>Ids of the thumbnails of a report, in id order.</summary>
-    Public Function aqu(ByVal reportId As Integer, ByRef ids() As Integer) As Boolean
+    Public Function GetReportThumbIds(ByVal reportId As Integer, ByRef ids() As Integer) As Boolean
         If Not Ready() Then Return False
         Try
             Dim list As New List(Of Integer)
@@ -729,7 +729,7 @@ Public Class cq
     End Function
 
     ''' <summary>The thumbnail with that id; withImage brings the image bytes kept in the store.</summary>
-    Public Function aqx(ByVal id As Integer, ByVal withImage As Boolean, ByVal fill As Boolean, ByRef thumb As cx) As Boolean
+    Public Function GetReportThumb(ByVal id As Integer, ByVal withImage As Boolean, ByVal fill As Boolean, ByRef thumb As cx) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
@@ -742,17 +742,17 @@ Public Class cq
     End Function
 
     ''' <summary>Adds a thumbnail to the report thumb.ajx; the report decides where its image is kept.</summary>
-    Public Function aqs(ByVal thumb As cx, ByVal report As ct) As Boolean
-        Return AddThumb(thumb, report.ajo)
+    Public Function AddThumbToReport(ByVal thumb As cx, ByVal report As ReportHeader) As Boolean
+        Return AddThumb(thumb, report.ThumbsInStore)
     End Function
 
     ''' <summary>Adds a thumbnail to the report thumb.ThumbID, which must exist; thumb.ReportEntryID gets its id.</summary>
     Public Function AddFileToReport(ByRef thumb As sThumbInfo) As Boolean
         If Not Ready() Then Return False
-        Dim report As ct
+        Dim report As ReportHeader
         If Not FindSession("", thumb.ThumbID, True, report) Then Return False
         Dim t As cx = thumb
-        If Not AddThumb(t, report.ajo) Then Return False
+        If Not AddThumb(t, report.ThumbsInStore) Then Return False
         thumb.ReportEntryID = t.ReportEntryID
         Return True
     End Function
@@ -794,12 +794,12 @@ Public Class cq
         Try
             thumb.ReportEntryID = LastId(TThumbs) + 1
             If Not inStore Then
-                If thumb.akf = "" AndAlso HasImage(thumb.pData) Then
-                    thumb.akf = CStr(thumb.ReportEntryID) & ".dat"
+                If thumb.ImageFileName = "" AndAlso HasImage(thumb.pData) Then
+                    thumb.ImageFileName = CStr(thumb.ReportEntryID) & ".dat"
                     IO.Directory.CreateDirectory(ThumbsFolder())
-                    IO.File.WriteAllBytes(IO.Path.Combine(ThumbsFolder(), thumb.akf), thumb.pData)
+                    IO.File.WriteAllBytes(IO.Path.Combine(ThumbsFolder(), thumb.ImageFileName), thumb.pData)
                 End If
-                If thumb.akf <> "" Then thumb.pData = Nothing
+                If thumb.ImageFileName <> "" Then thumb.pData = Nothing
             End If
             Dim r As DataRow = data.Tables(TThumbs).NewRow()
             WriteThumb(r, thumb)
@@ -830,7 +830,7 @@ Public Class cq
 
     ''' <summary>Fills the report grid (Thumb, File ID, File Ref, Date, File Type, Thumb Size, File Offset, TData1, TData2,
     ''' Comments, Vista Filemapping) with the thumbnails of a report; loadFailed tells that some image could not be loaded.</summary>
-    Public Function aqv(ByVal reportId As Integer, ByRef loadFailed As Boolean, ByVal grid As DataGridView) As Boolean
+    Public Function FillReportGrid(ByVal reportId As Integer, ByRef loadFailed As Boolean, ByVal grid As DataGridView) As Boolean
         loadFailed = False
         If Not Ready() Then Return False
         Try
@@ -839,8 +839,8 @@ Public Class cq
                 If Num(r, "ReportId") <> reportId Then Continue For
                 Dim t As cx = ReadThumb(r, True)
                 Dim bytes() As Byte = t.pData
-                If Not HasImage(bytes) AndAlso t.akf <> "" Then
-                    Dim file As String = IO.Path.Combine(ThumbsFolder(), t.akf)
+                If Not HasImage(bytes) AndAlso t.ImageFileName <> "" Then
+                    Dim file As String = IO.Path.Combine(ThumbsFolder(), t.ImageFileName)
                     If IO.File.Exists(file) Then bytes = IO.File.ReadAllBytes(file) Else loadFailed = True
                 End If
                 Dim picture As Image = GridImage(bytes)
@@ -899,7 +899,7 @@ Public Class cq
 #Region " File-name mappings "
 
     ''' <summary>The mapping header of the cache file whose MD5 is hash, or when hash is empty the header with that id.</summary>
-    Public Function arb(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef header As cu) As Boolean
+    Public Function FindMappingHeader(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef header As MappingHeader) As Boolean
         If Not Ready() Then Return False
         Try
             For Each r As DataRow In Ordered(TGenerals)
@@ -907,11 +907,11 @@ Public Class cq
                 If hash = "" Then match = (Num(r, "Id") = id) Else match = SameKey(Txt(r, "SourceHash"), hash)
                 If match Then
                     If fill Then
-                        header.ajq = Num(r, "Id")
-                        header.aji = Txt(r, "SourceHash")
-                        header.ajr = Dat(r, "MapDate")
-                        If r.IsNull("MapOADate") Then header.ajs = 0 Else header.ajs = CDbl(r("MapOADate"))
-                        header.ajt = Num(r, "EntryCount")
+                        header.HeaderId = Num(r, "Id")
+                        header.CacheFileHash = Txt(r, "SourceHash")
+                        header.MapDate = Dat(r, "MapDate")
+                        If r.IsNull("MapOADate") Then header.MapOADate = 0 Else header.MapOADate = CDbl(r("MapOADate"))
+                        header.EntryCount = Num(r, "EntryCount")
                     End If
                     Return True
                 End If
@@ -923,21 +923,21 @@ Public Class cq
     End Function
 
     Public Function FindParentFiles(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef result As ParentResult) As Boolean
-        Dim header As cu
-        If Not arb(hash, id, True, header) Then Return False
-        If fill Then result.MatchCount = header.ajt
+        Dim header As MappingHeader
+        If Not FindMappingHeader(hash, id, True, header) Then Return False
+        If fill Then result.MatchCount = header.EntryCount
         Return True
     End Function
 
     Public Function GetCacheFileInfo(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef info As udtCacheFileInfo) As Boolean
-        Dim header As cu
-        If Not arb(hash, id, True, header) Then Return False
-        If fill Then info.intCacheFileId = header.ajq
+        Dim header As MappingHeader
+        If Not FindMappingHeader(hash, id, True, header) Then Return False
+        If fill Then info.intCacheFileId = header.HeaderId
         Return True
     End Function
 
     ''' <summary>Highest mapping header id; -1 on error.</summary>
-    Public Function aqp() As Integer
+    Public Function GetLastMappingHeaderId() As Integer
         If Not Ready() Then Return -1
         Try
             Return LastId(TGenerals)
@@ -948,7 +948,7 @@ Public Class cq
     End Function
 
     ''' <summary>Highest mapping row id; -1 on error.</summary>
-    Public Function aqr() As Integer
+    Public Function GetLastMappingRowId() As Integer
         If Not Ready() Then Return -1
         Try
             Return LastId(TMappings)
@@ -959,15 +959,15 @@ Public Class cq
     End Function
 
     ''' <summary>Adds a mapping header under its id (header.ajq).</summary>
-    Public Function ark(ByVal header As cu) As Boolean
+    Public Function AddMappingHeader(ByVal header As MappingHeader) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TGenerals).NewRow()
-            r("Id") = header.ajq
-            If header.aji Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = header.aji
-            r("MapDate") = header.ajr
-            r("MapOADate") = header.ajs
-            r("EntryCount") = header.ajt
+            r("Id") = header.HeaderId
+            If header.CacheFileHash Is Nothing Then r("SourceHash") = "" Else r("SourceHash") = header.CacheFileHash
+            r("MapDate") = header.MapDate
+            r("MapOADate") = header.MapOADate
+            r("EntryCount") = header.EntryCount
             data.Tables(TGenerals).Rows.Add(r)
             changed = True
             Return True
@@ -977,7 +977,7 @@ Public Class cq
     End Function
 
     ''' <summary>Deletes a mapping header and its rows (before the file is mapped again).</summary>
-    Public Function are(ByVal id As Integer) As Boolean
+    Public Function DeleteMappingHeader(ByVal id As Integer) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TGenerals).Rows.Find(id)
@@ -994,14 +994,14 @@ Public Class cq
     End Function
 
     ''' <summary>Adds a mapping row under its id (row.aju).</summary>
-    Public Function arj(ByVal row As cv) As Boolean
+    Public Function AddMappingRow(ByVal row As MappingRow) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TMappings).NewRow()
-            r("Id") = row.aju
-            r("GeneralId") = row.ajq
-            If row.ajv Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = row.ajv
-            If row.ajh Is Nothing Then r("FileName") = "" Else r("FileName") = row.ajh
+            r("Id") = row.RowId
+            r("GeneralId") = row.ParentHeaderId
+            If row.EntryKey Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = row.EntryKey
+            If row.MappedFileName Is Nothing Then r("FileName") = "" Else r("FileName") = row.MappedFileName
             data.Tables(TMappings).Rows.Add(r)
             changed = True
             Return True
@@ -1012,13 +1012,13 @@ Public Class cq
 
     ''' <summary>Gives each thumbnail of the report the file name mapped to its entry key, from entries, or when entries
     ''' is empty from the stored rows of header headerId.</summary>
-    Public Function arp(ByVal report As ct, ByVal headerId As Integer, ByVal entries() As cv) As Boolean
+    Public Function ApplyFileMappings(ByVal report As ReportHeader, ByVal headerId As Integer, ByVal entries() As MappingRow) As Boolean
         If Not Ready() Then Return False
         Try
             Dim names As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             If entries IsNot Nothing AndAlso entries.Length > 0 Then
-                For Each m As cv In entries
-                    If m.ajv <> "" AndAlso Not names.ContainsKey(m.ajv) Then names.Add(m.ajv, m.ajh)
+                For Each m As MappingRow In entries
+                    If m.EntryKey <> "" AndAlso Not names.ContainsKey(m.EntryKey) Then names.Add(m.EntryKey, m.MappedFileName)
                 Next
             Else
                 For Each m As DataRow In Ordered(TMappings)
@@ -1026,7 +1026,7 @@ Public Class cq
                 Next
             End If
             For Each t As DataRow In Ordered(TThumbs)
-                If Num(t, "ReportId") = report.aiy AndAlso names.ContainsKey(Txt(t, "EntryKey")) Then
+                If Num(t, "ReportId") = report.Id AndAlso names.ContainsKey(Txt(t, "EntryKey")) Then
                     Dim fileName As String = names(Txt(t, "EntryKey"))
                     If fileName Is Nothing Then t("VistaFilename") = "" Else t("VistaFilename") = fileName
                     changed = True
@@ -1058,7 +1058,7 @@ Public Class cq
 
 #Region " Other names "
 
-    Public Function arl(ByVal key As String) As Boolean
+    Public Function OpenStore(ByVal key As String) As Boolean
         Return OpenDatabase(key)
     End Function
     Public Function CoreOpenReportTable(ByVal key As String) As Boolean
@@ -1073,10 +1073,10 @@ Public Class cq
     Public Function OpenDB(ByVal key As String) As Boolean
         Return OpenDatabase(key)
     End Function
-    Public Function aqk(ByVal key As String) As Boolean
+    Public Function CreateStore(ByVal key As String) As Boolean
         Return CoreCreateNewReportTable(key)
     End Function
-    Public Sub arn()
+    Public Sub CloseStore()
         CloseDatabase()
     End Sub
     Public Sub CoreCloseReportTable()
@@ -1094,13 +1094,13 @@ Public Class cq
     Public Sub Close()
         CloseDatabase()
     End Sub
-    Public Function aqo() As Integer
+    Public Function GetLastReportId() As Integer
         Return CoreGetNextReportID()
     End Function
-    Public Function ara(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ct) As Boolean
+    Public Function FindReport(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
         Return FindSession(key, id, fill, report)
     End Function
-    Public Function arh(ByVal report As ct) As Boolean
+    Public Function AddReport(ByVal report As ReportHeader) As Boolean
         Return CoreAddNewReportRecord(report)
     End Function
     Public Function FoundSong(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,

@@ -10,13 +10,13 @@ Partial Public Class frmMain
 
 #End Region
 
-	Private bfu As Boolean
-	Private bgb As Boolean
-	Private bge As Boolean
-	Private bgf As Boolean
-	Private bgh As Integer
-	Private bgi As Boolean
-	Private bgn As Integer
+	Private ImageLoaded As Boolean
+	Private SyncingThumbSelection As Boolean
+	Private IsLoadingReport As Boolean
+	Private ReportStoreFailed As Boolean
+	Private LastReportIndex As Integer
+	Private ReportSavePrompted As Boolean
+	Private UntitledCounter As Integer
 
 	Private Sub rl(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRotateRight.Click
 		If picThumb.Image Is Nothing = True Then
@@ -25,13 +25,13 @@ Partial Public Class frmMain
 			Exit Sub
 		End If
 		
-		If bfv = False Then
+		If PreviewScrolls = False Then
 			
 			CurrentImage.RotateFlip(RotateFlipType.Rotate90FlipNone)
 			picThumb.Visible = False
 			picThumb.Image = CurrentImage
 			
-			If bfq <> 1 Then qn()
+			If ZoomFactor <> 1 Then BuildZoomedBitmap()
 			
 			picThumb.Visible = True
 		Else
@@ -48,29 +48,29 @@ Partial Public Class frmMain
 			picThumb.Visible = False
 			picThumb.Image = CurrentImage
 			
-			If bfq <> 1 Then qn()
+			If ZoomFactor <> 1 Then BuildZoomedBitmap()
 			
 			picThumb.Left = 0 - overflow
 			picThumb.Top = previousLeft
 			
-			qo()
+			UpdateScrollBars()
 			
 			picThumb.Visible = True
 		End If
 	End Sub
-	Private Sub rm(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomIn.Click
-		qr(sender, e)
+	Private Sub mnuZoomIn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomIn.Click
+		ZoomInClick(sender, e)
 	End Sub
-	Private Sub rn(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomOut.Click
-		qs(sender, e)
+	Private Sub mnuZoomOut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuZoomOut.Click
+		ZoomOutClick(sender, e)
 	End Sub
-	Private Sub ro(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateLeft.Click
-		rk(sender, e)
+	Private Sub mnuRotateLeft_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateLeft.Click
+		RotateImageLeft(sender, e)
 	End Sub
-	Private Sub rp(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateRight.Click
+	Private Sub mnuRotateRight_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateRight.Click
 		rl(sender, e)
 	End Sub
-	Private Sub rq(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSaveThumb.Click
+	Private Sub mnuSaveThumb_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSaveThumb.Click
 		
 	End Sub
 	Private Sub rr(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCached.Click
@@ -86,8 +86,8 @@ Partial Public Class frmMain
 				FileString = lvwCacheThumbs.SelectedItems(0).Text
 			End If
 		Else
-			bgn = bgn + 1
-			FileString = DecodeText("Sru yyj$2+!.""+/#") & bgn
+			UntitledCounter = UntitledCounter + 1
+			FileString = DecodeText("Sru yyj$2+!.""+/#") & UntitledCounter
 		End If
 		
 		Dim filter As String
@@ -159,8 +159,8 @@ Partial Public Class frmMain
 				FileString = FileString.Substring(0, FileString.LastIndexOf("."))
 			End If
 		Else
-			bgn = bgn + 1
-			FileString = DecodeText("_t' qY#szyt") & bgn
+			UntitledCounter = UntitledCounter + 1
+			FileString = DecodeText("_t' qY#szyt") & UntitledCounter
 		End If
 		FileString = FileString & DecodeText("2gsw")
 		Dim filter As String = DecodeText("^+71&6Bs2-?A?3JSV[5AEZ|]b<HL")
@@ -206,28 +206,28 @@ Partial Public Class frmMain
 			End If
 		End With
 	End Sub
-	Private Sub rt(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
+	Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
 		rs(sender, e)
 	End Sub
 	
 	Private Sub ru(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
-		If bfa = True Then
-			If bfb = x.lk Then
-				If CurrentPage < bfn Then
-					oo(CurrentPage + 1)
+		If IsThumbCacheFile = True Then
+			If FileKind = OpenFileKind.CacheIndex Then
+				If CurrentPage < IndexPageCount Then
+					ShowPage(CurrentPage + 1)
 				Else
 					btnNextPage.Enabled = False
 				End If
 			Else
-				If CurrentPage < bfo Then
-					oo(CurrentPage + 1)
+				If CurrentPage < SizeCachePageCount Then
+					ShowPage(CurrentPage + 1)
 				Else
 					btnNextPage.Enabled = False
 				End If
 			End If
 		Else
-			If CurrentPage < bfp Then
-				oo(CurrentPage + 1)
+			If CurrentPage < ThumbsDbPageCount Then
+				ShowPage(CurrentPage + 1)
 			Else
 				btnNextPage.Enabled = False
 			End If
@@ -235,13 +235,13 @@ Partial Public Class frmMain
 	End Sub
 	Private Sub rv(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPreviousPage.Click
 		If CurrentPage > 1 Then
-			oo(CurrentPage - 1)
+			ShowPage(CurrentPage - 1)
 		Else
 			btnPreviousPage.Enabled = False
 		End If
 	End Sub
 
-	Private Sub rw(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwCacheDetails.MouseDown
+	Private Sub lvwCacheDetails_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwCacheDetails.MouseDown
 		Dim heightAdjust As Integer
 		
 		If lvwCacheDetails.Cursor Is Cursors.Help Then
@@ -258,14 +258,14 @@ Partial Public Class frmMain
 				.Top = e.Y + lvwCacheDetails.Top + Me.Top + TabC.Top
 				.Height = 200 + heightAdjust
 				
-				ug()
+				PlaceToolTipPopup()
 				
 				.ShowDialog()
 				
 			End With
 		End If
 	End Sub
-	Private Sub rx(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwCacheDetails.SelectedIndexChanged
+	Private Sub lvwCacheDetails_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwCacheDetails.SelectedIndexChanged
 		Dim index As Integer
 		Dim page As Integer
 		Dim pageStart As Integer
@@ -276,48 +276,48 @@ Partial Public Class frmMain
 			page = CInt(Int(index / ItemsPerPage)) + 1
 			SelectedItemIndex = index
 			If CurrentPage <> page Then
-				oo(page)
+				ShowPage(page)
 			Else
 				'get index
 				pageStart = (page - 1) * ItemsPerPage
 				index = SelectedItemIndex - pageStart
 				If index < ItemsPerPage Then
-					If bga = False Then									'prevents going into an inf loop from lvwcache
+					If SelectingDetailsRow = False Then									'prevents going into an inf loop from lvwcache
 						If lvwCacheThumbs.Items(index).Selected = False Then
-							bgb = True									'prevent event from unselecting this listview
+							SyncingThumbSelection = True									'prevent event from unselecting this listview
 							lvwCacheThumbs.Items(index).Selected = True
 							lvwCacheThumbs.Select()
-							bgb = False
+							SyncingThumbSelection = False
 						End If
 					End If
 				End If
 			End If
-			If bga = True Then
+			If SelectingDetailsRow = True Then
 				lvwCacheDetails.Items(SelectedItemIndex).EnsureVisible()
 			Else
 				lvwCacheDetails.Select()
 			End If
 			
 		Else
-			If bga = False Then
-				bfu = False
+			If SelectingDetailsRow = False Then
+				ImageLoaded = False
 				Timer1.Enabled = True
-				qd()
-				pe()
+				ResetViewer()
+				DeselectThumbnails()
 			End If
 		End If
 	End Sub
 	Private Sub ry() Handles TS1.Btn1CloseClick
-		qf()
+		ClearState()
 		TS1.Btn1Close.Enabled = False
-		sj()
+		UpdateReportButtons()
 	End Sub
-	Private Sub rz() Handles TS1.Btn1ExitClick
-		qf()
+	Private Sub ExitApplication() Handles TS1.Btn1ExitClick
+		ClearState()
 		Me.Close()
 	End Sub
 	
-	Friend Function sa(ByVal source As String) As String
+	Friend Function ReverseString(ByVal source As String) As String
 		Dim result As String = ""
 		
 		If source.Length > 0 Then
@@ -329,7 +329,7 @@ Partial Public Class frmMain
 		
 		Return result
 	End Function
-	Private Sub sb(ByVal forReports As Boolean)
+	Private Sub PrepareReportsPopup(ByVal forReports As Boolean)
 		Dim reportText As String = DecodeText("")
 		Dim entryText As String
 		entryText = DecodeText("")
@@ -380,7 +380,7 @@ Partial Public Class frmMain
 			End If
 		End If
 	End Sub
-	Private Sub sc(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseDown
+	Private Sub lvwReports_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseDown
 		Dim heightAdjust As Integer
 		
 		If lvwReports.Cursor Is Cursors.Help Then
@@ -397,7 +397,7 @@ Partial Public Class frmMain
 				.Top = Me.Top + TabC.Top + lvwReports.Top + e.Y
 				.Height = 240 + heightAdjust
 				
-				ug()
+				PlaceToolTipPopup()
 				
 				.ShowDialog()
 				
@@ -407,59 +407,59 @@ Partial Public Class frmMain
 	Private Sub sd(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseUp
 		If My.Computer.Mouse.ButtonsSwapped = False Then
 			If e.Button = MouseButtons.Right Then
-				sb(True)
+				PrepareReportsPopup(True)
 				reportsPopup.Show(lvwReports, e.Location)
 			End If
 		Else
 			If e.Button = MouseButtons.Right Then
-				sb(True)
+				PrepareReportsPopup(True)
 				reportsPopup.Show(lvwReports, e.Location)
 			End If
 		End If
 	End Sub
-	Private Sub se(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwReports.SelectedIndexChanged
+	Private Sub lvwReports_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwReports.SelectedIndexChanged
 		Dim loadFailed As Boolean
 		Dim success As Boolean
-		Dim reports As cq
+		Dim reports As ReportStore
 		Dim message As String
 		
-		reports = New cq
+		reports = New ReportStore
 		LockWindowUpdate(lvwReports.Handle.ToInt32)
-		bge = True												'stop multiple calls whilst processing this subroutine
+		IsLoadingReport = True												'stop multiple calls whilst processing this subroutine
 		
 		If lvwReports.SelectedItems.Count > 0 Then				'====================== REPORT SELECTED
 			
-			If bgg = True Then
-				bgi = True
+			If ReportChanged = True Then
+				ReportSavePrompted = True
 				message = DecodeText("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & DecodeText("")
 				If UseCustomDialogs = False Then
 					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
-						sp(sender, New System.EventArgs())
+						SaveReportChanges(sender, New System.EventArgs())
 					End If
 				Else															'modern form
 					If ShowTaskDialog(Handle, "RENRITIA Thumbs", "", message, DialogButtons.YesNo, DialogIcon.Question) = DialogOutcome.Yes Then
-						sp(sender, New System.EventArgs())
+						SaveReportChanges(sender, New System.EventArgs())
 					End If
 				End If
 			End If
 			
-			message = om()
-			message = sa(message)
+			message = GetReversedStoreKey()
+			message = ReverseString(message)
 			
-			success = reports.arl(message)
+			success = reports.OpenStore(message)
 			If success = False Then
-				bgf = True
-				sf()
-				sj()
-				bge = False
+				ReportStoreFailed = True
+				ClearReportFields()
+				UpdateReportButtons()
+				IsLoadingReport = False
 				LockWindowUpdate(0)
-				bgh = -1
+				LastReportIndex = -1
 				Me.Cursor = Cursors.Default
 				Exit Sub
 			End If
-			If bgf = True Then
-				bgf = False
-				sg()
+			If ReportStoreFailed = True Then
+				ReportStoreFailed = False
+				ResetReportFields()
 			End If
 			
 			Dim reportId As Integer = lvwReports.SelectedItems(0).Tag
@@ -467,36 +467,36 @@ Partial Public Class frmMain
 			bgd = True
 			Me.Cursor = Cursors.WaitCursor
 			
-			success = reports.ara("", reportId, True, ActiveReport)
+			success = reports.FindReport("", reportId, True, ActiveReport)
 			
 			Me.Cursor = Cursors.Default
 			bgd = False
 			
 			If success = False Then
-				If reports.InternalError <> cq.cs.aiw Then
-					bgf = True
-					sf()
-					reports.arn()
-					sj()
-					bge = False
+				If reports.InternalError <> ReportStore.StoreStatus.NoError Then
+					ReportStoreFailed = True
+					ClearReportFields()
+					reports.CloseStore()
+					UpdateReportButtons()
+					IsLoadingReport = False
 					LockWindowUpdate(0)
-					bgh = -1
+					LastReportIndex = -1
 					Me.Cursor = Cursors.Default
 					Exit Sub
 				End If
 			End If
 			
-			If ActiveReport.aja <> Nothing Then
-				DTPicker1.Text = ActiveReport.aja.ToShortDateString
+			If ActiveReport.ReportDate <> Nothing Then
+				DTPicker1.Text = ActiveReport.ReportDate.ToShortDateString
 			End If
-			txtSubject.Text = ActiveReport.ajc
-			txtPreparedBy.Text = ActiveReport.ajb
+			txtSubject.Text = ActiveReport.Subject
+			txtPreparedBy.Text = ActiveReport.PreparedBy
 			
-			txtRef1.Text = ActiveReport.ajd							'report header
-			txtRef2.Text = ActiveReport.aje							'report header
+			txtRef1.Text = ActiveReport.Reference1							'report header
+			txtRef2.Text = ActiveReport.Reference2							'report header
 			
-			If ActiveReport.ajf <> "" Then
-				lblRepRef1.Text = ActiveReport.ajf
+			If ActiveReport.Reference1Caption <> "" Then
+				lblRepRef1.Text = ActiveReport.Reference1Caption
 			Else
 				If PrefRef1 <> "" Then
 					lblRepRef1.Text = PrefRef1
@@ -506,8 +506,8 @@ Partial Public Class frmMain
 			End If
 			lblRepRef1.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef1.Width
 			
-			If ActiveReport.ajg <> "" Then
-				lblRepRef2.Text = ActiveReport.ajg
+			If ActiveReport.Reference2Caption <> "" Then
+				lblRepRef2.Text = ActiveReport.Reference2Caption
 			Else
 				If PrefRef2 <> "" Then
 					lblRepRef2.Text = PrefRef2
@@ -516,77 +516,77 @@ Partial Public Class frmMain
 				End If
 			End If
 			lblRepRef2.Left = (lblRepPreparedBy.Left + lblRepPreparedBy.Width) - lblRepRef2.Width
-			txtFilename.Text = ActiveReport.ajh
-			If ActiveReport.ajl = cq.x.lk Then						  '1	  cache index
+			txtFilename.Text = ActiveReport.SourceFileName
+			If ActiveReport.SourceKind = ReportStore.SourceFileKind.CacheIndex Then						  '1	  cache index
 				txtFileType.Text = DecodeText("^s&zprqtzx") & "_idx.db"
-			ElseIf ActiveReport.ajl = cq.x.ll Then			'2		  thumbs32
+			ElseIf ActiveReport.SourceKind = ReportStore.SourceFileKind.Thumbs32 Then			'2		  thumbs32
 				txtFileType.Text = DecodeText("^s&zprqtzx") & "_32.db"
-			ElseIf ActiveReport.ajl = cq.x.lm Then			'3		  thumbs96
+			ElseIf ActiveReport.SourceKind = ReportStore.SourceFileKind.Thumbs96 Then			'3		  thumbs96
 				txtFileType.Text = DecodeText("^s&zprqtzx") & "_96.db"
-			ElseIf ActiveReport.ajl = cq.x.ln Then			'4		  thumbs256
+			ElseIf ActiveReport.SourceKind = ReportStore.SourceFileKind.Thumbs256 Then			'4		  thumbs256
 				txtFileType.Text = DecodeText("^s&zprqtzx") & "_256.db"
-			ElseIf ActiveReport.ajl = cq.x.lo Then			'5		  thumbs1024
+			ElseIf ActiveReport.SourceKind = ReportStore.SourceFileKind.Thumbs1024 Then			'5		  thumbs1024
 				txtFileType.Text = DecodeText("^s&zprqtzx") & "_1024.db"
-			ElseIf ActiveReport.ajl = cq.x.lp Then			'6		  cache list
+			ElseIf ActiveReport.SourceKind = ReportStore.SourceFileKind.ThumbsDb Then			'6		  cache list
 				txtFileType.Text = DecodeText("5Ls 1238&+6""U&8<@")
 			Else
 				txtFileType.Text = ""
 			End If
 			
-			If ActiveReport.ajn > 0 Then								'7	  count
-				txtThumbCount.Text = ActiveReport.ajn
+			If ActiveReport.ThumbCount > 0 Then								'7	  count
+				txtThumbCount.Text = ActiveReport.ThumbCount
 			Else
 				txtThumbCount.Text = ""
 			End If
 			
-			If ActiveReport.ajk <> Nothing Then						'8
-				txtCreationDate.Text = ActiveReport.ajk.ToShortDateString & " " & ActiveReport.ajk.ToShortTimeString
+			If ActiveReport.SourceCreated <> Nothing Then						'8
+				txtCreationDate.Text = ActiveReport.SourceCreated.ToShortDateString & " " & ActiveReport.SourceCreated.ToShortTimeString
 			Else
 				txtCreationDate.Text = ""
 			End If
 			
-			txtHash.Text = ActiveReport.aji						  '9		  hash
-			txtComments.Text = ActiveReport.ajm						'10		comments
+			txtHash.Text = ActiveReport.SourceHash						  '9		  hash
+			txtComments.Text = ActiveReport.Comments						'10		comments
 			
-			reports.aqv(ActiveReport.aiy, loadFailed, dgv1)
+			reports.FillReportGrid(ActiveReport.Id, loadFailed, dgv1)
 			If loadFailed = True Then
 				message = DecodeText("1NMF]RJ`ZOMd^SaZPbkU[Woceksei\`xnqoqgup#&mw *$tv&/'v''+.D") & vbCrLf & vbCrLf & DecodeText("s-+B<1?8.H48<6ENA6OR:>UHEPQHNHk")
 				ShowError(message, "RENRITIA Thumbs", Me.Handle, "")
 			End If
 			
-			reports.arn()
-			sj()
+			reports.CloseStore()
+			UpdateReportButtons()
 			
-			bgh = lvwReports.SelectedItems(0).Index
+			LastReportIndex = lvwReports.SelectedItems(0).Index
 			
 		Else			'======================================================= NO REPORT SELECTED
 			
-			If bgg = True Then
-				bgi = True
+			If ReportChanged = True Then
+				ReportSavePrompted = True
 				message = DecodeText("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbCrLf & vbCrLf & DecodeText("")
 				If UseCustomDialogs = False Then
 					If MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs") = MsgBoxResult.Yes Then
-						sp(sender, New System.EventArgs())
+						SaveReportChanges(sender, New System.EventArgs())
 					End If
 				Else							'modern form
 					If ShowTaskDialog(Handle, "RENRITIA Thumbs", "", message, DialogButtons.YesNo, DialogIcon.Question) = DialogOutcome.Yes Then
-						sp(sender, New System.EventArgs())
+						SaveReportChanges(sender, New System.EventArgs())
 					End If
 				End If
 			End If
 			
-			sg()
-			sj()
-			bgh = -1
+			ResetReportFields()
+			UpdateReportButtons()
+			LastReportIndex = -1
 			
 		End If
 		
-		pf()
-		bge = False
+		DeselectGridRows()
+		IsLoadingReport = False
 		LockWindowUpdate(0)
 		
 	End Sub
-	Private Sub sf()
+	Private Sub ClearReportFields()
 		DTPicker1.Text = Now.ToShortDateString
 		DTPicker1.Enabled = False
 		lvwReports.Items.Clear()

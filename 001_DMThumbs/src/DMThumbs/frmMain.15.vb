@@ -440,7 +440,7 @@ Partial Public Class frmMain
                 objTempReport.ReportSourceFileTypeLength = objReportBufferRet.ReportParentFileTypeLength
             Else
                 objTempReport.ReportHasSourceFileType = False
-                objTempReport.ReportSourceFileTypeLength = bfb
+                objTempReport.ReportSourceFileTypeLength = FileKind
             End If
             objReportBufferClass.CoreCloseReportTable()
 

@@ -11,8 +11,8 @@ Namespace DMThumbs
         ''' cached document images and records them in the cache database.
         ''' </summary>
         ''' <remarks></remarks>
-        Private Sub vw() Handles TS1.Btn2MapFilenamesClick
-            If bgo = False Then
+        Private Sub MapFilenames() Handles TS1.Btn2MapFilenamesClick
+            If ReportStoreAvailable = False Then
                 'MENUS AND BUTTONS---------------------------------
                 TS1.btn2Sep.Visible = True
                 TS1.btn2Map.Visible = True
@@ -32,11 +32,11 @@ Namespace DMThumbs
                 Exit Sub
             End If
 
-            If Me.p <> "" Then
+            If Me.CurrentFilePath <> "" Then
 
                 'IMPORTING TO THE CACHE DB---------------------------------------------------------------
                 '#########################################################################################
-                If bfb = frmMain.x.lp Or bfb = frmMain.x.lq Then
+                If FileKind = frmMain.OpenFileKind.ThumbsDb Or FileKind = frmMain.OpenFileKind.OtherSizeCache Then
                     TS1.btn2Map.Enabled = False
                     TS1.btn2Map.Visible = False
                     TS1.btn2Sep.Visible = False
@@ -45,22 +45,22 @@ Namespace DMThumbs
 
                     Dim Ayol As Boolean = False
 
-                    Dim mgr As cq = New cq
+                    Dim mgr As ReportStore = New ReportStore
                     Dim FilenameOnly As String
-                    Dim dbn As String = om()
-                    dbn = sa(dbn)
+                    Dim dbn As String = GetReversedStoreKey()
+                    dbn = ReverseString(dbn)
 
-                    Ayol = mgr.arl(dbn)
+                    Ayol = mgr.OpenStore(dbn)
                     If Ayol = False Then
                         AppGlobals.ShowGenericError()
-                        ol()
-                        bgo = False
+                        ClearReportsTab()
+                        ReportStoreAvailable = False
                         Exit Sub
                     End If
 
                     'GET THE 0 - TH RECORD FROM THE Generals table
-                    Dim structG As cq.cu
-                    Ayol = mgr.arb(bez, 0, True, structG)
+                    Dim structG As ReportStore.MappingHeader
+                    Ayol = mgr.FindMappingHeader(CurrentFileHash, 0, True, structG)
                     Dim szmsg, szmsg1 As String
                     Dim response As MsgBoxResult
                     Dim Ans As AppGlobals.DialogOutcome
@@ -69,7 +69,7 @@ Namespace DMThumbs
                         '=============================================================
                         'Format the message for this action and show the user
                         szmsg1 = AppGlobals.DecodeText("Quys/]r'(yy")
-                        szmsg = AppGlobals.DecodeText("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(structG.ajt) + AppGlobals.DecodeText(")oy%$wt(?") + vbCrLf + vbCrLf & _
+                        szmsg = AppGlobals.DecodeText("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(structG.EntryCount) + AppGlobals.DecodeText(")oy%$wt(?") + vbCrLf + vbCrLf & _
                                 AppGlobals.DecodeText("")
 
                         If AppGlobals.UseCustomDialogs = False Then
@@ -87,16 +87,16 @@ Namespace DMThumbs
                         '=============================================================
 
                         'Update the record
-                        Ayol = mgr.are(structG.ajq)
+                        Ayol = mgr.DeleteMappingHeader(structG.HeaderId)
                     End If
 
-                    mgr.arn()
+                    mgr.CloseStore()
 
                     FilenameOnly = My.Computer.FileSystem.SpecialDirectories.ProgramFiles.Substring(0, 1) + AppGlobals.IndexedText(2, "")
-                    bgz = FilenameOnly + AppGlobals.DecodeText("")
+                    MapDatabasePath = FilenameOnly + AppGlobals.DecodeText("")
 
-                    If bgy Then
-                        If My.Computer.FileSystem.FileExists(bgz) Then
+                    If UseSystemMapDatabase Then
+                        If My.Computer.FileSystem.FileExists(MapDatabasePath) Then
 
                             Dim DeskewImportedFromDBTable As String
                             DeskewImportedFromDBTable = My.Computer.FileSystem.SpecialDirectories.Temp
@@ -120,7 +120,7 @@ Namespace DMThumbs
                             DialogWithProgressBar2.Show()
                             DialogWithProgressBar2.Refresh()
 
-                            Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                            Ayol = AppGlobals.CopyFileWithProgress(MapDatabasePath, DeskewImportedFromDBTable, DialogWithProgressBar2)
                             If Ayol = False Then
                                 If DialogWithProgressBar2.CancelledOp = True Then
                                     'delete the file here FYI
@@ -145,10 +145,10 @@ Namespace DMThumbs
                             Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                             Dim objArray() As String   '  OF CLASS h
-                            If bfb = x.lk Then
-                                objArray = vx(True, DialogWithProgressBar2)
+                            If FileKind = OpenFileKind.CacheIndex Then
+                                objArray = GetEntryHashes(True, DialogWithProgressBar2)
 
-                            ElseIf bfb = x.lp Or bfb = x.lq Then
+                            ElseIf FileKind = OpenFileKind.ThumbsDb Or FileKind = OpenFileKind.OtherSizeCache Then
                                 TS1.btn2Map.Enabled = False
                                 TS1.btn2Map.Visible = False
                                 TS1.btn2Sep.Visible = False
@@ -162,7 +162,7 @@ Namespace DMThumbs
 
                                 Exit Sub
                             Else
-                                objArray = vx(False, DialogWithProgressBar2)
+                                objArray = GetEntryHashes(False, DialogWithProgressBar2)
 
                             End If
 
@@ -283,14 +283,14 @@ Namespace DMThumbs
                                 End Try
                             End If
 
-                            Dim StorageArray2(DBFilename.Length - 1) As cq.cv        'My storage array -- containing the relevant components
+                            Dim StorageArray2(DBFilename.Length - 1) As ReportStore.MappingRow        'My storage array -- containing the relevant components
                             Dim indx As Integer = 0
                             For hx As Integer = 0 To objArray.Length - 1
                                 If DBFilename(hx) = Nothing Then
                                     'Shorten the list by not adding it
                                 Else
-                                    StorageArray2(indx).ajh = DBFilename(hx)
-                                    StorageArray2(indx).ajv = objArray(hx)
+                                    StorageArray2(indx).MappedFileName = DBFilename(hx)
+                                    StorageArray2(indx).EntryKey = objArray(hx)
 
                                     'array value assignments
                                     indx = indx + 1
@@ -308,36 +308,36 @@ Namespace DMThumbs
                             End If
 
                             'Open up the database for reading and writing
-                            dbn = om()
-                            dbn = sa(dbn)
-                            mgr = New cq
+                            dbn = GetReversedStoreKey()
+                            dbn = ReverseString(dbn)
+                            mgr = New ReportStore
 
-                            Ayol = mgr.arl(dbn)
+                            Ayol = mgr.OpenStore(dbn)
                             If Ayol = False Then
                                 'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                If mgr.InternalError = cq.cs.ais Then
-                                    Ayol = mgr.aqk(dbn)
+                                If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
+                                    Ayol = mgr.CreateStore(dbn)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Exit Sub
                                     End If
-                                    Ayol = mgr.arl(dbn)
+                                    Ayol = mgr.OpenStore(dbn)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Exit Sub
                                     End If
                                 Else
                                     AppGlobals.ShowGenericError()
-                                    ol()
-                                    bgo = False
+                                    ClearReportsTab()
+                                    ReportStoreAvailable = False
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
                                     Exit Sub
@@ -347,15 +347,15 @@ Namespace DMThumbs
                             '#########################################################################################
                             Dim glast As Integer
 
-                            glast = mgr.aqp()
+                            glast = mgr.GetLastMappingHeaderId()
                             If glast < 0 Then
                                 AppGlobals.ShowGenericError()
-                                ol()
-                                bgo = False
+                                ClearReportsTab()
+                                ReportStoreAvailable = False
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
                                 Try
-                                    mgr.arn()
+                                    mgr.CloseStore()
                                 Catch ex As Exception
 
                                 End Try
@@ -363,21 +363,21 @@ Namespace DMThumbs
                             End If
                             glast += 1
 
-                            structG.ajr = Now
-                            structG.ajs = structG.ajr.ToOADate()
-                            structG.ajq = glast
-                            structG.ajt = indx       'write the number of documents processed as an item count.
-                            structG.aji = bez
-                            Ayol = mgr.ark(structG)
+                            structG.MapDate = Now
+                            structG.MapOADate = structG.MapDate.ToOADate()
+                            structG.HeaderId = glast
+                            structG.EntryCount = indx       'write the number of documents processed as an item count.
+                            structG.CacheFileHash = CurrentFileHash
+                            Ayol = mgr.AddMappingHeader(structG)
                             If Ayol = False Then
                                 AppGlobals.ShowGenericError()
-                                ol()
-                                bgo = False
+                                ClearReportsTab()
+                                ReportStoreAvailable = False
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
 
                                 Try
-                                    mgr.arn()
+                                    mgr.CloseStore()
                                 Catch ex As Exception
 
                                 End Try
@@ -385,19 +385,19 @@ Namespace DMThumbs
                             End If
 
                             If indx > 0 Then
-                                Dim gene As cq.cv
+                                Dim gene As ReportStore.MappingRow
 
-                                gene.ajq = structG.ajq       'from the generals entry
+                                gene.ParentHeaderId = structG.HeaderId       'from the generals entry
 
-                                glast = mgr.aqr()
+                                glast = mgr.GetLastMappingRowId()
                                 If glast < 0 Then
                                     AppGlobals.ShowGenericError()
-                                    ol()
-                                    bgo = False
+                                    ClearReportsTab()
+                                    ReportStoreAvailable = False
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
                                     Try
-                                        mgr.arn()
+                                        mgr.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -415,26 +415,26 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.gspb.Value = eu
                                     DialogWithProgressBar2.BringToFront()
                                     glast += 1
-                                    gene.aju = glast
-                                    gene.ajh = StorageArray2(eu).ajh     'The DB filename
-                                    gene.ajv = StorageArray2(eu).ajv
+                                    gene.RowId = glast
+                                    gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                    gene.EntryKey = StorageArray2(eu).EntryKey
 
-                                    Ayol = mgr.arj(gene)
+                                    Ayol = mgr.AddMappingRow(gene)
                                 Next
 
                                 '====================================================================
                                 'Now Read the items back
-                                Dim Bookrec As cq.ct
+                                Dim Bookrec As ReportStore.ReportHeader
 
-                                sh(Bookrec)
-                                Ayol = mgr.ara(bez, 0, True, Bookrec)
+                                ClearReportInfo(Bookrec)
+                                Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
 
                                 If Ayol = True Then
-                                    Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                    If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                    Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
+                                    If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
 
                                         dgv1.Rows.Clear()
-                                        Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
+                                        Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
 
                                     End If
                                 End If
@@ -452,7 +452,7 @@ Namespace DMThumbs
                                 Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                             End If
 
-                            mgr.arn()
+                            mgr.CloseStore()
 
                             If lvwCacheThumbs.SelectedItems.Count > 0 Then
                                 'clear the selected items list
@@ -463,7 +463,7 @@ Namespace DMThumbs
                                 Next
                                 lvwCacheThumbs.Select()
                             Else
-                                pd()
+                                ShowFileInfo()
                             End If
 
                         Else
@@ -492,7 +492,7 @@ Namespace DMThumbs
                                     My.Application.DoEvents()
                                     Me.Refresh()
 
-                                    bgz = .FileName
+                                    MapDatabasePath = .FileName
 
                                     Dim DeskewImportedFromDBTable As String
                                     DeskewImportedFromDBTable = My.Computer.FileSystem.SpecialDirectories.Temp
@@ -515,7 +515,7 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.btnCancel.Enabled = True
                                     DialogWithProgressBar2.Show()
 
-                                    Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                                    Ayol = AppGlobals.CopyFileWithProgress(MapDatabasePath, DeskewImportedFromDBTable, DialogWithProgressBar2)
                                     If Ayol = False Then
                                         If DialogWithProgressBar2.CancelledOp = True Then
                                             'delete the file here FYI
@@ -540,10 +540,10 @@ Namespace DMThumbs
                                     Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                                     Dim objArray() As String   '  OF CLASS h
-                                    If bfb = x.lk Then
-                                        objArray = vx(True, DialogWithProgressBar2)
+                                    If FileKind = OpenFileKind.CacheIndex Then
+                                        objArray = GetEntryHashes(True, DialogWithProgressBar2)
 
-                                    ElseIf bfb = x.lp Or bfb = x.lq Then
+                                    ElseIf FileKind = OpenFileKind.ThumbsDb Or FileKind = OpenFileKind.OtherSizeCache Then
                                         TS1.btn2Map.Enabled = False
                                         TS1.btn2Map.Visible = False
                                         TS1.btn2Sep.Visible = False
@@ -557,7 +557,7 @@ Namespace DMThumbs
 
                                         Exit Sub
                                     Else
-                                        objArray = vx(False, DialogWithProgressBar2)
+                                        objArray = GetEntryHashes(False, DialogWithProgressBar2)
 
                                     End If
 
@@ -680,14 +680,14 @@ Namespace DMThumbs
                                         End Try
                                     End If
 
-                                    Dim StorageArray2(DBFilename.Length - 1) As cq.cv        'My storage array -- containing the relevant components
+                                    Dim StorageArray2(DBFilename.Length - 1) As ReportStore.MappingRow        'My storage array -- containing the relevant components
                                     Dim indx As Integer = 0
                                     For hx As Integer = 0 To objArray.Length - 1
                                         If DBFilename(hx) = Nothing Then
                                             'Shorten the list by not adding it
                                         Else
-                                            StorageArray2(indx).ajh = DBFilename(hx)
-                                            StorageArray2(indx).ajv = objArray(hx)
+                                            StorageArray2(indx).MappedFileName = DBFilename(hx)
+                                            StorageArray2(indx).EntryKey = objArray(hx)
 
                                             'array value assignments
                                             indx = indx + 1
@@ -705,36 +705,36 @@ Namespace DMThumbs
                                     End If
 
                                     'Open up the database for reading and writing
-                                    dbn = om()
-                                    dbn = sa(dbn)
-                                    mgr = New cq
+                                    dbn = GetReversedStoreKey()
+                                    dbn = ReverseString(dbn)
+                                    mgr = New ReportStore
 
-                                    Ayol = mgr.arl(dbn)
+                                    Ayol = mgr.OpenStore(dbn)
                                     If Ayol = False Then
                                         'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                        If mgr.InternalError = cq.cs.ais Then
-                                            Ayol = mgr.aqk(dbn)
+                                        If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
+                                            Ayol = mgr.CreateStore(dbn)
                                             If Ayol = False Then
                                                 AppGlobals.ShowGenericError()
-                                                ol()
-                                                bgo = False
+                                                ClearReportsTab()
+                                                ReportStoreAvailable = False
                                                 DialogWithProgressBar2.Close()
                                                 DialogWithProgressBar2.Dispose()
                                                 Exit Sub
                                             End If
-                                            Ayol = mgr.arl(dbn)
+                                            Ayol = mgr.OpenStore(dbn)
                                             If Ayol = False Then
                                                 AppGlobals.ShowGenericError()
-                                                ol()
-                                                bgo = False
+                                                ClearReportsTab()
+                                                ReportStoreAvailable = False
                                                 DialogWithProgressBar2.Close()
                                                 DialogWithProgressBar2.Dispose()
                                                 Exit Sub
                                             End If
                                         Else
                                             AppGlobals.ShowGenericError()
-                                            ol()
-                                            bgo = False
+                                            ClearReportsTab()
+                                            ReportStoreAvailable = False
                                             DialogWithProgressBar2.Close()
                                             DialogWithProgressBar2.Dispose()
                                             Exit Sub
@@ -744,15 +744,15 @@ Namespace DMThumbs
                                     '#########################################################################################
                                     Dim glast As Integer
 
-                                    glast = mgr.aqp()
+                                    glast = mgr.GetLastMappingHeaderId()
                                     If glast < 0 Then
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Try
-                                            mgr.arn()
+                                            mgr.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -760,21 +760,21 @@ Namespace DMThumbs
                                     End If
                                     glast += 1
 
-                                    structG.ajr = Now
-                                    structG.ajs = structG.ajr.ToOADate()
-                                    structG.ajq = glast
-                                    structG.ajt = indx       'write the number of documents processed as an item count.
-                                    structG.aji = bez
-                                    Ayol = mgr.ark(structG)
+                                    structG.MapDate = Now
+                                    structG.MapOADate = structG.MapDate.ToOADate()
+                                    structG.HeaderId = glast
+                                    structG.EntryCount = indx       'write the number of documents processed as an item count.
+                                    structG.CacheFileHash = CurrentFileHash
+                                    Ayol = mgr.AddMappingHeader(structG)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
 
                                         Try
-                                            mgr.arn()
+                                            mgr.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -782,19 +782,19 @@ Namespace DMThumbs
                                     End If
 
                                     If indx > 0 Then
-                                        Dim gene As cq.cv
+                                        Dim gene As ReportStore.MappingRow
 
-                                        gene.ajq = structG.ajq       'from the generals entry
+                                        gene.ParentHeaderId = structG.HeaderId       'from the generals entry
 
-                                        glast = mgr.aqr()
+                                        glast = mgr.GetLastMappingRowId()
                                         If glast < 0 Then
                                             AppGlobals.ShowGenericError()
-                                            ol()
-                                            bgo = False
+                                            ClearReportsTab()
+                                            ReportStoreAvailable = False
                                             DialogWithProgressBar2.Close()
                                             DialogWithProgressBar2.Dispose()
                                             Try
-                                                mgr.arn()
+                                                mgr.CloseStore()
                                             Catch ex As Exception
 
                                             End Try
@@ -812,26 +812,26 @@ Namespace DMThumbs
                                             DialogWithProgressBar2.gspb.Value = eu
                                             DialogWithProgressBar2.BringToFront()
                                             glast += 1
-                                            gene.aju = glast
-                                            gene.ajh = StorageArray2(eu).ajh     'The DB filename
-                                            gene.ajv = StorageArray2(eu).ajv
+                                            gene.RowId = glast
+                                            gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                            gene.EntryKey = StorageArray2(eu).EntryKey
 
-                                            Ayol = mgr.arj(gene)
+                                            Ayol = mgr.AddMappingRow(gene)
                                         Next
 
                                         '====================================================================
                                         'Now Read the items back
-                                        Dim Bookrec As cq.ct
+                                        Dim Bookrec As ReportStore.ReportHeader
 
-                                        sh(Bookrec)
-                                        Ayol = mgr.ara(bez, 0, True, Bookrec)
+                                        ClearReportInfo(Bookrec)
+                                        Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
 
                                         If Ayol = True Then
-                                            Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                            If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                            Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
+                                            If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
 
                                                 dgv1.Rows.Clear()
-                                                Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
+                                                Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
 
                                             End If
                                         End If
@@ -849,7 +849,7 @@ Namespace DMThumbs
                                         Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                     End If
 
-                                    mgr.arn()
+                                    mgr.CloseStore()
 
                                 End If
 
@@ -865,7 +865,7 @@ Namespace DMThumbs
                             Next
                             lvwCacheThumbs.Select()
                         Else
-                            pd()
+                            ShowFileInfo()
                         End If
 
                     Else
@@ -894,7 +894,7 @@ Namespace DMThumbs
                                 My.Application.DoEvents()
                                 Me.Refresh()
 
-                                bgz = .FileName
+                                MapDatabasePath = .FileName
 
                                 Dim DeskewImportedFromDBTable As String
                                 DeskewImportedFromDBTable = My.Computer.FileSystem.SpecialDirectories.Temp
@@ -917,7 +917,7 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.btnCancel.Enabled = True
                                 DialogWithProgressBar2.Show()
 
-                                Ayol = AppGlobals.CopyFileWithProgress(bgz, DeskewImportedFromDBTable, DialogWithProgressBar2)
+                                Ayol = AppGlobals.CopyFileWithProgress(MapDatabasePath, DeskewImportedFromDBTable, DialogWithProgressBar2)
                                 If Ayol = False Then
                                     If DialogWithProgressBar2.CancelledOp = True Then
                                         'delete the file here FYI
@@ -942,10 +942,10 @@ Namespace DMThumbs
                                 Dim gfrm As SearchIndexReader = New SearchIndexReader
 
                                 Dim objArray() As String   '  OF CLASS h
-                                If bfb = x.lk Then
-                                    objArray = vx(True, DialogWithProgressBar2)
+                                If FileKind = OpenFileKind.CacheIndex Then
+                                    objArray = GetEntryHashes(True, DialogWithProgressBar2)
 
-                                ElseIf bfb = x.lp Or bfb = x.lq Then
+                                ElseIf FileKind = OpenFileKind.ThumbsDb Or FileKind = OpenFileKind.OtherSizeCache Then
                                     TS1.btn2Map.Enabled = False
                                     TS1.btn2Map.Visible = False
                                     TS1.btn2Sep.Visible = False
@@ -959,7 +959,7 @@ Namespace DMThumbs
 
                                     Exit Sub
                                 Else
-                                    objArray = vx(False, DialogWithProgressBar2)
+                                    objArray = GetEntryHashes(False, DialogWithProgressBar2)
 
                                 End If
 
@@ -1082,14 +1082,14 @@ Namespace DMThumbs
                                     End Try
                                 End If
 
-                                Dim StorageArray2(DBFilename.Length - 1) As cq.cv        'My storage array -- containing the relevant components
+                                Dim StorageArray2(DBFilename.Length - 1) As ReportStore.MappingRow        'My storage array -- containing the relevant components
                                 Dim indx As Integer = 0
                                 For hx As Integer = 0 To objArray.Length - 1
                                     If DBFilename(hx) = Nothing Then
                                         'Shorten the list by not adding it
                                     Else
-                                        StorageArray2(indx).ajh = DBFilename(hx)
-                                        StorageArray2(indx).ajv = objArray(hx)
+                                        StorageArray2(indx).MappedFileName = DBFilename(hx)
+                                        StorageArray2(indx).EntryKey = objArray(hx)
 
                                         'array value assignments
                                         indx = indx + 1
@@ -1107,36 +1107,36 @@ Namespace DMThumbs
                                 End If
 
                                 'Open up the database for reading and writing
-                                dbn = om()
-                                dbn = sa(dbn)
-                                mgr = New cq
+                                dbn = GetReversedStoreKey()
+                                dbn = ReverseString(dbn)
+                                mgr = New ReportStore
 
-                                Ayol = mgr.arl(dbn)
+                                Ayol = mgr.OpenStore(dbn)
                                 If Ayol = False Then
                                     'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                    If mgr.InternalError = cq.cs.ais Then
-                                        Ayol = mgr.aqk(dbn)
+                                    If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
+                                        Ayol = mgr.CreateStore(dbn)
                                         If Ayol = False Then
                                             AppGlobals.ShowGenericError()
-                                            ol()
-                                            bgo = False
+                                            ClearReportsTab()
+                                            ReportStoreAvailable = False
                                             DialogWithProgressBar2.Close()
                                             DialogWithProgressBar2.Dispose()
                                             Exit Sub
                                         End If
-                                        Ayol = mgr.arl(dbn)
+                                        Ayol = mgr.OpenStore(dbn)
                                         If Ayol = False Then
                                             AppGlobals.ShowGenericError()
-                                            ol()
-                                            bgo = False
+                                            ClearReportsTab()
+                                            ReportStoreAvailable = False
                                             DialogWithProgressBar2.Close()
                                             DialogWithProgressBar2.Dispose()
                                             Exit Sub
                                         End If
                                     Else
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Exit Sub
@@ -1146,15 +1146,15 @@ Namespace DMThumbs
                                 '#########################################################################################
                                 Dim glast As Integer
 
-                                glast = mgr.aqp()
+                                glast = mgr.GetLastMappingHeaderId()
                                 If glast < 0 Then
                                     AppGlobals.ShowGenericError()
-                                    ol()
-                                    bgo = False
+                                    ClearReportsTab()
+                                    ReportStoreAvailable = False
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
                                     Try
-                                        mgr.arn()
+                                        mgr.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -1162,21 +1162,21 @@ Namespace DMThumbs
                                 End If
                                 glast += 1
 
-                                structG.ajr = Now
-                                structG.ajs = structG.ajr.ToOADate()
-                                structG.ajq = glast
-                                structG.ajt = indx       'write the number of documents processed as an item count.
-                                structG.aji = bez
-                                Ayol = mgr.ark(structG)
+                                structG.MapDate = Now
+                                structG.MapOADate = structG.MapDate.ToOADate()
+                                structG.HeaderId = glast
+                                structG.EntryCount = indx       'write the number of documents processed as an item count.
+                                structG.CacheFileHash = CurrentFileHash
+                                Ayol = mgr.AddMappingHeader(structG)
                                 If Ayol = False Then
                                     AppGlobals.ShowGenericError()
-                                    ol()
-                                    bgo = False
+                                    ClearReportsTab()
+                                    ReportStoreAvailable = False
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
 
                                     Try
-                                        mgr.arn()
+                                        mgr.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -1184,19 +1184,19 @@ Namespace DMThumbs
                                 End If
 
                                 If indx > 0 Then
-                                    Dim gene As cq.cv
+                                    Dim gene As ReportStore.MappingRow
 
-                                    gene.ajq = structG.ajq       'from the generals entry
+                                    gene.ParentHeaderId = structG.HeaderId       'from the generals entry
 
-                                    glast = mgr.aqr()
+                                    glast = mgr.GetLastMappingRowId()
                                     If glast < 0 Then
                                         AppGlobals.ShowGenericError()
-                                        ol()
-                                        bgo = False
+                                        ClearReportsTab()
+                                        ReportStoreAvailable = False
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Try
-                                            mgr.arn()
+                                            mgr.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -1214,26 +1214,26 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.gspb.Value = eu
                                         DialogWithProgressBar2.BringToFront()
                                         glast += 1
-                                        gene.aju = glast
-                                        gene.ajh = StorageArray2(eu).ajh     'The DB filename
-                                        gene.ajv = StorageArray2(eu).ajv
+                                        gene.RowId = glast
+                                        gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                        gene.EntryKey = StorageArray2(eu).EntryKey
 
-                                        Ayol = mgr.arj(gene)
+                                        Ayol = mgr.AddMappingRow(gene)
                                     Next
 
                                     '====================================================================
                                     'Now Read the items back
-                                    Dim Bookrec As cq.ct
+                                    Dim Bookrec As ReportStore.ReportHeader
 
-                                    sh(Bookrec)
-                                    Ayol = mgr.ara(bez, 0, True, Bookrec)
+                                    ClearReportInfo(Bookrec)
+                                    Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
 
                                     If Ayol = True Then
-                                        Ayol = mgr.arp(Bookrec, structG.ajq, StorageArray2)
-                                        If AppGlobals.ActiveReport.aiy = Bookrec.aiy Then     'searching for the procedure.ini book type code.
+                                        Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
+                                        If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
 
                                             dgv1.Rows.Clear()
-                                            Ayol = mgr.aqv(Bookrec.aiy, False, dgv1)
+                                            Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
 
                                         End If
                                     End If
@@ -1251,7 +1251,7 @@ Namespace DMThumbs
                                     Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                 End If
 
-                                mgr.arn()
+                                mgr.CloseStore()
 
                             End If
 
@@ -1267,7 +1267,7 @@ Namespace DMThumbs
                         Next
                         lvwCacheThumbs.Select()
                     Else
-                        pd()
+                        ShowFileInfo()
                     End If
 
                 End If

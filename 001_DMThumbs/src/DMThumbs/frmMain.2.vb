@@ -52,7 +52,7 @@ Partial Public Class frmMain
             End If
         End If
         ' Kill Temp files from creation of this thumbnail sheet
-        Call tj()
+        Call StoreSettings()
         Dim sTempName As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\" & "gstpr"
         For cNum = 1 To 200
             strFileNameNum = cNum

@@ -18,21 +18,21 @@ Partial Public Class frmMain
 
     Private bgd As Boolean
 
-    Private bgo As Boolean
+    Private ReportStoreAvailable As Boolean
     Private bgp As Boolean
     Private bgq As Boolean
     Private bgr As String
-    Private bgw As Integer
-    Private bgx As Integer
+    Private LastFormWidth As Integer
+    Private LastFormHeight As Integer
 
-    Private Sub oi(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '*
         ' Handles frmMain.Load
         ' Purpose: Initialise procedure for program's main form
         '*
         Dim arg As String
 
-        Dim thHashCheck As New Thread(AddressOf ok)
+        Dim thHashCheck As New Thread(AddressOf LoadReportsInBackground)
 
         ' Set program icon bitmap
         MyBase.Icon = My.Resources.cube32h
@@ -58,7 +58,7 @@ Partial Public Class frmMain
         Me.lblPicThumb.Text = AppGlobals.DecodeText("")
         Me.lblThumbPreview.Text = AppGlobals.DecodeText("")
         ' Update Colour scheme
-        ti()
+        RestoreSettings()
         If AppGlobals.UseCustomDialogs = False Then
             Me.lblThumbPreview.BackColor = Color.FromArgb(229, 240, 255)
             TS1.ColorScheme = GSToolStrip.ColorSchemes.Blue
@@ -76,7 +76,7 @@ Partial Public Class frmMain
             Me.dgv1.RowsDefaultCellStyle.SelectionForeColor = Color.FromArgb(15, 100, 100)
             Me.txtLastPath.BackColor = Color.FromArgb(229, 255, 240)
             Me.txtLastSavePath.BackColor = Color.FromArgb(229, 255, 240)
-            py()
+            UpdateFonts()
         End If
 
         ' Initialise file progress bar
@@ -97,11 +97,11 @@ Partial Public Class frmMain
 
         ' Initialise thumbnail page display size (max thumbnails on page)
         AppGlobals.ItemsPerPage = 15
-        pi()
-        [on]()
+        InitDetailColumns()
+        InitializeReportControls()
         ' Select the first program tab
         Me.TabPage1.Select()
-        qf()
+        ClearState()
 
         If AppGlobals.vj = True Then Return
 
@@ -121,8 +121,8 @@ Partial Public Class frmMain
         Next
 
         ' Store document view initial size for later comparison 
-        bgw = Me.Width
-        bgx = Me.Height
+        LastFormWidth = Me.Width
+        LastFormHeight = Me.Height
 
         If AppGlobals.UseCustomDialogs = True Then
             If AppGlobals.CacheCopyEnabled = True Then
@@ -146,7 +146,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub oj(ByVal reports() As cq.cw)
+    Private Sub AddReportsToList(ByVal reports() As ReportStore.ReportListItem)
         '*
         ' Subroutine oj
         ' Purpose: Adds the given reports to the Reports listview
@@ -157,11 +157,11 @@ Partial Public Class frmMain
         Try
 
             For i = 0 To reports.Length - 1
-                Dim itm As New ListViewItem(reports(i).aja.ToShortDateString)
-                itm.SubItems.Add(reports(i).ajc)
-                itm.SubItems.Add(reports(i).ajb)
-                itm.SubItems.Add(CStr(reports(i).ajn))
-                itm.Tag = reports(i).aiy      ' Store report key value
+                Dim itm As New ListViewItem(reports(i).ItemDate.ToShortDateString)
+                itm.SubItems.Add(reports(i).ItemSubject)
+                itm.SubItems.Add(reports(i).ItemPreparedBy)
+                itm.SubItems.Add(CStr(reports(i).ItemThumbCount))
+                itm.Tag = reports(i).ItemId      ' Store report key value
                 lvwReports.Items.Add(itm)
             Next
         Catch
@@ -169,26 +169,26 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub ok()
+    Private Sub LoadReportsInBackground()
         ' Purpose: Background thread that may import thumbnails from an earlier database and then loads the list of reports
 
-        Dim asr() As cq.cw
+        Dim asr() As ReportStore.ReportListItem
         Dim lngReportNewKey As Integer
         Dim LastPageNo As Integer
         Dim prr As Boolean
         Dim RegistryKey_Name_Page As Microsoft.Win32.RegistryKey
 
-        Dim hi1 As New cq
+        Dim hi1 As New ReportStore
 
         prr = False
         Dim RegistryKey_Name_Thumbs As Microsoft.Win32.RegistryKey
         Dim KeyName As String
 
         ' Get document path for current user
-        Dim documentsPath As String = om()
-        documentsPath = sa(documentsPath)
+        Dim documentsPath As String = GetReversedStoreKey()
+        documentsPath = ReverseString(documentsPath)
 
-        bgo = True
+        ReportStoreAvailable = True
 
         '-------------------------------------------------------------------------
         ' Check registry value indicating whether to check for a thumbnail import
@@ -236,14 +236,14 @@ Partial Public Class frmMain
 
                 If ghi = True And checkImport = True Then
 
-                    Dim dbTemp As New cq
+                    Dim dbTemp As New ReportStore
                     ' Retrieve the current user's documents folder path and store in variable
-                    documentsPath = om()
-                    documentsPath = sa(documentsPath)
-                    prr = dbTemp.arm(tempFileName_DBTransit, documentsPath)
+                    documentsPath = GetReversedStoreKey()
+                    documentsPath = ReverseString(documentsPath)
+                    prr = dbTemp.OpenStoreFile(tempFileName_DBTransit, documentsPath)
                     If prr = True Then
                         ' Get the no of thumbnails stored in this database
-                        Dim thCount As Integer = dbTemp.aqo()
+                        Dim thCount As Integer = dbTemp.GetLastReportId()
                         If thCount > 0 Then
 
                             Dim performImportTranit As Boolean = False, cancelImportTransit As Boolean = False
@@ -273,15 +273,15 @@ Partial Public Class frmMain
 
                                 ' If the reports database does not exist, then create it
                                 If My.Computer.FileSystem.FileExists(KeyName) = False Then
-                                    prr = hi1.aqk(documentsPath)
+                                    prr = hi1.CreateStore(documentsPath)
                                     If prr = False Then
                                         ' Failed to create new Reports database
                                         transitConversionOK = False
                                     Else
                                         transitConversionOK = True
 
-                                        prr = hi1.arl(documentsPath)
-                                        lngReportNewKey = hi1.aqo() + 1
+                                        prr = hi1.OpenStore(documentsPath)
+                                        lngReportNewKey = hi1.GetLastReportId() + 1
                                         If prr = False Then
                                             ' Failed to connect to the new Reports database
                                             transitConversionOK = False
@@ -291,12 +291,12 @@ Partial Public Class frmMain
                                 Else
                                     transitConversionOK = True
                                     ' Attempt to connect to the Reports database
-                                    prr = hi1.arl(documentsPath)
+                                    prr = hi1.OpenStore(documentsPath)
                                     If prr = False Then
                                         transitConversionOK = False
                                     Else
                                         ' Database is now open for connection
-                                        lngReportNewKey = hi1.aqo() + 1
+                                        lngReportNewKey = hi1.GetLastReportId() + 1
                                     End If
 
                                 End If
@@ -304,7 +304,7 @@ Partial Public Class frmMain
                                 If transitConversionOK = True Then
                                     Dim thcounter As Integer
                                     Dim maxCount As Integer = thCount
-                                    Dim rp As New cq.ct
+                                    Dim rp As New ReportStore.ReportHeader
                                     Dim lastRecordNo As Integer
                                     Dim progressForm As New ProgressDialog()
 
@@ -324,46 +324,46 @@ Partial Public Class frmMain
                                             progressForm.BringToFront()
                                             progressForm.Refresh()
 
-                                            sh(rp)
-                                            prr = dbTemp.arc(thcounter, True, rp)
+                                            ClearReportInfo(rp)
+                                            prr = dbTemp.GetReportAt(thcounter, True, rp)
                                             ' Store the retrieved record in the current database with a new key value
                                             If prr = True Then
-                                                Dim oldKey As Integer = rp.aiy
-                                                rp.aiy = lngReportNewKey
-                                                prr = hi1.arh(rp)
+                                                Dim oldKey As Integer = rp.Id
+                                                rp.Id = lngReportNewKey
+                                                prr = hi1.AddReport(rp)
                                                 If prr = True Then
                                                     lngReportNewKey += 1
 
                                                     ' Retrieve the thumbnail keys associated with the record
                                                     Dim arrThumbKeyHost(0) As Integer
-                                                    prr = dbTemp.aqu(oldKey, arrThumbKeyHost)
+                                                    prr = dbTemp.GetReportThumbIds(oldKey, arrThumbKeyHost)
                                                     If prr = True Then
-                                                        Dim xrf As New cq.cx
+                                                        Dim xrf As New ReportStore.cx
                                                         Dim tk As String
                                                         Dim tempFilePath As String
                                                         Dim tempCopyToPath As String
 
                                                         For lastRecordNo = 0 To arrThumbKeyHost.Length - 1
-                                                            si(xrf)
+                                                            ClearThumbInfo(xrf)
                                                             If arrThumbKeyHost(lastRecordNo) > 0 Then
                                                                 tk = ""
-                                                                prr = dbTemp.aqx(arrThumbKeyHost(lastRecordNo), rp.ajo, True, xrf)
+                                                                prr = dbTemp.GetReportThumb(arrThumbKeyHost(lastRecordNo), rp.ThumbsInStore, True, xrf)
 
                                                                 If prr = True Then
                                                                     Dim performIfFileThumbsCopy As Boolean = False
                                                                     tempFilePath = ""
                                                                     tempCopyToPath = ""
-                                                                    If rp.ajo = False AndAlso xrf.akf <> "" Then
-                                                                        tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & xrf.akf
+                                                                    If rp.ThumbsInStore = False AndAlso xrf.ImageFileName <> "" Then
+                                                                        tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & xrf.ImageFileName
                                                                         If My.Computer.FileSystem.FileExists(tempFilePath) = True Then
                                                                             performIfFileThumbsCopy = True
                                                                         End If
                                                                     End If
-                                                                    xrf.ajx = rp.aiy
+                                                                    xrf.OwnerReportId = rp.Id
                                                                     ' Save the retrieved thumbnail in the new database
-                                                                    prr = hi1.aqs(xrf, rp)
+                                                                    prr = hi1.AddThumbToReport(xrf, rp)
                                                                     If performIfFileThumbsCopy = True Then
-                                                                        tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & xrf.akf
+                                                                        tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & xrf.ImageFileName
                                                                         If My.Computer.FileSystem.DirectoryExists(AppGlobals.AppDataFolder & "\Thumbs") = False Then
                                                                             My.Computer.FileSystem.CreateDirectory(AppGlobals.AppDataFolder & "\Thumbs")
                                                                             My.Application.DoEvents()
@@ -388,9 +388,9 @@ Partial Public Class frmMain
                                         progressForm.Dispose()
 
                                         ' Flush the new reports
-                                        hi1.arn()
+                                        hi1.CloseStore()
                                         ' Instantiate a new DB instance
-                                        hi1 = New cq
+                                        hi1 = New ReportStore
                                     Catch
                                         Try
                                             progressForm.Close()
@@ -398,9 +398,9 @@ Partial Public Class frmMain
                                         Catch ex As Exception
                                         End Try
 
-                                        hi1.arn()
+                                        hi1.CloseStore()
                                         ' Instantiate a new DB instance
-                                        hi1 = New cq
+                                        hi1 = New ReportStore
                                         AppGlobals.ShowGenericError()
                                     End Try
                                 End If
@@ -413,7 +413,7 @@ Partial Public Class frmMain
                         End If
 
                         ' Flush database just connected to 
-                        dbTemp.arn()
+                        dbTemp.CloseStore()
                     End If
 
                 End If
@@ -437,11 +437,11 @@ Partial Public Class frmMain
             My.Application.DoEvents()
 
             ' Create the reports database
-            prr = hi1.aqk(documentsPath)
+            prr = hi1.CreateStore(documentsPath)
             If prr = False Then
-                bgo = False
-                ol()
-                If hi1.InternalError = cq.cs.air Then
+                ReportStoreAvailable = False
+                ClearReportsTab()
+                If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
                     AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                 Else
                     AppGlobals.ShowGenericError()
@@ -453,11 +453,11 @@ Partial Public Class frmMain
             bgd = True
 
             ' Attempt to create a connection to the reports table
-            prr = hi1.arl(documentsPath)
+            prr = hi1.OpenStore(documentsPath)
             If prr = False Then
-                bgo = False
-                ol()
-                If hi1.InternalError = cq.cs.air Then
+                ReportStoreAvailable = False
+                ClearReportsTab()
+                If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
                     Try
                         AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Catch
@@ -467,21 +467,21 @@ Partial Public Class frmMain
                     AppGlobals.ShowGenericError()
                 End If
             Else
-                prr = hi1.aqt(asr)
+                prr = hi1.GetReportList(asr)
                 If prr = False Then
-                    bgo = False
-                    ol()
-                    If hi1.InternalError = cq.cs.air Then
+                    ReportStoreAvailable = False
+                    ClearReportsTab()
+                    If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
                         AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Else
                         AppGlobals.ShowGenericError()
                     End If
                 ElseIf asr IsNot Nothing AndAlso asr.Length <> 0 Then
                     If Me.lvwReports.InvokeRequired Then
-                        Dim updater As New ReportsCallback(AddressOf oj)
+                        Dim updater As New ReportsCallback(AddressOf AddReportsToList)
                         Me.lvwReports.Invoke(updater, New Object() {asr})
                     Else
-                        oj(asr)
+                        AddReportsToList(asr)
                     End If
                 End If
             End If
@@ -496,24 +496,24 @@ Partial Public Class frmMain
         End If
 
 
-        If hi1.IsOpen = True Then hi1.arn()
+        If hi1.IsOpen = True Then hi1.CloseStore()
         hi1 = Nothing
 
         If Me.lvwReports.InvokeRequired Then
-            Dim e1 As New VoidCallback(AddressOf sj)
+            Dim e1 As New VoidCallback(AddressOf UpdateReportButtons)
             Me.lvwReports.Invoke(e1)
         Else
-            sj()
+            UpdateReportButtons()
         End If
 
         bgd = False
 
     End Sub
-    Private Sub ol()
+    Private Sub ClearReportsTab()
         ' Subroutine Name: ol
         ' Purpose: Clears the list of reports and the report details
         '*
-        If Not My.Application.IsWindowThread() Then My.Application.InvokeOnWindow(New MethodInvoker(AddressOf ol)) : Exit Sub
+        If Not My.Application.IsWindowThread() Then My.Application.InvokeOnWindow(New MethodInvoker(AddressOf ClearReportsTab)) : Exit Sub
         Me.btnCreateReport.Enabled = False
         Me.btnDeleteReport.Enabled = False
         Me.btnUpdateReport.Enabled = False
@@ -538,11 +538,11 @@ Partial Public Class frmMain
         txtPrefRef2.Text = ""
 
     End Sub
-    Friend Function om() As String
+    Friend Function GetReversedStoreKey() As String
         Return AppGlobals.DecodeText("")
     End Function
 
-    Private Sub [on]()
+    Private Sub InitializeReportControls()
         Dim i As Integer
 
         ' Reports listview columns
@@ -571,11 +571,11 @@ Partial Public Class frmMain
             Me.dgv1.Columns(i).ReadOnly = True
         Next
 
-        sg()
-        sj()
+        ResetReportFields()
+        UpdateReportButtons()
 
     End Sub
-    Private Sub oo(ByVal pageNo As Integer)
+    Private Sub ShowPage(ByVal pageNo As Integer)
 
         '*
         ' Subroutine oo
@@ -583,46 +583,46 @@ Partial Public Class frmMain
         '*
         Dim prr As Boolean
 
-        If bfa And bfb = x.lk Then
-            prr = po(pageNo)
+        If IsThumbCacheFile And FileKind = OpenFileKind.CacheIndex Then
+            prr = LoadIndexPage(pageNo)
             If prr = False Then
                 AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
-                qf()
+                ClearState()
                 Return
             Else
                 AppGlobals.CurrentPage = pageNo
-                op()
-                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & " of " & bfn
+                UpdatePagingButtons()
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & " of " & IndexPageCount
             End If
-        ElseIf bfa Then
-            prr = pm(pageNo)
+        ElseIf IsThumbCacheFile Then
+            prr = LoadSizeCachePage(pageNo)
             If prr = False Then
                 AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
-                qf()
+                ClearState()
                 Return
             Else
                 AppGlobals.CurrentPage = pageNo
                 ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
-                op()
-                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & bfo
+                UpdatePagingButtons()
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & SizeCachePageCount
             End If
         Else
-            prr = pn(pageNo)
+            prr = LoadThumbsDbPage(pageNo)
             If prr = False Then
                 AppGlobals.ShowError(AppGlobals.DecodeText("'<:H<SP;NW>LZESTRV`RVIMSYShbWUlbT[Zqf^tncqj`r."), "RENRITIA Thumbs", Me.Handle, AppGlobals.DecodeText(""))
-                qf()
+                ClearState()
                 Return
             Else
                 AppGlobals.CurrentPage = pageNo
                 ' Enable/disable next and previous buttons depending on current page in relation to total no of pages
-                op()
-                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & bfp
+                UpdatePagingButtons()
+                lblPage.Text = AppGlobals.DecodeText("Wipo+F-") & pageNo & AppGlobals.DecodeText("$tl'") & ThumbsDbPageCount
             End If
         End If
 
         If AppGlobals.SelectedItemIndex = -1 Then
-            qd()
-            pe()
+            ResetViewer()
+            DeselectThumbnails()
         Else
             Dim newFinish As Integer
             Dim tempindex As Integer
@@ -640,28 +640,28 @@ Partial Public Class frmMain
                 Return
             Else
                 AppGlobals.SelectedItemIndex = -1
-                qd()
-                pe()
+                ResetViewer()
+                DeselectThumbnails()
             End If
         End If
     End Sub
 
-    Private Sub op()
+    Private Sub UpdatePagingButtons()
         ' Disables and enables the Go next and Go previous page depending on user's current position in
         ' the document's thumbnail pages
 
-        If bfa And bfb = x.lk Then
+        If IsThumbCacheFile And FileKind = OpenFileKind.CacheIndex Then
             If lvwCacheThumbs.Items.Count > 0 Then
                 If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
-                    If bfn > 1 Then
+                    If IndexPageCount > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
                 ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfn > AppGlobals.CurrentPage Then
+                    If IndexPageCount > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
@@ -674,18 +674,18 @@ Partial Public Class frmMain
                 btnPreviousPage.Enabled = False
                 btnNextPage.Enabled = False
             End If
-        ElseIf bfa Then
+        ElseIf IsThumbCacheFile Then
             If lvwCacheThumbs.Items.Count > 0 Then
                 If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
-                    If bfo > 1 Then
+                    If SizeCachePageCount > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
                 ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfo > AppGlobals.CurrentPage Then
+                    If SizeCachePageCount > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
@@ -702,14 +702,14 @@ Partial Public Class frmMain
             If lvwCacheThumbs.Items.Count > 0 Then
                 If AppGlobals.CurrentPage = 1 Then
                     btnPreviousPage.Enabled = False
-                    If bfp > 1 Then
+                    If ThumbsDbPageCount > 1 Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False
                     End If
                 ElseIf AppGlobals.CurrentPage > 1 Then
                     btnPreviousPage.Enabled = True
-                    If bfp > AppGlobals.CurrentPage Then
+                    If ThumbsDbPageCount > AppGlobals.CurrentPage Then
                         btnNextPage.Enabled = True
                     Else
                         btnNextPage.Enabled = False

@@ -9,24 +9,24 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
 
-    Private bfc As Integer
-    Private bfd() As IndexRecord
-    Private bfe As Integer
-    Private bfh() As ThumbsDbRow
-    Private bfi As Integer
-    Private bfj As Boolean
-    Private bfk As Boolean
-    Private bfl As Boolean
-    Private bfm As Boolean
-    Friend bfr As Boolean
-    Private bfs As Boolean
-    Private bft As Date
+    Private IndexReadPosition As Integer
+    Private IndexRecords() As IndexRecord
+    Private IndexEntryCount As Integer
+    Private ThumbsDbRows() As ThumbsDbRow
+    Private ThumbsDbEntryCount As Integer
+    Private HasThumbs32File As Boolean
+    Private HasThumbs96File As Boolean
+    Private HasThumbs256File As Boolean
+    Private HasThumbs1024File As Boolean
+    Friend EntriesNumberedInTens As Boolean
+    Private EntriesRenumbered As Boolean
+    Private RootModifiedTime As Date
     Private bgc As Boolean
-    Private bgm As Boolean
+    Private IndexLoadDeclined As Boolean
     Private bgt As Integer
 
 #Region "Index"
-    Private Sub oy()
+    Private Sub LoadThumbsDbFile()
 
         bgt = 0
         bgu = 0
@@ -40,30 +40,30 @@ Partial Public Class frmMain
         ReDim AppGlobals.DirectoryEntries(0)
 
         Dim showProgress As Boolean
-        If bey.Length >= 512000 Then
+        If CurrentFileStream.Length >= 512000 Then
             showProgress = True
             lblLoadIndex.Text = AppGlobals.DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
-            Me.qg(1)
+            Me.PlaceProgressBar(1)
             PB1.Value = 0
             PB1.Visible = True
             lblLoadIndex.Refresh()
             PB1.Refresh()
         End If
 
-        ok = AppGlobals.ReadHeader(bey)
+        ok = AppGlobals.ReadHeader(CurrentFileStream)
         If ok = False Then
             AppGlobals.ShowError(AppGlobals.DecodeText(".CAOCZWBU^ESaLZ[Y]gY]PTZ`ZoYWkYt`mkjyshf""imqk'pnkoq$<"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-            Me.qf()
+            Me.ClearState()
             Exit Sub
         End If
 
-        headerOk = AppGlobals.ReadAllocationTable(bey)
+        headerOk = AppGlobals.ReadAllocationTable(CurrentFileStream)
         If headerOk = False Then
             AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-            Me.qf()
+            Me.ClearState()
             Exit Sub
         End If
 
@@ -72,17 +72,17 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        AppGlobals.ReadExtendedTable(bey)
+        AppGlobals.ReadExtendedTable(CurrentFileStream)
 
         If showProgress = True Then
             PB1.Value = 15
             PB1.Refresh()
         End If
 
-        ok = AppGlobals.ReadMiniAllocationTable(bey)
+        ok = AppGlobals.ReadMiniAllocationTable(CurrentFileStream)
         If ok = False Then
             AppGlobals.ShowError(AppGlobals.DecodeText("6KIWKb_J]fM[iTbcaeoaeX\bhbwqfd Tjrvy&Zml#z#-O !%ut-#**8m ""-'L"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-            Me.qf()
+            Me.ClearState()
             Exit Sub
         End If
 
@@ -91,10 +91,10 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        ok = AppGlobals.ReadDirectoryEntries(bey)
+        ok = AppGlobals.ReadDirectoryEntries(CurrentFileStream)
         If ok = False Then
             AppGlobals.ShowError(AppGlobals.DecodeText(",A?MAXU@S\CQ_JXYW[eW[NRX^Xmg\Zq;ak_^plpx tvuyhz!zn8"), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-            Me.qf()
+            Me.ClearState()
             Exit Sub
         End If
 
@@ -103,15 +103,15 @@ Partial Public Class frmMain
             PB1.Refresh()
         End If
 
-        AppGlobals.ReadCatalog(bey)
+        AppGlobals.ReadCatalog(CurrentFileStream)
 
         If showProgress = True Then
             PB1.Value = 30
             PB1.Refresh()
         End If
 
-        bfi = AppGlobals.DirectoryEntryCount
-        ReDim bfh(63)
+        ThumbsDbEntryCount = AppGlobals.DirectoryEntryCount
+        ReDim ThumbsDbRows(63)
         lvwCacheDetails.BeginUpdate()
 
         Dim index, foundIndex, savedIndex, percent As Integer
@@ -128,8 +128,8 @@ Partial Public Class frmMain
 
         For index = 0 To AppGlobals.DirectoryEntries.Length - 1
 
-            If count > bfh.Length - 1 Then
-                ReDim Preserve bfh(bfh.Length - 1 + 64)
+            If count > ThumbsDbRows.Length - 1 Then
+                ReDim Preserve ThumbsDbRows(ThumbsDbRows.Length - 1 + 64)
             End If
 
             If showProgress = True Then
@@ -145,30 +145,30 @@ Partial Public Class frmMain
             End If
 
             If AppGlobals.DirectoryEntries(index).EntryType <> 5 And Not AppGlobals.DirectoryEntries(index).IsUnused Then
-                bfh(count).StreamStart = AppGlobals.DirectoryEntries(index).StartSector
-                bfh(count).StreamLength = AppGlobals.DirectoryEntries(index).StreamSize
-                bfh(count).CreatedDate = AppGlobals.DirectoryEntries(index).CreatedTime
-                bfh(count).ModifiedDate = AppGlobals.DirectoryEntries(index).ModifiedTime
+                ThumbsDbRows(count).StreamStart = AppGlobals.DirectoryEntries(index).StartSector
+                ThumbsDbRows(count).StreamLength = AppGlobals.DirectoryEntries(index).StreamSize
+                ThumbsDbRows(count).CreatedDate = AppGlobals.DirectoryEntries(index).CreatedTime
+                ThumbsDbRows(count).ModifiedDate = AppGlobals.DirectoryEntries(index).ModifiedTime
 
-                If Not bfs And count < 100 Then
-                    foundIndex = oz(count + 1)
+                If Not EntriesRenumbered And count < 100 Then
+                    foundIndex = FindEntryIndex(count + 1)
                     If foundIndex = -1 Then
                         AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-                        Me.qf()
+                        Me.ClearState()
                         Exit Sub
                     ElseIf foundIndex <> index Then
                         AppGlobals.ShowError(AppGlobals.DecodeText(""), AppGlobals.DecodeText(""), Me.Handle, AppGlobals.DecodeText(""))
-                        Me.qf()
+                        Me.ClearState()
                         Exit Sub
                     End If
                 End If
 
-                savedIndex = pb(count + 1)
+                savedIndex = FindCatalogEntryIndex(count + 1)
                 If savedIndex <> -1 Then
-                    bfh(count).ItemName = AppGlobals.CatalogEntries(savedIndex).ItemFileName
-                    bfh(count).CatalogTime = AppGlobals.CatalogEntries(savedIndex).ItemTime
+                    ThumbsDbRows(count).ItemName = AppGlobals.CatalogEntries(savedIndex).ItemFileName
+                    ThumbsDbRows(count).CatalogTime = AppGlobals.CatalogEntries(savedIndex).ItemTime
                 Else
-                    bfh(count).ItemName = ids(index)
+                    ThumbsDbRows(count).ItemName = ids(index)
                     If ids(index).Contains("_") Then
                         AppGlobals.GetSectorChain(AppGlobals.DirectoryEntries(index).StartSector, False, entries)
                         If Not entries Is Nothing Then
@@ -179,14 +179,14 @@ Partial Public Class frmMain
                                 Dim buffer(25) As Byte
                                 Dim fileDate As Date
                                 Try
-                                    bey.Seek(offset, SeekOrigin.Begin)
-                                    bey.Read(buffer, 0, 25)
+                                    CurrentFileStream.Seek(offset, SeekOrigin.Begin)
+                                    CurrentFileStream.Read(buffer, 0, 25)
                                     If buffer(0) = 24 Then
                                         Dim fileTime As Long = BitConverter.ToInt64(buffer, 16)
                                         fileDate = Date.FromFileTime(fileTime)
                                         If fileDate.Year > 1970 Then
                                             Try
-                                                bfh(count).CatalogTime = fileDate
+                                                ThumbsDbRows(count).CatalogTime = fileDate
                                             Catch
                                             End Try
                                         End If
@@ -200,37 +200,37 @@ Partial Public Class frmMain
 
                 item = New ListViewItem
                 item.Text = CStr(count + 1)
-                item.SubItems.Add(bfh(count).ItemName)
+                item.SubItems.Add(ThumbsDbRows(count).ItemName)
 
-                If bfh(count).CatalogTime.Year > 1970 Then
-                    item.SubItems.Add(bfh(count).CatalogTime.ToShortDateString & Chr(32) & bfh(count).CatalogTime.ToShortTimeString)
+                If ThumbsDbRows(count).CatalogTime.Year > 1970 Then
+                    item.SubItems.Add(ThumbsDbRows(count).CatalogTime.ToShortDateString & Chr(32) & ThumbsDbRows(count).CatalogTime.ToShortTimeString)
                 Else
                     item.SubItems.Add("-")
                 End If
 
-                item.SubItems.Add(FormatNumber(bfh(count).StreamLength, 0, TriState.False, TriState.False, TriState.True) & Chr(32) & AppGlobals.DecodeText("") & Chr(32))
+                item.SubItems.Add(FormatNumber(ThumbsDbRows(count).StreamLength, 0, TriState.False, TriState.False, TriState.True) & Chr(32) & AppGlobals.DecodeText("") & Chr(32))
                 lvwCacheDetails.Items.Add(item)
                 count = count + 1
             ElseIf AppGlobals.DirectoryEntries(index).EntryType = 5 Then
-                bft = AppGlobals.DirectoryEntries(index).ModifiedTime
+                RootModifiedTime = AppGlobals.DirectoryEntries(index).ModifiedTime
             End If
         Next
 
-        If bfi <> count Then
-            bfi = count
+        If ThumbsDbEntryCount <> count Then
+            ThumbsDbEntryCount = count
         End If
 
-        ReDim Preserve bfh(count)
+        ReDim Preserve ThumbsDbRows(count)
 
-        qc()
+        CountThumbsDbPages()
         AppGlobals.SelectedItemIndex = -1
-        oo(1)
+        ShowPage(1)
 
         lvwCacheDetails.EndUpdate()
-        bfq = 1
-        ql()
-        pq()
-        pd()
+        ZoomFactor = 1
+        EnableZoomButtons()
+        UpdateImageButtons()
+        ShowFileInfo()
 
         ReDim AppGlobals.CatalogEntries(0)
         ReDim ids(0)
@@ -242,7 +242,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Function oz(ByVal atv As Integer) As Integer
+    Private Function FindEntryIndex(ByVal atv As Integer) As Integer
         If atv = -1 Then Return -1
         Dim retried As Boolean
         Dim index As Integer
@@ -255,7 +255,7 @@ Partial Public Class frmMain
                 End If
             Next
 
-            pa()
+            RenumberEntries()
 
             If retried = True Then Exit Do
             retried = True
@@ -264,7 +264,7 @@ Partial Public Class frmMain
         Return -1
     End Function
 
-    Private Sub pa()
+    Private Sub RenumberEntries()
         Dim sequential, allTens As Boolean
         Dim index, previous, current As Integer
         Dim upper As Integer = UBound(AppGlobals.DirectoryEntries)
@@ -281,7 +281,7 @@ Partial Public Class frmMain
         Next
 
         If allTens = True Then
-            bfr = True
+            EntriesNumberedInTens = True
 
             For index = 0 To upper
                 If Val(AppGlobals.DirectoryEntries(index).EntryName) > 0 Then
@@ -302,7 +302,7 @@ Partial Public Class frmMain
                 End If
             Next
             If sequential = True Then
-                bfs = True
+                EntriesRenumbered = True
                 Exit Sub
             End If
 
@@ -316,11 +316,11 @@ Partial Public Class frmMain
             End If
         Next
 
-        bfs = True
+        EntriesRenumbered = True
 
     End Sub
 
-    Public Function pb(ByVal atv As Integer) As Integer
+    Public Function FindCatalogEntryIndex(ByVal atv As Integer) As Integer
         If AppGlobals.CatalogEntryCount = 0 Then Return -1
         Dim index As Integer
 
@@ -333,7 +333,7 @@ Partial Public Class frmMain
         Return -1
     End Function
 
-    Private Sub pc()
+    Private Sub LoadIndexFile()
         Dim showProgress As Boolean = False
         Dim pos, readSize, headerSize As Integer
         Dim count As Integer
@@ -342,39 +342,39 @@ Partial Public Class frmMain
         bgt = 0
         bgu = 0
 
-        bfc = 0
+        IndexReadPosition = 0
 
-        bey.Seek(bfc, SeekOrigin.Begin)
+        CurrentFileStream.Seek(IndexReadPosition, SeekOrigin.Begin)
         ReDim AppGlobals.ReadBuffer(4095)
-        bey.Read(AppGlobals.ReadBuffer, 0, 4096)
+        CurrentFileStream.Read(AppGlobals.ReadBuffer, 0, 4096)
         If AppGlobals.ReadBuffer(0) <> 73 Or AppGlobals.ReadBuffer(1) <> 77 Or AppGlobals.ReadBuffer(2) <> 77 Or AppGlobals.ReadBuffer(3) <> 77 Then
-            Me.qf()
+            Me.ClearState()
             Exit Sub
         End If
-        bfc = bfc + 4
+        IndexReadPosition = IndexReadPosition + 4
         pos = 4
 
-        headerSize = AppGlobals.ReadBuffer(bfc) + (AppGlobals.ReadBuffer(bfc + 1) * 256) + (AppGlobals.ReadBuffer(bfc + 2) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(bfc + 3)) And 127) * 256 * 256 * 256)
+        headerSize = AppGlobals.ReadBuffer(IndexReadPosition) + (AppGlobals.ReadBuffer(IndexReadPosition + 1) * 256) + (AppGlobals.ReadBuffer(IndexReadPosition + 2) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(IndexReadPosition + 3)) And 127) * 256 * 256 * 256)
 
-        bfe = AppGlobals.ReadBuffer(bfc + 8) + AppGlobals.ReadBuffer(bfc + 9) * 256 + (AppGlobals.ReadBuffer(bfc + 10) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(bfc + 11)) And 127) * 256 * 256 * 256)
+        IndexEntryCount = AppGlobals.ReadBuffer(IndexReadPosition + 8) + AppGlobals.ReadBuffer(IndexReadPosition + 9) * 256 + (AppGlobals.ReadBuffer(IndexReadPosition + 10) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(IndexReadPosition + 11)) And 127) * 256 * 256 * 256)
 
-        bfc = bfc + headerSize
+        IndexReadPosition = IndexReadPosition + headerSize
         pos = pos + headerSize
 
-        If bfe = 0 Then Exit Sub
+        If IndexEntryCount = 0 Then Exit Sub
 
-        If bfe >= 200 Then
+        If IndexEntryCount >= 200 Then
             showProgress = True
             lblLoadIndex.Text = AppGlobals.DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
-            Me.qg(1)
+            Me.PlaceProgressBar(1)
             PB1.Value = 0
             PB1.Visible = True
         End If
 
-        ReDim bfd(63)
+        ReDim IndexRecords(63)
 
         lvwCacheDetails.BeginUpdate()
 
@@ -387,23 +387,23 @@ Partial Public Class frmMain
         Dim percent As Integer
         Dim item As ListViewItem
 
-        While bfc <= bey.Length - 40
+        While IndexReadPosition <= CurrentFileStream.Length - 40
             Dim entryId As ULong = AppGlobals.ReadBuffer(pos) + (CULng(AppGlobals.ReadBuffer(pos + 1)) << 8) + (CULng(AppGlobals.ReadBuffer(pos + 2)) << 16) + (CULng(AppGlobals.ReadBuffer(pos + 3)) << 24) + _
                 (CULng(AppGlobals.ReadBuffer(pos + 4)) << 32) + (CULng(AppGlobals.ReadBuffer(pos + 5)) << 40) + (CULng(AppGlobals.ReadBuffer(pos + 6)) << 48) + (CULng(AppGlobals.ReadBuffer(pos + 7)) << 56)
 
             If entryId > 0 Then
-                If count > bfd.Length - 1 Then
-                    ReDim Preserve bfd(bfd.Length - 1 + 64)
+                If count > IndexRecords.Length - 1 Then
+                    ReDim Preserve IndexRecords(IndexRecords.Length - 1 + 64)
                 End If
 
-                bfd(count).PathHash = entryId
+                IndexRecords(count).PathHash = entryId
 
                 item = New ListViewItem
                 item.Text = Hex(entryId)
                 lvwCacheDetails.Items.Add(item)
 
-                bfd(count).Flags = AppGlobals.ReadBuffer(pos + 16) + (AppGlobals.ReadBuffer(pos + 17) * 256) + (AppGlobals.ReadBuffer(pos + 18) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 19)) And 127) * 256 * 256 * 256)
-                If bfd(count).Flags = 0 Then
+                IndexRecords(count).Flags = AppGlobals.ReadBuffer(pos + 16) + (AppGlobals.ReadBuffer(pos + 17) * 256) + (AppGlobals.ReadBuffer(pos + 18) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 19)) And 127) * 256 * 256 * 256)
+                If IndexRecords(count).Flags = 0 Then
                     item.SubItems.Add("Yes")
                     bgt = bgt + 1
                 Else
@@ -419,8 +419,8 @@ Partial Public Class frmMain
                 End If
 
                 Try
-                    bfd(count).WriteTime.LowPart = AppGlobals.ReadBuffer(pos + 8) + AppGlobals.ReadBuffer(pos + 9) * 256UI + AppGlobals.ReadBuffer(pos + 10) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 11) * 256UI * 256UI * 256UI
-                    bfd(count).WriteTime.HighPart = AppGlobals.ReadBuffer(pos + 12) + AppGlobals.ReadBuffer(pos + 13) * 256UI + AppGlobals.ReadBuffer(pos + 14) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 15) * 256UI * 256UI * 256UI
+                    IndexRecords(count).WriteTime.LowPart = AppGlobals.ReadBuffer(pos + 8) + AppGlobals.ReadBuffer(pos + 9) * 256UI + AppGlobals.ReadBuffer(pos + 10) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 11) * 256UI * 256UI * 256UI
+                    IndexRecords(count).WriteTime.HighPart = AppGlobals.ReadBuffer(pos + 12) + AppGlobals.ReadBuffer(pos + 13) * 256UI + AppGlobals.ReadBuffer(pos + 14) * 256UI * 256UI + AppGlobals.ReadBuffer(pos + 15) * 256UI * 256UI * 256UI
                 Catch ex As Exception
                 End Try
 
@@ -441,62 +441,62 @@ Partial Public Class frmMain
                     item.SubItems.Add(entryDate.ToLongTimeString)
                 End If
 
-                bfd(count).Offset32 = AppGlobals.ReadBuffer(pos + 20) + (AppGlobals.ReadBuffer(pos + 21) * 256) + (AppGlobals.ReadBuffer(pos + 22) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 23)) And 127) * 256 * 256 * 256)
+                IndexRecords(count).Offset32 = AppGlobals.ReadBuffer(pos + 20) + (AppGlobals.ReadBuffer(pos + 21) * 256) + (AppGlobals.ReadBuffer(pos + 22) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 23)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).Offset32 = Integer.MaxValue Then
+                If IndexRecords(count).Offset32 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).Offset32))
+                    item.SubItems.Add("0x" & Hex(IndexRecords(count).Offset32))
                 End If
 
-                bfd(count).Offset96 = AppGlobals.ReadBuffer(pos + 24) + (AppGlobals.ReadBuffer(pos + 25) * 256) + (AppGlobals.ReadBuffer(pos + 26) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 27)) And 127) * 256 * 256 * 256)
+                IndexRecords(count).Offset96 = AppGlobals.ReadBuffer(pos + 24) + (AppGlobals.ReadBuffer(pos + 25) * 256) + (AppGlobals.ReadBuffer(pos + 26) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 27)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).Offset96 = Integer.MaxValue Then
+                If IndexRecords(count).Offset96 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).Offset96))
+                    item.SubItems.Add("0x" & Hex(IndexRecords(count).Offset96))
                 End If
 
-                bfd(count).Offset256 = AppGlobals.ReadBuffer(pos + 28) + (AppGlobals.ReadBuffer(pos + 29) * 256) + (AppGlobals.ReadBuffer(pos + 30) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 31)) And 127) * 256 * 256 * 256)
+                IndexRecords(count).Offset256 = AppGlobals.ReadBuffer(pos + 28) + (AppGlobals.ReadBuffer(pos + 29) * 256) + (AppGlobals.ReadBuffer(pos + 30) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 31)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).Offset256 = Integer.MaxValue Then
+                If IndexRecords(count).Offset256 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).Offset256))
+                    item.SubItems.Add("0x" & Hex(IndexRecords(count).Offset256))
                 End If
 
-                bfd(count).Offset1024 = AppGlobals.ReadBuffer(pos + 32) + (AppGlobals.ReadBuffer(pos + 33) * 256) + (AppGlobals.ReadBuffer(pos + 34) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 35)) And 127) * 256 * 256 * 256)
+                IndexRecords(count).Offset1024 = AppGlobals.ReadBuffer(pos + 32) + (AppGlobals.ReadBuffer(pos + 33) * 256) + (AppGlobals.ReadBuffer(pos + 34) * 256 * 256) + ((CInt(AppGlobals.ReadBuffer(pos + 35)) And 127) * 256 * 256 * 256)
 
-                If bfd(count).Offset1024 = Integer.MaxValue Then
+                If IndexRecords(count).Offset1024 = Integer.MaxValue Then
                     item.SubItems.Add("-")
                 Else
-                    item.SubItems.Add("0x" & Hex(bfd(count).Offset1024))
+                    item.SubItems.Add("0x" & Hex(IndexRecords(count).Offset1024))
                 End If
 
                 count = count + 1
 
             End If
 
-            bfc = bfc + 40
+            IndexReadPosition = IndexReadPosition + 40
             pos = pos + 40
 
             If showProgress Then
-                If Int(CLng(bfc) * 100 / bey.Length) > percent Then
-                    percent = CInt(Int(CLng(bfc) * 100 / bey.Length))
+                If Int(CLng(IndexReadPosition) * 100 / CurrentFileStream.Length) > percent Then
+                    percent = CInt(Int(CLng(IndexReadPosition) * 100 / CurrentFileStream.Length))
                     PB1.Value = percent
                 End If
             End If
 
             If pos + 39 > AppGlobals.ReadBuffer.Length - 1 Then
                 pos = 0
-                If bey.Length - bfc < 4096 Then
-                    readSize = CInt(bey.Length - bfc - 1)
+                If CurrentFileStream.Length - IndexReadPosition < 4096 Then
+                    readSize = CInt(CurrentFileStream.Length - IndexReadPosition - 1)
                 Else
                     readSize = 4095
                 End If
                 ReDim AppGlobals.ReadBuffer(readSize)
-                bey.Seek(bfc, SeekOrigin.Begin)
-                bey.Read(AppGlobals.ReadBuffer, 0, readSize + 1)
+                CurrentFileStream.Seek(IndexReadPosition, SeekOrigin.Begin)
+                CurrentFileStream.Read(AppGlobals.ReadBuffer, 0, readSize + 1)
             End If
 
         End While
@@ -506,110 +506,110 @@ Partial Public Class frmMain
         Dim message As String
         Dim title As String = AppGlobals.DecodeText("")
 
-        If bfe > count Then
+        If IndexEntryCount > count Then
             If AppGlobals.UseCustomDialogs Then
                 Dim buttons(1) As String
                 buttons(0) = AppGlobals.DecodeText("")
                 buttons(1) = AppGlobals.DecodeText("")
 
                 message = AppGlobals.DecodeText("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
-                    AppGlobals.DecodeText("") & bfe & vbCrLf & _
+                    AppGlobals.DecodeText("") & IndexEntryCount & vbCrLf & _
                     AppGlobals.DecodeText("") & count & vbCrLf & vbCrLf & _
                     AppGlobals.DecodeText("")
 
                 answer = AppGlobals.ShowChoiceDialog(Me.Handle, title, title, message, _
-                             "", buttons, AppGlobals.DecodeText(""), Me.p, AppGlobals.DialogIcon.Question, Nothing)
+                             "", buttons, AppGlobals.DecodeText(""), Me.CurrentFilePath, AppGlobals.DialogIcon.Question, Nothing)
                 If answer <> 1 Then
-                    bgm = True
-                    Me.qf()
+                    IndexLoadDeclined = True
+                    Me.ClearState()
                     Exit Sub
                 End If
 
-                bfe = count
+                IndexEntryCount = count
             Else
                 message = AppGlobals.DecodeText("CXVm\bY[os_cgaxwnu!cui%zy&rxr,&""/$&w&4'w58#(4)'5?'+B17-:9=:4D6MBFP9FJKOKPf") & vbCrLf & vbCrLf & _
-                    AppGlobals.DecodeText("") & bfe & vbCrLf & _
+                    AppGlobals.DecodeText("") & IndexEntryCount & vbCrLf & _
                     AppGlobals.DecodeText("") & count & vbCrLf & vbCrLf & _
                     AppGlobals.DecodeText("Dpxk`y!dh$uuz rlwq-'#0-&*$52%1&:!<%267;7<D9=G6<2?>B?9I;R>BF@eX""N[ZQX_\OZPd^ZgP]]dZ`hY4")
 
                 answer = MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                 If answer = MsgBoxResult.No Then
-                    bgm = True
-                    Me.qf()
+                    IndexLoadDeclined = True
+                    Me.ClearState()
                     Exit Sub
                 End If
-                bfe = count
+                IndexEntryCount = count
             End If
-        ElseIf bfe < count Then
+        ElseIf IndexEntryCount < count Then
             If AppGlobals.UseCustomDialogs Then
                 Dim buttons(1) As String
                 buttons(0) = AppGlobals.DecodeText("")
                 buttons(1) = AppGlobals.DecodeText("")
 
                 answer = AppGlobals.ShowChoiceDialog(Me.Handle, title, title, AppGlobals.DecodeText("v0.E4:13GK7;?9POFMT;MAXRQYJPJ_YUbWYOYgZOhkSWnWdhimin)wFrzmb #fj&ww!""tnys/)%2/(,&74'3(<#>'489=9>F26:4YL);5IQ;GTSJQXUHSI]WS`JV'"), "", buttons, _
-                             AppGlobals.DecodeText(""), Me.p, AppGlobals.DialogIcon.Question, Nothing)
+                             AppGlobals.DecodeText(""), Me.CurrentFilePath, AppGlobals.DialogIcon.Question, Nothing)
                 If answer <> 1 Then
-                    bgm = True
-                    Me.qf()
+                    IndexLoadDeclined = True
+                    Me.ClearState()
                     Exit Sub
                 End If
 
-                bfe = count
+                IndexEntryCount = count
             Else
                 message = AppGlobals.DecodeText("s-/:C28/1EI59=7NA6OR:>U>KOPTPUk") & vbCrLf & vbCrLf & _
                                AppGlobals.DecodeText("n?LKBIPM@KAUOKXANNUKQYJaVXNXTZTicXZenZ^b\7")
 
                 answer = MsgBox(message, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                 If answer = MsgBoxResult.No Then
-                    bgm = True
-                    Me.qf()
+                    IndexLoadDeclined = True
+                    Me.ClearState()
                     Exit Sub
                 End If
-                bfe = count
+                IndexEntryCount = count
             End If
         End If
 
-        ReDim Preserve bfd(count - 1)
+        ReDim Preserve IndexRecords(count - 1)
 
-        Dim filePath As String = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
-
-        If My.Computer.FileSystem.FileExists(filePath) Then
-            bfj = True
-        Else
-            bfj = False
-        End If
-
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
+        Dim filePath As String = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfk = True
+            HasThumbs32File = True
         Else
-            bfk = False
+            HasThumbs32File = False
         End If
 
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfl = True
+            HasThumbs96File = True
         Else
-            bfl = False
+            HasThumbs96File = False
         End If
 
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfm = True
+            HasThumbs256File = True
         Else
-            bfm = False
+            HasThumbs256File = False
         End If
 
-        qa()
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
+
+        If My.Computer.FileSystem.FileExists(filePath) Then
+            HasThumbs1024File = True
+        Else
+            HasThumbs1024File = False
+        End If
+
+        CountIndexPages()
         AppGlobals.SelectedItemIndex = -1
-        oo(1)
-        pd()
-        bfq = 1
-        ql()
-        pq()
+        ShowPage(1)
+        ShowFileInfo()
+        ZoomFactor = 1
+        EnableZoomButtons()
+        UpdateImageButtons()
 
         If showProgress = True Then
             lblLoadIndex.Visible = False
@@ -617,137 +617,137 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub pd()
+    Private Sub ShowFileInfo()
         Dim prefix As String = AppGlobals.DecodeText("")
 
         lblResults.Text = AppGlobals.DecodeText("")
         lstResults.Items.Clear()
-        If p = "" Then
+        If CurrentFilePath = "" Then
             lstResults.Items.Add(AppGlobals.DecodeText("\#0w $y5'+y""$$"))
             Exit Sub
         End If
 
-        If bfa Then
-            If bfb = x.lk Then
-                lstResults.Items.Add(AppGlobals.DecodeText("") & bfe)
+        If IsThumbCacheFile Then
+            If FileKind = OpenFileKind.CacheIndex Then
+                lstResults.Items.Add(AppGlobals.DecodeText("") & IndexEntryCount)
             Else
-                lstResults.Items.Add(prefix & bfg)
+                lstResults.Items.Add(prefix & SizeCacheEntryCount)
                 If bgc Then Exit Sub
                 Dim ok As Boolean
-                Dim cacheDb As New cq
-                Dim info As cq.cu = Nothing
+                Dim cacheDb As New ReportStore
+                Dim info As ReportStore.MappingHeader = Nothing
                 ok = False
 
-                Dim source As String = om()
-                source = sa(source)
-                ok = cacheDb.arl(source)
+                Dim source As String = GetReversedStoreKey()
+                source = ReverseString(source)
+                ok = cacheDb.OpenStore(source)
                 If ok = True Then
-                    ok = cacheDb.arb(bez, 0, True, info)
+                    ok = cacheDb.FindMappingHeader(CurrentFileHash, 0, True, info)
                     If ok = True Then
-                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & AppGlobals.DecodeText(")oy%$wt(?"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.EntryCount & AppGlobals.DecodeText(")oy%$wt(?"))
                     Else
                         lstResults.Items.Add(AppGlobals.DecodeText("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
                     End If
                 End If
 
                 If cacheDb.IsOpen Then
-                    cacheDb.arn()
+                    cacheDb.CloseStore()
                 End If
 
                 Exit Sub
             End If
         Else
-            lstResults.Items.Add(prefix & bfi)
-            If Me.bfr Then
+            lstResults.Items.Add(prefix & ThumbsDbEntryCount)
+            If Me.EntriesNumberedInTens Then
                 lstResults.Items.Add(AppGlobals.DecodeText(""))
             End If
 
-            If bft.Year > 1970 Then
-                lstResults.Items.Add(AppGlobals.DecodeText("") & bft.ToShortDateString & Chr(32) & bft.ToShortTimeString)
+            If RootModifiedTime.Year > 1970 Then
+                lstResults.Items.Add(AppGlobals.DecodeText("") & RootModifiedTime.ToShortDateString & Chr(32) & RootModifiedTime.ToShortTimeString)
             End If
 
             Exit Sub
         End If
 
-        Dim filePath As String = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
+        Dim filePath As String = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfj = True
+            HasThumbs32File = True
         Else
-            bfj = False
+            HasThumbs32File = False
         End If
 
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfk = True
+            HasThumbs96File = True
         Else
-            bfk = False
+            HasThumbs96File = False
         End If
 
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfl = True
+            HasThumbs256File = True
         Else
-            bfl = False
+            HasThumbs256File = False
         End If
 
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
 
         If My.Computer.FileSystem.FileExists(filePath) Then
-            bfm = True
+            HasThumbs1024File = True
         Else
-            bfm = False
+            HasThumbs1024File = False
         End If
 
         lstResults.Items.Add(AppGlobals.DecodeText("\'wu(2y""& /8S"))
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
-        If bfj Then
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("55"))
+        If HasThumbs32File Then
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
-        If bfk Then
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText(";9"))
+        If HasThumbs96File Then
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
-        If bfl Then
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("59;"))
+        If HasThumbs256File Then
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
-        filePath = p.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
-        If bfm Then
+        filePath = CurrentFilePath.Replace(AppGlobals.DecodeText("lh"""), AppGlobals.DecodeText("558;"))
+        If HasThumbs1024File Then
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         Else
             lstResults.Items.Add(vbTab & AppGlobals.DecodeText("") & Path.GetFileName(filePath))
         End If
 
         If Not bgc Then
-            If Not (bfb = x.lp) And Not (bfb = x.lq) Then
+            If Not (FileKind = OpenFileKind.ThumbsDb) And Not (FileKind = OpenFileKind.OtherSizeCache) Then
                 Dim ok As Boolean
-                Dim cacheDb As New cq
-                Dim info As cq.cu = Nothing
+                Dim cacheDb As New ReportStore
+                Dim info As ReportStore.MappingHeader = Nothing
                 ok = False
 
-                Dim source As String = om()
-                source = sa(source)
-                ok = cacheDb.arl(source)
+                Dim source As String = GetReversedStoreKey()
+                source = ReverseString(source)
+                ok = cacheDb.OpenStore(source)
                 If ok = True Then
-                    ok = cacheDb.arb(bez, 0, True, info)
+                    ok = cacheDb.FindMappingHeader(CurrentFileHash, 0, True, info)
                     If ok = True Then
-                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.ajt & AppGlobals.DecodeText(")oy%$wt(?"))
+                        lstResults.Items.Add(AppGlobals.DecodeText("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & info.EntryCount & AppGlobals.DecodeText(")oy%$wt(?"))
                     Else
                         lstResults.Items.Add(AppGlobals.DecodeText("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
                     End If
                 End If
 
                 If cacheDb.IsOpen Then
-                    cacheDb.arn()
+                    cacheDb.CloseStore()
                 End If
             End If
         End If

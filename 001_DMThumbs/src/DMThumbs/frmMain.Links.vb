@@ -7,16 +7,16 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
 #Region "Start, close, settings"
-    Private Sub pi()
+    Private Sub InitDetailColumns()
         ClrDetailLV()
     End Sub
-    Private Sub ti()
+    Private Sub RestoreSettings()
         LoadSettings()
     End Sub
-    Private Sub tj()
+    Private Sub StoreSettings()
         SaveSettings()
     End Sub
-    Private Sub py()
+    Private Sub UpdateFonts()
         SetFonts()
     End Sub
     Private Sub qv()
@@ -40,7 +40,7 @@ Partial Public Class frmMain
         ClrDetailLV()
     End Sub
     Private Sub Set_pnlHOverView()
-        pc()
+        LoadIndexFile()
     End Sub
     Private Sub UpDate_DEL()
         ClrDetailLIM3LV()
@@ -52,55 +52,55 @@ Partial Public Class frmMain
         ClrDirLV()
     End Sub
     Private Sub LoadOldThumbs()
-        oy()
+        LoadThumbsDbFile()
     End Sub
     Private Sub UpdateMenuState()
-        op()
+        UpdatePagingButtons()
     End Sub
     Private Sub AryReset()
         SetMenuStatus()
     End Sub
-    Private Sub sj()
+    Private Sub UpdateReportButtons()
         SetMenuStatus()
     End Sub
     Private Sub SetFormCancelBtnTextState()
         PictureArraysInit()
     End Sub
-    Private Sub qf()
+    Private Sub ClearState()
         PictureArraysInit()
     End Sub
     Private Sub FileReadError()
         PictureArraysInit()
     End Sub
-    Private Sub qg(ByVal caller As Integer)
+    Private Sub PlaceProgressBar(ByVal caller As Integer)
         PB1Init(caller)
     End Sub
     Private Sub DoDelay(ByVal caller As Integer)
         PB1Init(caller)
     End Sub
-    Private Sub qa()
+    Private Sub CountIndexPages()
         CalculatePageCount()
     End Sub
     Private Sub SortDetailLV()
         CalculatePageCount2()
     End Sub
-    Private Sub qc()
+    Private Sub CountThumbsDbPages()
         CalculatePageCount3()
     End Sub
     Private Sub ShowPrevPage(ByVal pageNo As Integer)
-        oo(pageNo)
+        ShowPage(pageNo)
     End Sub
     Private Sub ShowCacheStats()
-        pd()
+        ShowFileInfo()
     End Sub
     Private Sub PictureTransformPlayback()
-        pd()
+        ShowFileInfo()
     End Sub
     Private Function FindIndex(ByVal atv As Integer) As Integer
-        Return oz(atv)
+        Return FindEntryIndex(atv)
     End Function
     Private Function GetIDState(ByVal atv As Integer) As Integer
-        Return oz(atv)
+        Return FindEntryIndex(atv)
     End Function
     Private Sub pShowSelectedInfo()
         PopulateImagelist()
@@ -114,13 +114,13 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Pages"
-    Private Function po(ByVal pageNo As Integer) As Boolean
+    Private Function LoadIndexPage(ByVal pageNo As Integer) As Boolean
         Return LoadCache_256_96_32(pageNo)
     End Function
-    Private Function pm(ByVal pageNo As Integer) As Boolean
+    Private Function LoadSizeCachePage(ByVal pageNo As Integer) As Boolean
         Return RdCacheThumbInfo(pageNo)
     End Function
-    Private Function pn(ByVal pageNo As Integer) As Boolean
+    Private Function LoadThumbsDbPage(ByVal pageNo As Integer) As Boolean
         Return RdCacheThumbVidInfo(pageNo)
     End Function
 
@@ -134,7 +134,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Selection and preview"
-    Private Sub pe()
+    Private Sub DeselectThumbnails()
         ClearSelectedCacheThumbs()
     End Sub
     Private Sub ThumbSelectDetailsClick()
@@ -143,7 +143,7 @@ Partial Public Class frmMain
     Private Sub ClearList()
         ClearSelectedCacheThumbs()
     End Sub
-    Private Sub pf()
+    Private Sub DeselectGridRows()
         ClearSelectedExifs()
     End Sub
     Private Function ThumbSelect() As Integer
@@ -155,7 +155,7 @@ Partial Public Class frmMain
     Private Sub PictureSelectInit()
         ShowCurrentCacheThumbProps()
     End Sub
-    Private Sub qd()
+    Private Sub ResetViewer()
         PictureImageInit()
     End Sub
     Private Sub ClearThumb()
@@ -167,7 +167,7 @@ Partial Public Class frmMain
     Private Sub LoadData()
         ValidateFunctionButtons()
     End Sub
-    Private Sub pq()
+    Private Sub UpdateImageButtons()
         ValidateFunctionButtons()
     End Sub
     Private Sub CkCmds()
@@ -185,7 +185,7 @@ Partial Public Class frmMain
     Private Sub ResetThumbPicture()
         ValidateFunctionButtons()
     End Sub
-    Private Sub ql()
+    Private Sub EnableZoomButtons()
         PictureTransformZoom()
     End Sub
     Private Sub HorizontalZoom()
@@ -212,10 +212,10 @@ Partial Public Class frmMain
     Private Sub ProgressBar1()
         PictureTransformPan()
     End Sub
-    Private Sub qn()
+    Private Sub BuildZoomedBitmap()
         frmMainImages()
     End Sub
-    Private Sub qo()
+    Private Sub UpdateScrollBars()
         PosNoneBig()
     End Sub
     Private Sub SetScrollBars()
@@ -227,13 +227,13 @@ Partial Public Class frmMain
     Private Sub ShowContent()
         ZoomThumb()
     End Sub
-    Private Sub qr(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ZoomInClick(ByVal sender As Object, ByVal e As System.EventArgs)
         btnZoomIn_Click(sender, e)
     End Sub
-    Private Sub qs(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ZoomOutClick(ByVal sender As Object, ByVal e As System.EventArgs)
         btnZoomOut_Click(sender, e)
     End Sub
-    Private Sub rk(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RotateImageLeft(ByVal sender As Object, ByVal e As System.EventArgs)
         btnRotateLeft_Click(sender, e)
     End Sub
     Private Sub ThumbListContextMenu2()
@@ -336,16 +336,16 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Reports"
-    Private Sub sg()
+    Private Sub ResetReportFields()
         SetDefaultReportValues()
     End Sub
-    Private Sub sh(ByRef report As ReportDB.ReportInfo)
+    Private Sub ClearReportInfo(ByRef report As ReportDB.ReportInfo)
         SetBlankVariableReport(report)
     End Sub
-    Private Sub si(ByRef thumb As ReportDB.ThumbInfo)
+    Private Sub ClearThumbInfo(ByRef thumb As ReportDB.ThumbInfo)
         SetBlankCurrentThumb(thumb)
     End Sub
-    Private Sub sp(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveReportChanges(ByVal sender As Object, ByVal e As System.EventArgs)
         btnUpdateReport_Click(sender, e)
     End Sub
     Private Sub mnuSavePreset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -355,65 +355,65 @@ Partial Public Class frmMain
         ry()
     End Sub
     Private Sub ChangeColorState()
-        ol()
+        ClearReportsTab()
     End Sub
     Private Sub UpdateCaseControls()
-        ol()
+        ClearReportsTab()
     End Sub
     Private Function BuildReportsPath() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function GetCaseFolder() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function GetDatasetID() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function GetReportTableName() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function ForExistingPath() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function SetReportDir() As String
-        Return om()
+        Return GetReversedStoreKey()
     End Function
     Private Function VerifyReportPath(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
     Private Function GetDatabasePath(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
     Private Function NewName(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
     Private Function FixToFilenameViewable(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
     Private Function GetPathTrimSlash(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
     Private Function AssignWorkDir(ByVal source As String) As String
-        Return sa(source)
+        Return ReverseString(source)
     End Function
 
     ''' <summary>The reports store failed: marks it unusable and clears the reports panel, as the
     ''' start-up thread does (ok).</summary>
     Private Sub CloseDatabaseNow()
-        bgo = False
-        ol()
+        ReportStoreAvailable = False
+        ClearReportsTab()
     End Sub
 
     ''' <summary>Reloads the list of reports from the reports store.</summary>
     Private Sub ReportListDisplay()
-        Dim store As New cq
-        Dim reports() As cq.cw = Nothing
+        Dim store As New ReportStore
+        Dim reports() As ReportStore.ReportListItem = Nothing
         lvwReports.Items.Clear()
-        If store.arl(sa(om())) AndAlso store.aqt(reports) AndAlso reports IsNot Nothing Then
-            oj(reports)
+        If store.OpenStore(ReverseString(GetReversedStoreKey())) AndAlso store.GetReportList(reports) AndAlso reports IsNot Nothing Then
+            AddReportsToList(reports)
         End If
-        If store.IsOpen Then store.arn()
-        sj()
+        If store.IsOpen Then store.CloseStore()
+        UpdateReportButtons()
     End Sub
 
     ''' <summary>Copy number of a thumb added to a report: empty for none (0), else the number,
@@ -426,11 +426,11 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Help popups"
-    Private Sub ug()
+    Private Sub PlaceToolTipPopup()
         PlaceHelpPopup(frmToolTip)
     End Sub
     Private Sub StopMainFormDisable()
-        ug()
+        PlaceToolTipPopup()
     End Sub
     Private Sub PrepareHelpForm()
         PlaceHelpPopup(My.Forms.frmHelp)
@@ -467,7 +467,7 @@ Partial Public Class frmMain
 #End Region
 
     ''' <summary>The entry hashes of the open index (isIndex) or size file, as its details list shows them; Nothing when it has none.</summary>
-    Private Function vx(ByVal isIndex As Boolean, ByVal dlg As ProgressDialog) As String()
+    Private Function GetEntryHashes(ByVal isIndex As Boolean, ByVal dlg As ProgressDialog) As String()
         If lvwCacheDetails.Items.Count = 0 Then Return Nothing
         Dim keys(lvwCacheDetails.Items.Count - 1) As String
         For i As Integer = 0 To keys.Length - 1

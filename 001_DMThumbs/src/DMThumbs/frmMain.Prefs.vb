@@ -71,7 +71,7 @@ Partial Public Class frmMain
         ReportPrefRef1 = txtPrefRef1.Text
         ReportPrefRef2 = txtPrefRef2.Text
         btnUpdateReferences.Enabled = False
-        tj()
+        StoreSettings()
     End Sub
 #End Region
 
@@ -104,7 +104,7 @@ Partial Public Class frmMain
             .Left = pos.X
             .Top = pos.Y
             .Height = 110 + heightAdjust
-            ug()
+            PlaceToolTipPopup()
             .ShowDialog()
         End With
     End Sub
@@ -165,11 +165,11 @@ Partial Public Class frmMain
 #Region "Layout"
     ''' <summary>On resize the lists and the details grid take the new room; the columns right of them move with the edge.</summary>
     Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        If bgw = 0 OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
-        Dim dw As Integer = Me.Width - bgw
-        Dim dh As Integer = Me.Height - bgx
-        bgw = Me.Width
-        bgx = Me.Height
+        If LastFormWidth = 0 OrElse Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        Dim dw As Integer = Me.Width - LastFormWidth
+        Dim dh As Integer = Me.Height - LastFormHeight
+        LastFormWidth = Me.Width
+        LastFormHeight = Me.Height
         TabC.Size = New Size(TabC.Width + dw, TabC.Height + dh)
         For Each page As TabPage In New TabPage() {TabPage1, TabPage2}
             For Each c As Control In page.Controls

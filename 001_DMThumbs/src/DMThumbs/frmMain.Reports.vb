@@ -9,12 +9,12 @@ Partial Public Class frmMain
     Private Sub dgv1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgv1.MouseUp
         If My.Computer.Mouse.ButtonsSwapped = False Then
             If e.Button = MouseButtons.Right Then
-                sb(False)
+                PrepareReportsPopup(False)
                 reportsPopup.Show(dgv1, e.Location)
             End If
         Else
             If e.Button = MouseButtons.Right Then
-                sb(False)
+                PrepareReportsPopup(False)
                 reportsPopup.Show(dgv1, e.Location)
             End If
         End If

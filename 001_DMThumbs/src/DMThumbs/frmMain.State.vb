@@ -8,12 +8,12 @@ Partial Public Class frmMain
     ''' <summary>The form went through its first activation.</summary>
     Private stFromStart As Boolean
     ''' <summary>Map file names through the system's own mapping database (bgz) before asking for one.</summary>
-    Private bgy As Boolean
+    Private UseSystemMapDatabase As Boolean
     ''' <summary>Path of the mapping database used by the map job (vw).</summary>
-    Private bgz As String
+    Private MapDatabasePath As String
 
     ' The open file's stream (fM.4 opens it; PictureArraysInit closes it through CacheFS). Stored in p_Fs1.
-    Private Property bey As System.IO.FileStream
+    Private Property CurrentFileStream As System.IO.FileStream
         Get
             Return p_Fs1
         End Get
@@ -82,7 +82,7 @@ Partial Public Class frmMain
     End Property
 
     ' The open file's full path. Stored in p_FullPath.
-    Private Property p As String
+    Private Property CurrentFilePath As String
         Get
             Return p_FullPath
         End Get
@@ -140,7 +140,7 @@ Partial Public Class frmMain
     End Property
 
     ' MD5 of the open file (LoadPics): the key of its report and mapping rows in the store. Stored in p_MD5HashStr.
-    Private Property bez As String
+    Private Property CurrentFileHash As String
         Get
             Return p_MD5HashStr
         End Get
@@ -166,7 +166,7 @@ Partial Public Class frmMain
     End Property
 
     ' True for an index or cache (CMMM) file read from its own stream, False for a Thumbs.db. Stored in p_Ver4.
-    Private Property bfa As Boolean
+    Private Property IsThumbCacheFile As Boolean
         Get
             Return p_Ver4
         End Get
@@ -210,12 +210,12 @@ Partial Public Class frmMain
     ' The index records (pc fills them). Stored in bfd.
     Private ReadOnly Property patCacheThumbs As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
     End Property
     Private ReadOnly Property DataOut As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
     End Property
     ' The size cache entries (RdCacheInf fills them). Stored in _SelectedDirs.
@@ -226,20 +226,20 @@ Partial Public Class frmMain
     End Property
     Private Property CacheFileIndex As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
         Set(ByVal value As IndexRecord())
-            bfd = value
+            IndexRecords = value
         End Set
     End Property
     Private ReadOnly Property SdbIndex32 As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
     End Property
     Private ReadOnly Property arrCacheList As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
     End Property
 
@@ -271,34 +271,34 @@ Partial Public Class frmMain
     ' Entry count of the index file (pc). Stored in bfe.
     Private Property p_NumDataOutRecords As Integer
         Get
-            Return bfe
+            Return IndexEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfe = value
+            IndexEntryCount = value
         End Set
     End Property
     Private Property pnTotalCacheThumbs As Integer
         Get
-            Return bfe
+            Return IndexEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfe = value
+            IndexEntryCount = value
         End Set
     End Property
     Private Property m_ReportsCount As Integer
         Get
-            Return bfe
+            Return IndexEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfe = value
+            IndexEntryCount = value
         End Set
     End Property
     Private Property CacheFileIndexLen As Integer
         Get
-            Return bfe
+            Return IndexEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfe = value
+            IndexEntryCount = value
         End Set
     End Property
 
@@ -311,7 +311,7 @@ Partial Public Class frmMain
             _nTotalDirs = value
         End Set
     End Property
-    Private Property bfg As Integer
+    Private Property SizeCacheEntryCount As Integer
         Get
             Return _nTotalDirs
         End Get
@@ -339,45 +339,45 @@ Partial Public Class frmMain
     ' Entry count of the Thumbs.db (oy). Stored in bfi.
     Private Property _ntVideos As Integer
         Get
-            Return bfi
+            Return ThumbsDbEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfi = value
+            ThumbsDbEntryCount = value
         End Set
     End Property
     ' The Thumbs.db rows (oy fills them). Stored in bfh.
     Private ReadOnly Property _AllVidSongs As ThumbsDbRow()
         Get
-            Return bfh
+            Return ThumbsDbRows
         End Get
     End Property
     Private Property CacheFileItemsLoad As ThumbsDbRow()
         Get
-            Return bfh
+            Return ThumbsDbRows
         End Get
         Set(ByVal value As ThumbsDbRow())
-            bfh = value
+            ThumbsDbRows = value
         End Set
     End Property
     Private Property pnTotalFromTF As Integer
         Get
-            Return bfi
+            Return ThumbsDbEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfi = value
+            ThumbsDbEntryCount = value
         End Set
     End Property
     Private Property m_CacheThumbsCount As Integer
         Get
-            Return bfi
+            Return ThumbsDbEntryCount
         End Get
         Set(ByVal value As Integer)
-            bfi = value
+            ThumbsDbEntryCount = value
         End Set
     End Property
 
     ' Page count of the index file (CalculatePageCount). Stored in m_PageCount.
-    Private Property bfn As Integer
+    Private Property IndexPageCount As Integer
         Get
             Return m_PageCount
         End Get
@@ -395,7 +395,7 @@ Partial Public Class frmMain
     End Property
 
     ' Page count of the cache (CMMM) file (CalculatePageCount2). Stored in m_PageCount2.
-    Private Property bfo As Integer
+    Private Property SizeCachePageCount As Integer
         Get
             Return m_PageCount2
         End Get
@@ -413,7 +413,7 @@ Partial Public Class frmMain
     End Property
 
     ' Page count of the Thumbs.db (CalculatePageCount3). Stored in m_CachePageCount.
-    Private Property bfp As Integer
+    Private Property ThumbsDbPageCount As Integer
         Get
             Return m_CachePageCount
         End Get
@@ -433,40 +433,40 @@ Partial Public Class frmMain
     ' The index file's 32-pixel companion exists (pc). Stored in bfj.
     Private Property pbLoadFromT32 As Boolean
         Get
-            Return bfj
+            Return HasThumbs32File
         End Get
         Set(ByVal value As Boolean)
-            bfj = value
+            HasThumbs32File = value
         End Set
     End Property
 
     ' The index file's 96-pixel companion exists (pc). Stored in bfk.
     Private Property pbLoadFromT96 As Boolean
         Get
-            Return bfk
+            Return HasThumbs96File
         End Get
         Set(ByVal value As Boolean)
-            bfk = value
+            HasThumbs96File = value
         End Set
     End Property
 
     ' The index file's 256-pixel companion exists (pc). Stored in bfl.
     Private Property pbLoadFromT256 As Boolean
         Get
-            Return bfl
+            Return HasThumbs256File
         End Get
         Set(ByVal value As Boolean)
-            bfl = value
+            HasThumbs256File = value
         End Set
     End Property
 
     ' The index file's 1024-pixel companion exists (pc). Stored in bfm.
     Private Property pbLoadFromT1024 As Boolean
         Get
-            Return bfm
+            Return HasThumbs1024File
         End Get
         Set(ByVal value As Boolean)
-            bfm = value
+            HasThumbs1024File = value
         End Set
     End Property
 
@@ -491,49 +491,49 @@ Partial Public Class frmMain
     ' The user declined to go on with a damaged index (pc); OpenImageDatabase then stops. Stored in bgm.
     Private Property p_cmdCancel As Boolean
         Get
-            Return bgm
+            Return IndexLoadDeclined
         End Get
         Set(ByVal value As Boolean)
-            bgm = value
+            IndexLoadDeclined = value
         End Set
     End Property
 
     ' The Thumbs.db entry names were tens and pa renumbered them; the thumbnail readers then accept the bitmap layout. Stored in bfr.
     Friend Property cdtb As Boolean
         Get
-            Return bfr
+            Return EntriesNumberedInTens
         End Get
         Set(ByVal value As Boolean)
-            bfr = value
+            EntriesNumberedInTens = value
         End Set
     End Property
     Friend Property bCompressBMPS As Boolean
         Get
-            Return bfr
+            Return EntriesNumberedInTens
         End Get
         Set(ByVal value As Boolean)
-            bfr = value
+            EntriesNumberedInTens = value
         End Set
     End Property
     Friend Property m_25ReportMode As Boolean
         Get
-            Return bfr
+            Return EntriesNumberedInTens
         End Get
         Set(ByVal value As Boolean)
-            bfr = value
+            EntriesNumberedInTens = value
         End Set
     End Property
     Friend Property SelectAllResults As Boolean
         Get
-            Return bfr
+            Return EntriesNumberedInTens
         End Get
         Set(ByVal value As Boolean)
-            bfr = value
+            EntriesNumberedInTens = value
         End Set
     End Property
 
     ' Zoom factor of the preview. Stored in zoomValue.
-    Private Property bfq As Double
+    Private Property ZoomFactor As Double
         Get
             Return zoomValue
         End Get
@@ -579,7 +579,7 @@ Partial Public Class frmMain
     End Property
 
     ' The preview is larger than its panel and scrolls. Stored in scrollbarsNeeded.
-    Private Property bfv As Boolean
+    Private Property PreviewScrolls As Boolean
         Get
             Return scrollbarsNeeded
         End Get
@@ -618,7 +618,7 @@ Partial Public Class frmMain
     End Property
 
     ' The thumbnail handler is selecting the matching details row. Stored in IsSelectingItem.
-    Private Property bga As Boolean
+    Private Property SelectingDetailsRow As Boolean
         Get
             Return IsSelectingItem
         End Get
@@ -630,50 +630,50 @@ Partial Public Class frmMain
     ' The reports store is usable (set at start-up in ok, cleared when opening it fails). Stored in bgo.
     Private Property b_Compare_Mode As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
     Private Property ExportMetadataEnabled As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
     Private Property ExportData As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
     Private Property bolCaseOpen As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
     Private Property DatabaseIsOpen As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
     Private Property funclist_is_wait As Boolean
         Get
-            Return bgo
+            Return ReportStoreAvailable
         End Get
         Set(ByVal value As Boolean)
-            bgo = value
+            ReportStoreAvailable = value
         End Set
     End Property
 
@@ -704,7 +704,7 @@ Partial Public Class frmMain
     End Property
 
     ' The shown report was edited and not saved. Stored in R_FileWasUpdated.
-    Private Property bgg As Boolean
+    Private Property ReportChanged As Boolean
         Get
             Return R_FileWasUpdated
         End Get
@@ -724,17 +724,17 @@ Partial Public Class frmMain
     ' The report fields are being filled from the selected report (edits are not changes). Stored in bge.
     Private Property R_Restoring As Boolean
         Get
-            Return bge
+            Return IsLoadingReport
         End Get
         Set(ByVal value As Boolean)
-            bge = value
+            IsLoadingReport = value
         End Set
     End Property
 
     ' The open file's records under the names Add to Report reads them by: index (bfd), size cache (_SelectedDirs), Thumbs.db (bfh).
     Private ReadOnly Property listOfIDXEntries As IndexRecord()
         Get
-            Return bfd
+            Return IndexRecords
         End Get
     End Property
     Private ReadOnly Property listOfDBEntries As stuCacheDirs()
@@ -744,7 +744,7 @@ Partial Public Class frmMain
     End Property
     Private ReadOnly Property listOfThumbsDBEntries As ThumbsDbRow()
         Get
-            Return bfh
+            Return ThumbsDbRows
         End Get
     End Property
 
@@ -764,20 +764,20 @@ Partial Public Class frmMain
     ' Row of the last selected report. Stored in bgh.
     Private Property R_LastSelectedReportRow As Integer
         Get
-            Return bgh
+            Return LastReportIndex
         End Get
         Set(ByVal value As Integer)
-            bgh = value
+            LastReportIndex = value
         End Set
     End Property
 
     ' Saving was offered because another report was selected (update the previous row). Stored in bgi.
     Private Property R_StartingReport As Boolean
         Get
-            Return bgi
+            Return ReportSavePrompted
         End Get
         Set(ByVal value As Boolean)
-            bgi = value
+            ReportSavePrompted = value
         End Set
     End Property
 
@@ -794,28 +794,28 @@ Partial Public Class frmMain
     ' The kind of the open file is kept in p_MyPicHeader (set by OpenImageDatabase, refined by the cache
     ' file reader from its header). Each island reads it through its own enum; a kind the enum has no
     ' member for reads as the enum's empty value.
-    Private Property bfb As x
+    Private Property FileKind As OpenFileKind
         Get
             Select Case p_MyPicHeader
-                Case MyPicHeader.IndexFile : Return x.lk
-                Case MyPicHeader.Cache32 : Return x.ll
-                Case MyPicHeader.Cache96 : Return x.lm
-                Case MyPicHeader.Cache256 : Return x.ln
-                Case MyPicHeader.Cache1024 : Return x.lo
-                Case MyPicHeader.CompoundFile : Return x.lp
-                Case MyPicHeader.SizeCache : Return x.lq
+                Case MyPicHeader.IndexFile : Return OpenFileKind.CacheIndex
+                Case MyPicHeader.Cache32 : Return OpenFileKind.Thumbs32
+                Case MyPicHeader.Cache96 : Return OpenFileKind.Thumbs96
+                Case MyPicHeader.Cache256 : Return OpenFileKind.Thumbs256
+                Case MyPicHeader.Cache1024 : Return OpenFileKind.Thumbs1024
+                Case MyPicHeader.CompoundFile : Return OpenFileKind.ThumbsDb
+                Case MyPicHeader.SizeCache : Return OpenFileKind.OtherSizeCache
             End Select
             Return Nothing
         End Get
-        Set(ByVal value As x)
+        Set(ByVal value As OpenFileKind)
             Select Case value
-                Case x.lk : p_MyPicHeader = MyPicHeader.IndexFile
-                Case x.ll : p_MyPicHeader = MyPicHeader.Cache32
-                Case x.lm : p_MyPicHeader = MyPicHeader.Cache96
-                Case x.ln : p_MyPicHeader = MyPicHeader.Cache256
-                Case x.lo : p_MyPicHeader = MyPicHeader.Cache1024
-                Case x.lp : p_MyPicHeader = MyPicHeader.CompoundFile
-                Case x.lq : p_MyPicHeader = MyPicHeader.SizeCache
+                Case OpenFileKind.CacheIndex : p_MyPicHeader = MyPicHeader.IndexFile
+                Case OpenFileKind.Thumbs32 : p_MyPicHeader = MyPicHeader.Cache32
+                Case OpenFileKind.Thumbs96 : p_MyPicHeader = MyPicHeader.Cache96
+                Case OpenFileKind.Thumbs256 : p_MyPicHeader = MyPicHeader.Cache256
+                Case OpenFileKind.Thumbs1024 : p_MyPicHeader = MyPicHeader.Cache1024
+                Case OpenFileKind.ThumbsDb : p_MyPicHeader = MyPicHeader.CompoundFile
+                Case OpenFileKind.OtherSizeCache : p_MyPicHeader = MyPicHeader.SizeCache
             End Select
         End Set
     End Property
