@@ -1,4 +1,4 @@
-''' <summary>J2/J4/J19: open a thumbcache index or size file, page through it, jump from the details list, close it.</summary>
+''' <summary>Open a thumbcache index or size file, page through it, jump from the details list, close it.</summary>
 Public Class CacheFileTests
     Implements IDisposable
     Private ReadOnly shown As New List(Of String)

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Writes small thumbcache files as the program reads them (shared/plan/formats.md §1-2): an index t_idx.db (IMMM,
+''' Writes small thumbcache files as the program reads them: an index t_idx.db (IMMM,
 ''' version 20, 40-byte records) and its companions t_32.db, t_96.db, t_256.db, t_1024.db (CMMM, version 20, 56-byte
 ''' entry headers). Entry i has hash Hash(i), FILETIME EntryTime(i), flags 0, name EntryName(i) and in each size file
 ''' a JPEG of size x size pixels (ImageBytes(i, size)). Companions are found by Replace("idx", size) on the whole

@@ -1,4 +1,4 @@
-''' <summary>Map file names (J7), copy the thumbcaches (J8), the licence re-check (J17), exit (J20).</summary>
+''' <summary>Map file names, copy the thumbcaches, the licence re-check, exit.</summary>
 Public Class MapCopyExitTests
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "mce-" & Guid.NewGuid.ToString("N"))
     Private ReadOnly shown As New List(Of String)

@@ -1,4 +1,4 @@
-''' <summary>Issue 9: preferences set through the Preferences tab, kept by SaveSettings/LoadSettings across a
+''' <summary>Preferences set through the Preferences tab, kept by SaveSettings/LoadSettings across a
 ''' restart and used; help mode through the toolbar's help item; the layout on resize.</summary>
 Public Class PreferenceTests
     ''' <summary>Runs a click; when a help popup opens (modal), records its text and closes it. Nothing when none opened.</summary>

@@ -1,4 +1,4 @@
-''' <summary>J5/J6: preview of a selected thumbnail (sizes, zoom, rotate, pan) and saving it, on files CacheFiles writes.</summary>
+''' <summary>Preview of a selected thumbnail (sizes, zoom, rotate, pan) and saving it, on files CacheFiles writes.</summary>
 Public Class PreviewTests
     Private Const Fl = BindingFlags.Instance Or BindingFlags.NonPublic
     Private Shared boxes As Boxes

@@ -1,4 +1,4 @@
-''' <summary>J9-J13: reports created, shown, updated and deleted on the Reports tab, thumbnails added and removed, comments.</summary>
+''' <summary>Reports created, shown, updated and deleted on the Reports tab, thumbnails added and removed, comments.</summary>
 Public Class ReportTests
     Implements IDisposable
     Private dir As String = Path.Combine(Path.GetTempPath(), "rpt-" & Guid.NewGuid.ToString("N"))

@@ -1,4 +1,4 @@
-''' <summary>Start-up (J1, J16, J18): Load, the background loader ok and the reports list.</summary>
+''' <summary>Start-up: Load, the background report loader and the reports list.</summary>
 Public Class StartupTests
     ' The program's own key and value names: with pass-through decoders they are the literals of ok.
     Private Const ProgKey As String = "s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr", NewInstall As String = "Xp(V!')r#$"
@@ -7,7 +7,7 @@ Public Class StartupTests
         Return Path.Combine(Path.GetTempPath(), "i4-" & Guid.NewGuid.ToString("N"))
     End Function
 
-    ''' <summary>Writes the store of data folder dir through cq: report i (from 1) has the subject subjects(i - 1)
+    ''' <summary>Writes the store of data folder dir through ReportStore: report i (from 1) has the subject subjects(i - 1)
     ''' and one thumbnail kept in the store whose key and bytes are that subject.</summary>
     Private Shared Sub WriteStore(dir As String, ParamArray subjects() As String)
         AppGlobals.LastRunInfo = dir

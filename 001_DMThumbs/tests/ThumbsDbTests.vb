@@ -1,4 +1,4 @@
-''' <summary>J3: a Thumbs.db (compound file) opened the way a file named on the command line is, and its listing.</summary>
+''' <summary>A Thumbs.db (compound file) opened the way a file named on the command line is, and its listing.</summary>
 Public Class ThumbsDbTests
     Private Shared ReadOnly Stamp As New Date(2021, 3, 4, 5, 6, 0, DateTimeKind.Local)
 
@@ -141,7 +141,7 @@ Public Class ThumbsDbTests
         End Try
     End Sub
 
-    ''' <summary>oy/pa: names all tens are divided by ten, other gaps renumbered 1..n; a name out of place rejects the file.</summary>
+    ''' <summary>LoadThumbsDbFile/RenumberEntries: names all tens are divided by ten, other gaps renumbered 1..n; a name out of place rejects the file.</summary>
     <Theory>
     <InlineData("10,20,30", True)>
     <InlineData("3,5,9", True)>

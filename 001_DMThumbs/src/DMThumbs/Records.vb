@@ -789,7 +789,7 @@ Public Delegate Sub DelegateAddlstParentFilesResults(ByVal s As String)
 
 #Region "frmMain nested types"
 Partial Class frmMain
-    ''' <summary>Kind of the loaded file: lk index, ll 32, lm 96, ln 256, lo 1024, lp Thumbs.db, lq other size cache.</summary>
+    ''' <summary>Kind of the loaded file.</summary>
     Public Enum OpenFileKind
         CacheIndex = 1
         Thumbs32

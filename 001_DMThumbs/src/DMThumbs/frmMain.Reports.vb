@@ -20,7 +20,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    ' sb(False) prepared the menu for the grid (its comment items shown): the item deletes the selected entry.
+    ' PrepareReportsPopup(False) prepared the menu for the grid (its comment items shown): the item deletes the selected entry.
     Private Sub mnuDeleteReport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeleteReport.Click
         If mnuAddComment.Available Then
             If dgv1.SelectedRows.Count = 0 Then mnuDeleteReport.Enabled = False : Exit Sub

@@ -7,12 +7,12 @@ Partial Public Class frmMain
     Private g_bStartup As Boolean = True
     ''' <summary>The form went through its first activation.</summary>
     Private stFromStart As Boolean
-    ''' <summary>Map file names through the system's own mapping database (bgz) before asking for one.</summary>
+    ''' <summary>Map file names through the system's own mapping database (MapDatabasePath) before asking for one.</summary>
     Private UseSystemMapDatabase As Boolean
-    ''' <summary>Path of the mapping database used by the map job (vw).</summary>
+    ''' <summary>Path of the mapping database used by the map job (MapFilenames).</summary>
     Private MapDatabasePath As String
 
-    ' The open file's stream (fM.4 opens it; PictureArraysInit closes it through CacheFS). Stored in p_Fs1.
+    ' The open file's stream (frmMain.OpenFile.vb opens it; PictureArraysInit closes it through CacheFS). Stored in p_Fs1.
     Private Property CurrentFileStream As System.IO.FileStream
         Get
             Return p_Fs1
@@ -207,7 +207,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The index records (pc fills them). Stored in bfd.
+    ' The index records (LoadIndexFile fills them). Stored in IndexRecords.
     Private ReadOnly Property patCacheThumbs As IndexRecord()
         Get
             Return IndexRecords
@@ -268,7 +268,7 @@ Partial Public Class frmMain
         End Get
     End Property
 
-    ' Entry count of the index file (pc). Stored in bfe.
+    ' Entry count of the index file (LoadIndexFile). Stored in IndexEntryCount.
     Private Property p_NumDataOutRecords As Integer
         Get
             Return IndexEntryCount
@@ -336,7 +336,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' Entry count of the Thumbs.db (oy). Stored in bfi.
+    ' Entry count of the Thumbs.db (LoadThumbsDbFile). Stored in ThumbsDbEntryCount.
     Private Property _ntVideos As Integer
         Get
             Return ThumbsDbEntryCount
@@ -345,7 +345,7 @@ Partial Public Class frmMain
             ThumbsDbEntryCount = value
         End Set
     End Property
-    ' The Thumbs.db rows (oy fills them). Stored in bfh.
+    ' The Thumbs.db rows (LoadThumbsDbFile fills them). Stored in ThumbsDbRows.
     Private ReadOnly Property _AllVidSongs As ThumbsDbRow()
         Get
             Return ThumbsDbRows
@@ -430,7 +430,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The index file's 32-pixel companion exists (pc). Stored in bfj.
+    ' The index file's 32-pixel companion exists (LoadIndexFile). Stored in HasThumbs32File.
     Private Property pbLoadFromT32 As Boolean
         Get
             Return HasThumbs32File
@@ -440,7 +440,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The index file's 96-pixel companion exists (pc). Stored in bfk.
+    ' The index file's 96-pixel companion exists (LoadIndexFile). Stored in HasThumbs96File.
     Private Property pbLoadFromT96 As Boolean
         Get
             Return HasThumbs96File
@@ -450,7 +450,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The index file's 256-pixel companion exists (pc). Stored in bfl.
+    ' The index file's 256-pixel companion exists (LoadIndexFile). Stored in HasThumbs256File.
     Private Property pbLoadFromT256 As Boolean
         Get
             Return HasThumbs256File
@@ -460,7 +460,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The index file's 1024-pixel companion exists (pc). Stored in bfm.
+    ' The index file's 1024-pixel companion exists (LoadIndexFile). Stored in HasThumbs1024File.
     Private Property pbLoadFromT1024 As Boolean
         Get
             Return HasThumbs1024File
@@ -488,7 +488,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The user declined to go on with a damaged index (pc); OpenImageDatabase then stops. Stored in bgm.
+    ' The user declined to go on with a damaged index (LoadIndexFile); OpenImageDatabase then stops. Stored in IndexLoadDeclined.
     Private Property p_cmdCancel As Boolean
         Get
             Return IndexLoadDeclined
@@ -498,7 +498,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The Thumbs.db entry names were tens and pa renumbered them; the thumbnail readers then accept the bitmap layout. Stored in bfr.
+    ' The Thumbs.db entry names were tens and RenumberEntries renumbered them; the thumbnail readers then accept the bitmap layout. Stored in EntriesNumberedInTens.
     Friend Property cdtb As Boolean
         Get
             Return EntriesNumberedInTens
@@ -627,7 +627,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The reports store is usable (set at start-up in ok, cleared when opening it fails). Stored in bgo.
+    ' The reports store is usable (set at start-up in LoadReportsInBackground, cleared when opening it fails). Stored in ReportStoreAvailable.
     Private Property b_Compare_Mode As Boolean
         Get
             Return ReportStoreAvailable
@@ -721,7 +721,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The report fields are being filled from the selected report (edits are not changes). Stored in bge.
+    ' The report fields are being filled from the selected report (edits are not changes). Stored in IsLoadingReport.
     Private Property R_Restoring As Boolean
         Get
             Return IsLoadingReport
@@ -731,7 +731,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The open file's records under the names Add to Report reads them by: index (bfd), size cache (_SelectedDirs), Thumbs.db (bfh).
+    ' The open file's records under the names Add to Report reads them by: index (IndexRecords), size cache (_SelectedDirs), Thumbs.db (ThumbsDbRows).
     Private ReadOnly Property listOfIDXEntries As IndexRecord()
         Get
             Return IndexRecords
@@ -761,7 +761,7 @@ Partial Public Class frmMain
         End Get
     End Property
 
-    ' Row of the last selected report. Stored in bgh.
+    ' Row of the last selected report. Stored in LastReportIndex.
     Private Property R_LastSelectedReportRow As Integer
         Get
             Return LastReportIndex
@@ -771,7 +771,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' Saving was offered because another report was selected (update the previous row). Stored in bgi.
+    ' Saving was offered because another report was selected (update the previous row). Stored in ReportSavePrompted.
     Private Property R_StartingReport As Boolean
         Get
             Return ReportSavePrompted

@@ -21,7 +21,7 @@ Public Class ReportStore
         OtherSizeCache = 7      ' other size cache file
     End Enum
 
-    ''' <summary>State of the last call: aiw none or not found, air exception (InternalException), ais no store open / no store file.</summary>
+    ''' <summary>State of the last call: NoError none or not found, ExceptionCaught exception (InternalException), NoStore no store open / no store file.</summary>
     Public Enum StoreStatus
         NoError = 0
         ExceptionCaught = 1
@@ -68,7 +68,7 @@ Public Class ReportStore
         Public ThumbsInStore As Boolean       ' thumbnails kept in the store (False: as files under AppGlobals.AppDataFolder\Thumbs)
     End Structure
 
-    ''' <summary>Report header under the names of ReportDB (≡ ct; converts both ways).</summary>
+    ''' <summary>Report header under the names of ReportDB (≡ ReportHeader; converts both ways).</summary>
     Public Structure ReportInfo
         Public ReportRowID As Integer
         Public ReportCreatedDate As Date
@@ -323,7 +323,7 @@ Public Class ReportStore
 
     ''' <summary>State of the last call.</summary>
     Public InternalError As StoreStatus
-    ''' <summary>Exception of the last call when InternalError is air.</summary>
+    ''' <summary>Exception of the last call when InternalError is ExceptionCaught.</summary>
     Public InternalException As Exception
 
     Public ReadOnly Property IsOpen As Boolean
@@ -342,12 +342,12 @@ Public Class ReportStore
         Return IO.Path.Combine(AppGlobals.AppDataFolder, "Thumbs")
     End Function
 
-    ''' <summary>Opens the store; key is the caller's opaque store argument (sa(om())).</summary>
+    ''' <summary>Opens the store; key is the caller's opaque store argument (ReverseString(GetReversedStoreKey())).</summary>
     Public Function OpenDatabase(ByVal key As String) As Boolean
         Return OpenFile(StoreFile())
     End Function
 
-    ''' <summary>Opens a store of an earlier version kept in file (import, J18).</summary>
+    ''' <summary>Opens a store of an earlier version kept in file (import).</summary>
     Public Function OpenStoreFile(ByVal file As String, ByVal key As String) As Boolean
         Return OpenFile(file)
     End Function

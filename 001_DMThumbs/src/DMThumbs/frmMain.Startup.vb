@@ -148,7 +148,7 @@ Partial Public Class frmMain
 
     Private Sub AddReportsToList(ByVal reports() As ReportStore.ReportListItem)
         '*
-        ' Subroutine oj
+        ' Subroutine AddReportsToList
         ' Purpose: Adds the given reports to the Reports listview
         '*
         Dim i As Integer
