@@ -16,13 +16,13 @@ Public Class CacheFileTests
         Next
     End Sub
 
-    ''' <summary>Starts the window and opens the file as the command line does (Load sets bgr/bgq, the first Activated runs tbStart).</summary>
+    ''' <summary>Starts the window and opens the file as the command line does (Load sets CommandLineFile/CommandLineFilePending, the first Activated runs tbStart).</summary>
     Private Function Open(ByVal file As String, Optional ByVal answer As MsgBoxResult = MsgBoxResult.Yes) As DMThumbs.frmMain
         boxes = New Boxes(shown, answer)
         Dim f = Program.Start()
         Dim fl As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
-        f.GetType().GetField("bgr", fl).SetValue(f, file)
-        f.GetType().GetField("bgq", fl).SetValue(f, True)
+        f.GetType().GetField("CommandLineFile", fl).SetValue(f, file)
+        f.GetType().GetField("CommandLineFilePending", fl).SetValue(f, True)
         Program.Run(f, "tbStart")
         Settle(f)
         Return f
@@ -77,12 +77,12 @@ Public Class CacheFileTests
             End Using
             Assert.False(f.btnPreviousPage.Enabled)
             ' Next / Previous
-            Program.Run(f, "ru", f.btnNextPage, EventArgs.Empty)
+            Program.Run(f, "btnNextPage_Click", f.btnNextPage, EventArgs.Empty)
             Assert.Equal("Wipo+F-2 of 2", f.lblPage.Text)
             Assert.Equal({Hex(CacheFiles.Hash(15)) & "|RJKK", Hex(CacheFiles.Hash(16)) & "|RJKK", Hex(CacheFiles.Hash(17)) & "|RJKK"}, Page(f))
             Assert.False(f.btnNextPage.Enabled)
             Assert.True(f.btnPreviousPage.Enabled)
-            Program.Run(f, "rv", f.btnPreviousPage, EventArgs.Empty)
+            Program.Run(f, "btnPreviousPage_Click", f.btnPreviousPage, EventArgs.Empty)
             Assert.Equal("Wipo+F-1 of 2", f.lblPage.Text)
             Assert.Equal(p1, Page(f))
             ' the timer selects the first thumbnail once nothing is selected
@@ -123,7 +123,7 @@ Public Class CacheFileTests
             For i As Integer = 0 To 14
                 Assert.Equal(CacheFiles.EntryName(i) & If(i < 5, "|96", "|NEED"), p1(i))
             Next
-            Program.Run(f, "ru", f.btnNextPage, EventArgs.Empty)
+            Program.Run(f, "btnNextPage_Click", f.btnNextPage, EventArgs.Empty)
             Assert.Equal("Wipo+F-2$tl'2", f.lblPage.Text)
             Assert.Equal({CacheFiles.EntryName(15) & "|NEED", CacheFiles.EntryName(16) & "|NEED"}, Page(f))
             Jump(f, 4)

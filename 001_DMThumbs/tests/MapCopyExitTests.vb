@@ -22,10 +22,10 @@ Public Class MapCopyExitTests
     Private Function OpenCache(ByVal count As Integer) As frmMain
         Dim idx As String = CacheFiles.WriteIndexSet(Path.Combine(dir, "c"), count)
         Dim f As frmMain = Program.Start()
-        GetType(frmMain).GetField("bgr", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, idx)
-        GetType(frmMain).GetField("bgq", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, True)
+        GetType(frmMain).GetField("CommandLineFile", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, idx)
+        GetType(frmMain).GetField("CommandLineFilePending", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, True)
         Program.Run(f, "tbStart")
-        WaitFor(Function() CStr(Program.Field(f, "p_MD5HashStr")) <> "" AndAlso Not CBool(Program.Field(f, "bgd")) AndAlso File.Exists(Path.Combine(AppGlobals.AppDataFolder, "dmthreps.gdb")))
+        WaitFor(Function() CStr(Program.Field(f, "p_MD5HashStr")) <> "" AndAlso Not CBool(Program.Field(f, "ReportStoreBusy")) AndAlso File.Exists(Path.Combine(AppGlobals.AppDataFolder, "dmthreps.gdb")))
         Return f
     End Function
 

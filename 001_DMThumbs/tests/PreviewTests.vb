@@ -7,8 +7,8 @@ Public Class PreviewTests
     Private Shared Function Open(ByVal file As String, ByVal shown As List(Of String)) As DMThumbs.frmMain
         boxes = New Boxes(shown, MsgBoxResult.Yes)
         Dim f = Program.Start()
-        GetType(DMThumbs.frmMain).GetField("bgr", Fl).SetValue(f, file)
-        GetType(DMThumbs.frmMain).GetField("bgq", Fl).SetValue(f, True)
+        GetType(DMThumbs.frmMain).GetField("CommandLineFile", Fl).SetValue(f, file)
+        GetType(DMThumbs.frmMain).GetField("CommandLineFilePending", Fl).SetValue(f, True)
         Program.Run(f, "tbStart")
         Application.DoEvents()
         Return f
@@ -135,7 +135,7 @@ Public Class PreviewTests
             Click(f, "btnRotateLeft_Click", 1)
             Assert.Equal(New Size(50, 100), f.picThumb.Image.Size)
             Assert.Equal(New Size(100, 200), DMThumbs.AppGlobals.g_Image.Size)
-            Click(f, "rl", 1)
+            Click(f, "btnRotateRight_Click", 1)
             Assert.Equal(New Size(100, 50), f.picThumb.Image.Size)
             Assert.Empty(shown)
         Finally
@@ -170,10 +170,10 @@ Public Class PreviewTests
         Dim f = Open(CacheFiles.WriteIndexSet(dir, 4), shown)
         Try
             Pick(f, 2)
-            SaveAs(f, "rr", Path.Combine(dir, "cached.jpg"))
+            SaveAs(f, "mnuFileSaveCached_Click", Path.Combine(dir, "cached.jpg"))
             Assert.Equal(CacheFiles.ImageBytes(2, 256), File.ReadAllBytes(Path.Combine(dir, "cached.jpg")))
             Click(f, "btnZoomIn_Click", 1)
-            SaveAs(f, "rs", Path.Combine(dir, "view.bmp"))
+            SaveAs(f, "mnuFileSaveCurrent_Click", Path.Combine(dir, "view.bmp"))
             Using img = Image.FromFile(Path.Combine(dir, "view.bmp"))
                 Assert.Equal(ImageFormat.Bmp, img.RawFormat)
                 Assert.Equal(New Size(320, 320), img.Size)

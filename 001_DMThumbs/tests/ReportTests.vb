@@ -17,7 +17,7 @@ Public Class ReportTests
         boxes = New Boxes(shown)
         Dim f = Program.Start()
         WaitFor(Function() File.Exists(Path.Combine(dir, "data", "dmthreps.gdb")) OrElse shown.Count > 0)
-        WaitFor(Function() Not CBool(Program.Field(f, "bgd")))
+        WaitFor(Function() Not CBool(Program.Field(f, "ReportStoreBusy")))
         If cache IsNot Nothing Then OpenCache(f, cache)
         f.TabC.SelectedIndex = 1
         Application.DoEvents()
@@ -26,9 +26,9 @@ Public Class ReportTests
 
     ''' <summary>Opens cache as a file named on the command line is opened (closing the open one), and waits until its MD5 is known.</summary>
     Private Shared Sub OpenCache(ByVal f As frmMain, ByVal cache As String)
-        If CStr(Program.Field(f, "p_FullPath")) <> "" Then Program.Run(f, "ry")   ' Close first
-        For Each n In {"bgr", "bgq", "p_MD5HashStr"}
-            f.GetType().GetField(n, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, If(n = "bgr", CObj(cache), If(n = "bgq", CObj(True), "")))
+        If CStr(Program.Field(f, "p_FullPath")) <> "" Then Program.Run(f, "CloseFile")   ' Close first
+        For Each n In {"CommandLineFile", "CommandLineFilePending", "p_MD5HashStr"}
+            f.GetType().GetField(n, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, If(n = "CommandLineFile", CObj(cache), If(n = "CommandLineFilePending", CObj(True), "")))
         Next
         Program.Run(f, "tbStart")
         WaitFor(Function() CStr(Program.Field(f, "p_MD5HashStr")) <> "")
@@ -155,7 +155,7 @@ Public Class ReportTests
             Assert.Equal(0, f.dgv1.Rows.Count)
 
             shown.Clear()                                        ' the list's menu: delete the report
-            Program.Run(f, "sd", f.lvwReports, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+            Program.Run(f, "lvwReports_MouseUp", f.lvwReports, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
             Program.Run(f, "mnuDeleteReport_Click", f.mnuDeleteReport, EventArgs.Empty)
             f.reportsPopup.Close()
             Assert.Single(shown)                                 ' the confirmation
@@ -206,7 +206,7 @@ Public Class ReportTests
             Reselect(f)
             Assert.Equal({"pic0.jpg", "pic1.jpg", "pic6.jpg"}, Cells(f, 2))
             Assert.Equal({"256 x 256", "1024 x 1024", ""}, Cells(f, 5))    ' the first at the shown size
-            Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.cx
+            Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.ReportThumb
             Assert.True(store.OpenStore("") AndAlso store.GetReportThumbIds(1, ids) AndAlso store.GetReportThumb(ids(2), True, True, t))
             store.CloseStore()
             Assert.Equal("pic6.jpg", t.LastEntryName)
@@ -250,7 +250,7 @@ Public Class ReportTests
                     Assert.Equal({"pic0.jpg", "pic1.jpg"}, Cells(f, 2))
                     Assert.Equal({"256 x 256", "1024 x 1024"}, Cells(f, 5))
                 Next
-                Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.cx
+                Dim store As New ReportStore, ids() As Integer = Nothing, t As New ReportStore.ReportThumb
                 Assert.True(store.OpenStore(""))
                 For Each report In {1, 2}                        ' each report holds its own two, with their pictures
                     Assert.True(store.GetReportThumbIds(report, ids))

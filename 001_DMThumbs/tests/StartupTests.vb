@@ -1,6 +1,6 @@
 ''' <summary>Start-up: Load, the background report loader and the reports list.</summary>
 Public Class StartupTests
-    ' The program's own key and value names: with pass-through decoders they are the literals of ok.
+    ' The program's own key and value names: with pass-through decoders they are the literals of LoadReportsInBackground.
     Private Const ProgKey As String = "s5-<@+=1)pA56@FDDJ3w&U/DRKAS=olr", NewInstall As String = "Xp(V!')r#$"
 
     Private Shared Function NewDir() As String
@@ -15,17 +15,17 @@ Public Class StartupTests
         Assert.True(s.CreateStore("") AndAlso s.OpenStore(""))
         For i = 1 To subjects.Length
             Dim r As New ReportStore.ReportHeader With {.Id = i, .ReportDate = New Date(2020, 1, i), .PreparedBy = "by" & i, .Subject = subjects(i - 1), .ThumbCount = 10 * i, .ThumbsInStore = True}
-            Assert.True(s.AddReport(r) AndAlso s.AddThumbToReport(New ReportStore.cx With {.OwnerReportId = i, .PathFirstLevel = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
+            Assert.True(s.AddReport(r) AndAlso s.AddThumbToReport(New ReportStore.ReportThumb With {.OwnerReportId = i, .PathFirstLevel = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
         Next
         s.CloseStore()
     End Sub
 
-    ''' <summary>Pumps messages until done holds and the loader thread ok has ended (bgd False), twice in a row.</summary>
+    ''' <summary>Pumps messages until done holds and the loader thread LoadReportsInBackground has ended (ReportStoreBusy False), twice in a row.</summary>
     Private Shared Sub WaitLoader(f As frmMain, done As Func(Of Boolean))
         Dim n = 0, stable = 0
         Do While stable < 2 AndAlso n < 300
             Application.DoEvents() : Threading.Thread.Sleep(20) : n += 1
-            stable = If(done() AndAlso Not CBool(Program.Field(f, "bgd")), stable + 1, 0)
+            stable = If(done() AndAlso Not CBool(Program.Field(f, "ReportStoreBusy")), stable + 1, 0)
         Loop
     End Sub
 
@@ -93,7 +93,7 @@ Public Class StartupTests
             Assert.Single(prompts)
             Assert.Equal(0, boxes.OffThread)   ' the loader's question, on the window's thread
             Assert.Equal({Row(1, "New case", 1), Row(1, "Old case", 2)}, Rows(f))
-            Dim s As New ReportStore, ids() As Integer = Nothing, t As ReportStore.cx
+            Dim s As New ReportStore, ids() As Integer = Nothing, t As ReportStore.ReportThumb
             Assert.True(s.OpenStore("") AndAlso s.GetReportThumbIds(2, ids) AndAlso ids.Length = 1 AndAlso s.GetReportThumb(ids(0), True, True, t))
             s.CloseStore()
             Assert.Equal("Old case", Text.Encoding.ASCII.GetString(t.pData))
@@ -110,7 +110,7 @@ Public Class StartupTests
             End Using
         End Try
     End Sub
-    ''' <summary>My.Application.DoEvents, which the start-up loader ok calls on its own thread, pumps messages on the
+    ''' <summary>My.Application.DoEvents, which the start-up loader LoadReportsInBackground calls on its own thread, pumps messages on the
     ''' window's thread only: on another thread it leaves even that thread's own messages alone, as Windows does.</summary>
     <Fact>
     Public Sub DoEventsPumpsOnlyOnTheWindowsThread()

@@ -68,7 +68,7 @@ Public Class ThumbsDbTests
 
     Private Shared boxes As Boxes
 
-    ''' <summary>Starts the window as MyApplication does with file named on the command line (Load keeps bgr/bgq, the
+    ''' <summary>Starts the window as MyApplication does with file named on the command line (Load keeps CommandLineFile/CommandLineFilePending, the
     ''' first Shown/Activated runs tbStart); shown collects the boxes.</summary>
     Private Shared Function Open(ByVal file As String, ByVal shown As List(Of String)) As DMThumbs.frmMain
         boxes = New Boxes(shown, MsgBoxResult.Ok)
@@ -76,8 +76,8 @@ Public Class ThumbsDbTests
         Dim app As Object = Program.MyApplication()
         app.GetType().GetMethod("OnCreateMainForm", fl).Invoke(app, Nothing)
         Dim f As DMThumbs.frmMain = app.GetType().GetProperty("MainForm", fl Or Reflection.BindingFlags.Public).GetValue(app)
-        GetType(DMThumbs.frmMain).GetField("bgr", fl).SetValue(f, file)
-        GetType(DMThumbs.frmMain).GetField("bgq", fl).SetValue(f, True)
+        GetType(DMThumbs.frmMain).GetField("CommandLineFile", fl).SetValue(f, file)
+        GetType(DMThumbs.frmMain).GetField("CommandLineFilePending", fl).SetValue(f, True)
         f.Show()
         Application.DoEvents()
         Return f

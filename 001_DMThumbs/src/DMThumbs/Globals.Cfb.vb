@@ -18,7 +18,7 @@ Public Structure CompoundHeader
     End Property
 End Structure
 
-''' <summary>Compound-file directory entry (acx name, ada type: 0 empty, 2 stream, 5 root; adb unused slot).</summary>
+''' <summary>Compound-file directory entry (EntryType: 0 empty, 2 stream, 5 root).</summary>
 Public Structure clsExportImage1
     Public EntryName As String
     Public EntryType As Integer
@@ -147,14 +147,14 @@ Partial Module AppGlobals
         Return True
     End Function
 
-    ''' <summary>Reads the FAT sectors that the header lists into vl.</summary>
+    ''' <summary>Reads the FAT sectors that the header lists into SectorTable.</summary>
     Public Function ReadAllocationTable(ByVal fs As System.IO.Stream) As Boolean
         SectorTable = New Integer(-1) {}
         If g_ZoomPercentage Is Nothing OrElse g_ZoomPercentage.Length = 0 Then Return False
         Return CfReadFat(fs, 0)
     End Function
 
-    ''' <summary>Follows the extended master table and appends the FAT sectors it lists to vl.</summary>
+    ''' <summary>Follows the extended master table and appends the FAT sectors it lists to SectorTable.</summary>
     Public Function ReadExtendedTable(ByVal fs As System.IO.Stream) As Boolean
         Dim first As Integer = g_ZoomPercentage.Length
         Dim size As Integer = gCacheHeader.lThumbSize
@@ -193,7 +193,7 @@ Partial Module AppGlobals
         Return True
     End Function
 
-    ''' <summary>Reads every directory slot, in order, into siImageInfo; vp is their number.</summary>
+    ''' <summary>Reads every directory slot, in order, into siImageInfo; DirectoryEntryCount is their number.</summary>
     Public Function ReadDirectoryEntries(ByVal fs As System.IO.Stream) As Boolean
         Dim chain() As Integer = Nothing
         Dim size As Integer = gCacheHeader.lThumbSize
@@ -213,7 +213,7 @@ Partial Module AppGlobals
         Return True
     End Function
 
-    ''' <summary>Reads the Catalog stream into vs/vr and marks its directory slot unused, so that only thumbnails are listed.</summary>
+    ''' <summary>Reads the Catalog stream into CatalogEntries/CatalogEntryCount and marks its directory slot unused, so that only thumbnails are listed.</summary>
     Public Function ReadCatalog(ByVal fs As System.IO.Stream) As Boolean
         CatalogEntryCount = 0
         ReDim CatalogEntries(0)

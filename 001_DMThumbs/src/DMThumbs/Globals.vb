@@ -74,13 +74,13 @@ Partial Module AppGlobals
         Return instruction & vbCrLf & vbCrLf & message
     End Function
 
-    ''' <summary>Icons of anh (values of MsgBoxStyle).</summary>
+    ''' <summary>Icons of ShowTaskDialog (values of MsgBoxStyle).</summary>
     Public Enum DialogIcon
         Question = MsgBoxStyle.Question
         Information = MsgBoxStyle.Information
     End Enum
 
-    ''' <summary>Buttons of anh (values of MsgBoxStyle).</summary>
+    ''' <summary>Buttons of ShowTaskDialog (values of MsgBoxStyle).</summary>
     Public Enum DialogButtons
         OkOnly = MsgBoxStyle.OkOnly
         YesNo = MsgBoxStyle.YesNo
@@ -88,7 +88,7 @@ Partial Module AppGlobals
         YesNoCancel = MsgBoxStyle.YesNoCancel
     End Enum
 
-    ''' <summary>Answer of anh (values of MsgBoxResult).</summary>
+    ''' <summary>Answer of ShowTaskDialog (values of MsgBoxResult).</summary>
     Public Enum DialogOutcome
         Yes = MsgBoxResult.Yes
         No = MsgBoxResult.No
@@ -666,7 +666,7 @@ Partial Module AppGlobals
         End Set
     End Property
 
-    ' Other names of the active report (vf) and of the open file's report (gOptions, AppDefault: the listing colours the
+    ' Other names of the active report (ActiveReport) and of the open file's report (gOptions, AppDefault: the listing colours the
     ' file's thumbnails by it); their members are the extension functions in ReportNames.
     Public Property selectedReport As ReportStore.ReportHeader
         Get

@@ -482,7 +482,7 @@ Public Enum enuDbThumbType
     NoThumbType
 End Enum
 
-''' <summary>Kind of the opened file: mp 32, mp1 256, mp2 compound file, mp3 size cache, mp4 index, mp5 96, mp7 1024.</summary>
+''' <summary>Kind of the opened file.</summary>
 Public Enum MyPicHeader
     Cache32 = 1
     Cache256

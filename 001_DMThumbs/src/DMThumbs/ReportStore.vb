@@ -149,7 +149,7 @@ Public Class ReportStore
     End Structure
 
     ''' <summary>Report thumbnail (≡ ThumbInfo ≡ sThumbInfo); the fields fill the report grid dgv1.</summary>
-    Public Structure cx
+    Public Structure ReportThumb
         Public OwnerReportId As Integer               ' report id
         Public ReportEntryID As Integer     ' thumbnail id
         Public PathFirstLevel As String     ' entry key (File ID)
@@ -167,7 +167,7 @@ Public Class ReportStore
         Public ImageFileName As String                ' image file name under AppGlobals.AppDataFolder\Thumbs when not kept in the store
     End Structure
 
-    ''' <summary>Report thumbnail under the names of ReportDB (≡ cx; converts both ways).</summary>
+    ''' <summary>Report thumbnail under the names of ReportDB (≡ ReportThumb; converts both ways).</summary>
     Public Structure ThumbInfo
         Public ThumbID As Integer
         Public ReportRowID As Integer
@@ -186,8 +186,8 @@ Public Class ReportStore
         Public ReportHash As String
         Public ReportLocationType As String
 
-        Public Shared Widening Operator CType(ByVal t As ThumbInfo) As cx
-            Dim c As cx
+        Public Shared Widening Operator CType(ByVal t As ThumbInfo) As ReportThumb
+            Dim c As ReportThumb
             c.ReportEntryID = t.ThumbID
             c.OwnerReportId = t.ReportRowID
             c.PathFirstLevel = t.FullFilenamePath
@@ -203,7 +203,7 @@ Public Class ReportStore
             Return c
         End Operator
 
-        Public Shared Widening Operator CType(ByVal t As cx) As ThumbInfo
+        Public Shared Widening Operator CType(ByVal t As ReportThumb) As ThumbInfo
             Dim i As ThumbInfo
             i.ThumbID = t.ReportEntryID
             i.ReportRowID = t.OwnerReportId
@@ -221,7 +221,7 @@ Public Class ReportStore
         End Operator
     End Structure
 
-    ''' <summary>Report thumbnail under the names of cDirectoryInfo (≡ cx; converts both ways).</summary>
+    ''' <summary>Report thumbnail under the names of cDirectoryInfo (≡ ReportThumb; converts both ways).</summary>
     Public Structure sThumbInfo
         Public ThumbID As Integer                   ' report id
         Public ReportEntryID As Integer             ' thumbnail id
@@ -238,8 +238,8 @@ Public Class ReportStore
         Public ThumbCopynumberInReport As String    ' shown in the Vista Filemapping column
         Public pData As Byte()
 
-        Public Shared Widening Operator CType(ByVal s As sThumbInfo) As cx
-            Dim t As cx
+        Public Shared Widening Operator CType(ByVal s As sThumbInfo) As ReportThumb
+            Dim t As ReportThumb
             t.OwnerReportId = s.ThumbID
             t.ReportEntryID = s.ReportEntryID
             t.PathFirstLevel = s.PathFirstLevel
@@ -256,7 +256,7 @@ Public Class ReportStore
             Return t
         End Operator
 
-        Public Shared Widening Operator CType(ByVal t As cx) As sThumbInfo
+        Public Shared Widening Operator CType(ByVal t As ReportThumb) As sThumbInfo
             Dim s As sThumbInfo
             s.ThumbID = t.OwnerReportId
             s.ReportEntryID = t.ReportEntryID
@@ -541,8 +541,8 @@ Public Class ReportStore
         r("ThumbsInStore") = h.ThumbsInStore
     End Sub
 
-    Private Shared Function ReadThumb(ByVal r As DataRow, ByVal withImage As Boolean) As cx
-        Dim t As cx
+    Private Shared Function ReadThumb(ByVal r As DataRow, ByVal withImage As Boolean) As ReportThumb
+        Dim t As ReportThumb
         t.ReportEntryID = Num(r, "Id")
         t.OwnerReportId = Num(r, "ReportId")
         t.PathFirstLevel = Txt(r, "EntryKey")
@@ -561,7 +561,7 @@ Public Class ReportStore
         Return t
     End Function
 
-    Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As cx)
+    Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As ReportThumb)
         r("Id") = t.ReportEntryID
         r("ReportId") = t.OwnerReportId
         If t.PathFirstLevel Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = t.PathFirstLevel
@@ -729,7 +729,7 @@ Public Class ReportStore
     End Function
 
     ''' <summary>The thumbnail with that id; withImage brings the image bytes kept in the store.</summary>
-    Public Function GetReportThumb(ByVal id As Integer, ByVal withImage As Boolean, ByVal fill As Boolean, ByRef thumb As cx) As Boolean
+    Public Function GetReportThumb(ByVal id As Integer, ByVal withImage As Boolean, ByVal fill As Boolean, ByRef thumb As ReportThumb) As Boolean
         If Not Ready() Then Return False
         Try
             Dim r As DataRow = data.Tables(TThumbs).Rows.Find(id)
@@ -742,7 +742,7 @@ Public Class ReportStore
     End Function
 
     ''' <summary>Adds a thumbnail to the report thumb.ajx; the report decides where its image is kept.</summary>
-    Public Function AddThumbToReport(ByVal thumb As cx, ByVal report As ReportHeader) As Boolean
+    Public Function AddThumbToReport(ByVal thumb As ReportThumb, ByVal report As ReportHeader) As Boolean
         Return AddThumb(thumb, report.ThumbsInStore)
     End Function
 
@@ -751,7 +751,7 @@ Public Class ReportStore
         If Not Ready() Then Return False
         Dim report As ReportHeader
         If Not FindSession("", thumb.ThumbID, True, report) Then Return False
-        Dim t As cx = thumb
+        Dim t As ReportThumb = thumb
         If Not AddThumb(t, report.ThumbsInStore) Then Return False
         thumb.ReportEntryID = t.ReportEntryID
         Return True
@@ -789,7 +789,7 @@ Public Class ReportStore
 
     ''' <summary>Stores a thumbnail under the next id; an image not kept in the store goes to AppGlobals.AppDataFolder\Thumbs\&lt;id&gt;.dat
     ''' unless the thumbnail already names its file.</summary>
-    Private Function AddThumb(ByRef thumb As cx, ByVal inStore As Boolean) As Boolean
+    Private Function AddThumb(ByRef thumb As ReportThumb, ByVal inStore As Boolean) As Boolean
         If Not Ready() Then Return False
         Try
             thumb.ReportEntryID = LastId(TThumbs) + 1
@@ -837,7 +837,7 @@ Public Class ReportStore
             grid.Rows.Clear()
             For Each r As DataRow In Ordered(TThumbs)
                 If Num(r, "ReportId") <> reportId Then Continue For
-                Dim t As cx = ReadThumb(r, True)
+                Dim t As ReportThumb = ReadThumb(r, True)
                 Dim bytes() As Byte = t.pData
                 If Not HasImage(bytes) AndAlso t.ImageFileName <> "" Then
                     Dim file As String = IO.Path.Combine(ThumbsFolder(), t.ImageFileName)

@@ -23,12 +23,12 @@ Partial Public Class frmMain
         CheckIfRegistered()
     End Sub
 
-    ''' <summary>First activation: opens the file named on the command line (bgr, set in Load) through
+    ''' <summary>First activation: opens the file named on the command line (CommandLineFile, set in Load) through
     ''' OpenImageDatabase's own no-dialog path.</summary>
     Private Sub tbStart()
-        If bgq Then
-            bgq = False
-            p_SetTxtLastPathTemp = bgr
+        If CommandLineFilePending Then
+            CommandLineFilePending = False
+            p_SetTxtLastPathTemp = CommandLineFile
             p_SetTxtLastPath = True
             OpenImageDatabase()
         End If
@@ -352,7 +352,7 @@ Partial Public Class frmMain
         btnUpdateReport_Click(sender, e)
     End Sub
     Private Sub RecentFileOpen()
-        ry()
+        CloseFile()
     End Sub
     Private Sub ChangeColorState()
         ClearReportsTab()

@@ -23,7 +23,7 @@ Namespace DMThumbs
             'One final check to see if there is a backgrounder importing
             '  to the cache DB
             '=====================================================================
-            If bgd = True Then
+            If ReportStoreBusy = True Then
                 AppGlobals.ShowError(AppGlobals.DecodeText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "DM Thumbs", Me.Handle, AppGlobals.DecodeText(""))
                 Exit Sub
             End If

@@ -18,7 +18,7 @@ Partial Public Class frmMain
 	Private ReportSavePrompted As Boolean
 	Private UntitledCounter As Integer
 
-	Private Sub rl(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRotateRight.Click
+	Private Sub btnRotateRight_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRotateRight.Click
 		If picThumb.Image Is Nothing = True Then
 			btnRotateLeft.Enabled = False
 			btnRotateRight.Enabled = False
@@ -68,12 +68,12 @@ Partial Public Class frmMain
 		RotateImageLeft(sender, e)
 	End Sub
 	Private Sub mnuRotateRight_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRotateRight.Click
-		rl(sender, e)
+		btnRotateRight_Click(sender, e)
 	End Sub
 	Private Sub mnuSaveThumb_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSaveThumb.Click
 		
 	End Sub
-	Private Sub rr(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCached.Click
+	Private Sub mnuFileSaveCached_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCached.Click
 		Dim outFile As FileStream
 		Dim slashPos As Integer
 		Dim FileString As String
@@ -142,7 +142,7 @@ Partial Public Class frmMain
 		End With
 		
 	End Sub
-	Private Sub rs(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCurrent.Click
+	Private Sub mnuFileSaveCurrent_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileSaveCurrent.Click
 		Dim outFile As FileStream
 		Dim slashPos As Integer
 		Dim FileString As String
@@ -207,10 +207,10 @@ Partial Public Class frmMain
 		End With
 	End Sub
 	Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
-		rs(sender, e)
+		mnuFileSaveCurrent_Click(sender, e)
 	End Sub
 	
-	Private Sub ru(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
+	Private Sub btnNextPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNextPage.Click
 		If IsThumbCacheFile = True Then
 			If FileKind = OpenFileKind.CacheIndex Then
 				If CurrentPage < IndexPageCount Then
@@ -233,7 +233,7 @@ Partial Public Class frmMain
 			End If
 		End If
 	End Sub
-	Private Sub rv(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPreviousPage.Click
+	Private Sub btnPreviousPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPreviousPage.Click
 		If CurrentPage > 1 Then
 			ShowPage(CurrentPage - 1)
 		Else
@@ -307,7 +307,7 @@ Partial Public Class frmMain
 			End If
 		End If
 	End Sub
-	Private Sub ry() Handles TS1.Btn1CloseClick
+	Private Sub CloseFile() Handles TS1.Btn1CloseClick
 		ClearState()
 		TS1.Btn1Close.Enabled = False
 		UpdateReportButtons()
@@ -404,7 +404,7 @@ Partial Public Class frmMain
 			End With
 		End If
 	End Sub
-	Private Sub sd(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseUp
+	Private Sub lvwReports_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwReports.MouseUp
 		If My.Computer.Mouse.ButtonsSwapped = False Then
 			If e.Button = MouseButtons.Right Then
 				PrepareReportsPopup(True)
@@ -464,13 +464,13 @@ Partial Public Class frmMain
 			
 			Dim reportId As Integer = lvwReports.SelectedItems(0).Tag
 			
-			bgd = True
+			ReportStoreBusy = True
 			Me.Cursor = Cursors.WaitCursor
 			
 			success = reports.FindReport("", reportId, True, ActiveReport)
 			
 			Me.Cursor = Cursors.Default
-			bgd = False
+			ReportStoreBusy = False
 			
 			If success = False Then
 				If reports.InternalError <> ReportStore.StoreStatus.NoError Then

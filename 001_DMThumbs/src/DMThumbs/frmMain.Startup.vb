@@ -16,12 +16,12 @@ Partial Public Class frmMain
 
 
 
-    Private bgd As Boolean
+    Private ReportStoreBusy As Boolean
 
     Private ReportStoreAvailable As Boolean
     Private bgp As Boolean
-    Private bgq As Boolean
-    Private bgr As String
+    Private CommandLineFilePending As Boolean
+    Private CommandLineFile As String
     Private LastFormWidth As Integer
     Private LastFormHeight As Integer
 
@@ -115,8 +115,8 @@ Partial Public Class frmMain
         For Each arg In My.Application.CommandLineArgs
 
             If My.Computer.FileSystem.FileExists(arg) Then
-                bgr = arg
-                bgq = True
+                CommandLineFile = arg
+                CommandLineFilePending = True
             End If
         Next
 
@@ -338,7 +338,7 @@ Partial Public Class frmMain
                                                     Dim arrThumbKeyHost(0) As Integer
                                                     prr = dbTemp.GetReportThumbIds(oldKey, arrThumbKeyHost)
                                                     If prr = True Then
-                                                        Dim xrf As New ReportStore.cx
+                                                        Dim xrf As New ReportStore.ReportThumb
                                                         Dim tk As String
                                                         Dim tempFilePath As String
                                                         Dim tempCopyToPath As String
@@ -450,7 +450,7 @@ Partial Public Class frmMain
         End If
 
         If prr = True Then
-            bgd = True
+            ReportStoreBusy = True
 
             ' Attempt to create a connection to the reports table
             prr = hi1.OpenStore(documentsPath)
@@ -506,7 +506,7 @@ Partial Public Class frmMain
             UpdateReportButtons()
         End If
 
-        bgd = False
+        ReportStoreBusy = False
 
     End Sub
     Private Sub ClearReportsTab()

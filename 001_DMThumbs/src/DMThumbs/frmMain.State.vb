@@ -677,29 +677,29 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The reports store is busy (reports list or a report's thumbnails loading). Stored in bgd.
+    ' The reports store is busy (reports list or a report's thumbnails loading). Stored in ReportStoreBusy.
     Private Property CacheInUse As Boolean
         Get
-            Return bgd
+            Return ReportStoreBusy
         End Get
         Set(ByVal value As Boolean)
-            bgd = value
+            ReportStoreBusy = value
         End Set
     End Property
     Private Property Abort_Add As Boolean
         Get
-            Return bgd
+            Return ReportStoreBusy
         End Get
         Set(ByVal value As Boolean)
-            bgd = value
+            ReportStoreBusy = value
         End Set
     End Property
     Private Property Abort_Load As Boolean
         Get
-            Return bgd
+            Return ReportStoreBusy
         End Get
         Set(ByVal value As Boolean)
-            bgd = value
+            ReportStoreBusy = value
         End Set
     End Property
 
