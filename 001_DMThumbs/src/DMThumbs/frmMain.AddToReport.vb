@@ -164,7 +164,7 @@ Partial Public Class frmMain
             part2 = (listOfIDXEntries(actualThumbNumberInList).lastModified.lastModifiedHigh) * 256 * 256 * 256 * 256
             lastwroteFltTime = part1 + part2
             actualThumbInfos.LastModified = DateTime.FromFileTime(lastwroteFltTime)
-            actualThumbInfos.LastModifiedFlt = CDbl(actualThumbInfos.LastModified.ToOADate)
+            actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
             actualThumbInfos.PathFirstLevel = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
 
 
@@ -293,7 +293,7 @@ Partial Public Class frmMain
 
         ElseIf Me.listOfIDX = ListSource.ThumbsDB Then
             actualThumbInfos.LastModified = listOfThumbsDBEntries(actualThumbNumberInList).ThumbDateTime
-            actualThumbInfos.LastModifiedFlt = CDbl(actualThumbInfos.LastModified.ToOADate)
+            actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
             actualThumbInfos.PathFirstLevel = CStr(actualThumbNumberInList)
 
             actualThumbInfos.LastEntryName = listOfThumbsDBEntries(actualThumbNumberInList).ThumbName
@@ -387,7 +387,7 @@ Partial Public Class frmMain
             part2 = (listOfIDXEntries(actualThumbNumberInList).lastModified.lastModifiedHigh) * 256 * 256 * 256 * 256
             lastwroteFltTime = part1 + part2
             actualThumbInfos.LastModified = DateTime.FromFileTime(lastwroteFltTime)
-            actualThumbInfos.LastModifiedFlt = CDbl(actualThumbInfos.LastModified.ToOADate)
+            actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
 
             actualThumbInfos.PathFirstLevel = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
 
@@ -513,7 +513,7 @@ Partial Public Class frmMain
         ElseIf Me.listOfIDX = ListSource.ThumbsDB Then
 
             actualThumbInfos.LastModified = listOfThumbsDBEntries(actualThumbNumberInList).ThumbDateTime
-            actualThumbInfos.LastModifiedFlt = CDbl(actualThumbInfos.LastModified.ToOADate)
+            actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
             actualThumbInfos.PathFirstLevel = CStr(actualThumbNumberInList)
 
             actualThumbInfos.LastEntryName = listOfThumbsDBEntries(actualThumbNumberInList).ThumbName

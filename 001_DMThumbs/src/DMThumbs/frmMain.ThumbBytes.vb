@@ -221,7 +221,7 @@ Partial Public Class frmMain
 
                 If FileSize <> CLng(info.Height) * w4 Then
 
-                    If FileSize = CLng(info.Height) * w4 + (CInt(info.Height) * w4) / 3 Then
+                    If FileSize = CLng(info.Height) * w4 + (info.Height * w4) / 3 Then
                         MVI = True
                     Else
                         Return Nothing
@@ -245,7 +245,7 @@ Partial Public Class frmMain
                     ReDim bytThumb(FileSize - 1)
                 Else
                     ReDim bytMVIData(FileSize - 1)
-                    nSize = CInt(info.Height) * w4
+                    nSize = info.Height * w4
                     ReDim bytThumb(nSize - 1)
                 End If
                 OBn = FileSize
@@ -528,12 +528,12 @@ Partial Public Class frmMain
         ReDim arByte(thumblength - 1)
 
         If bAlready = False Then
-            If CInt(thumblength + thumboffset) > fsx.Length Then
+            If thumblength + thumboffset > fsx.Length Then
                 fsx.Close()
                 Return Nothing
             End If
         Else
-            If CInt(thumblength + thumboffset) > fsSource.Length Then
+            If thumblength + thumboffset > fsSource.Length Then
                 Return Nothing
             End If
         End If
@@ -605,12 +605,12 @@ Partial Public Class frmMain
         ReDim arByte(thumblength - 1)
 
         If bAlready = False Then
-            If CInt(thumblength + thumboffset) > fsx.Length Then
+            If thumblength + thumboffset > fsx.Length Then
                 fsx.Close()
                 Return Nothing
             End If
         Else
-            If CInt(thumblength + thumboffset) > fsSource.Length Then
+            If thumblength + thumboffset > fsSource.Length Then
                 Return Nothing
             End If
         End If

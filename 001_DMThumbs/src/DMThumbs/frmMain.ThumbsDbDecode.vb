@@ -213,7 +213,7 @@ Partial Public Class frmMain
                 ' four. Any other size gives no image.
                 If iBits <> CLng(gJPGHeader.lImageHeight) * iRowLen Then
                     If iBits = CLng(gJPGHeader.lImageHeight) * iRowLen + _
-                           (CInt(gJPGHeader.lImageHeight) * iRowLen / 3) Then
+                           (gJPGHeader.lImageHeight * iRowLen / 3) Then
                         bRotate90 = True
                     Else
                         Return Nothing
@@ -235,7 +235,7 @@ Partial Public Class frmMain
                     ReDim PicData.AllData(iBits - 1)
                 Else
                     ReDim b(iBits - 1)
-                    iBlockSize = CInt(gJPGHeader.lImageHeight) * iRowLen
+                    iBlockSize = gJPGHeader.lImageHeight * iRowLen
                     ReDim PicData.AllData(iBlockSize - 1)
                 End If
                 lEnd = iBits
@@ -293,7 +293,7 @@ Partial Public Class frmMain
                     ' the compaction left there.
                     For i = gJPGHeader.lImageHeight - 1 To 0 Step -1
                         iPos = gJPGHeader.lImageHeight - 1 - i
-                        For x = 0 To CInt(gJPGHeader.lImageWidth * 3) - 1
+                        For x = 0 To gJPGHeader.lImageWidth * 3 - 1
                             PicData.AllData((iPos * iRowLen) + x) = b((i * iRowLen) + x)
                         Next x
                     Next i
