@@ -28,7 +28,7 @@ Public Class CacheFileTests
         Return f
     End Function
 
-    ''' <summary>Lets LoadPics (the thread an open starts) report back on this thread and end.</summary>
+    ''' <summary>Lets MatchFileToReports (the thread an open starts) report back on this thread and end.</summary>
     Private Shared Sub Settle(ByVal f As DMThumbs.frmMain)
         Dim t As Date = Now.AddSeconds(20)
         Do

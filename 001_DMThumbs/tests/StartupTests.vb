@@ -15,7 +15,7 @@ Public Class StartupTests
         Assert.True(s.CreateStore("") AndAlso s.OpenStore(""))
         For i = 1 To subjects.Length
             Dim r As New ReportStore.ReportHeader With {.Id = i, .ReportDate = New Date(2020, 1, i), .PreparedBy = "by" & i, .Subject = subjects(i - 1), .ThumbCount = 10 * i, .ThumbsInStore = True}
-            Assert.True(s.AddReport(r) AndAlso s.AddThumbToReport(New ReportStore.ReportThumb With {.OwnerReportId = i, .PathFirstLevel = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
+            Assert.True(s.AddReport(r) AndAlso s.AddThumbToReport(New ReportStore.ReportThumb With {.OwnerReportId = i, .EntryKeyHex = subjects(i - 1), .pData = Text.Encoding.ASCII.GetBytes(subjects(i - 1))}, r))
         Next
         s.CloseStore()
     End Sub

@@ -107,7 +107,7 @@ Public Class ThumbsDbTests
         Dim shown As New List(Of String), f = Open(file, shown)
         Try
             Assert.Empty(shown)
-            Assert.True(DMThumbs.AppGlobals.siImageInfo(1).lSeekVal >= 4096 AndAlso DMThumbs.AppGlobals.siImageInfo(2).lSeekVal < 4096)
+            Assert.True(DMThumbs.AppGlobals.DirectorySlots(1).lStreamSize >= 4096 AndAlso DMThumbs.AppGlobals.DirectorySlots(2).lStreamSize < 4096)
             Assert.Equal(7, f.lvwCacheDetails.Items.Count)
             For k As Integer = 1 To 7
                 Dim row = f.lvwCacheDetails.Items(k - 1), d = Stamp.AddHours(k)

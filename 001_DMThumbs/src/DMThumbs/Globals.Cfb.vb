@@ -2,9 +2,9 @@ Namespace DMThumbs
 
 ''' <summary>Compound-file (Thumbs.db) header values: sector and mini-sector sizes, mini-stream cutoff, table positions.</summary>
 Public Structure CompoundHeader
-    Public lThumbSize As Integer
+    Public lSectorSize As Integer
     Public lMiniBlockSize As Integer
-    Public lMaxCacheIndex As Integer
+    Public lMiniStreamCutoff As Integer
     Public lFatSectors As Integer
     Public lDirStart As Integer
     Public lMiniFatStart As Integer
@@ -13,48 +13,48 @@ Public Structure CompoundHeader
 
     Public ReadOnly Property SectorSize As Integer
         Get
-            Return lThumbSize
+            Return lSectorSize
         End Get
     End Property
 End Structure
 
 ''' <summary>Compound-file directory entry (EntryType: 0 empty, 2 stream, 5 root).</summary>
-Public Structure clsExportImage1
+Public Structure CompoundDirEntry
     Public EntryName As String
     Public EntryType As Integer
     Public IsUnused As Boolean
-    Public lSeekIndex As Integer
-    Public lSeekVal As Integer
+    Public lStartSector As Integer
+    Public lStreamSize As Integer
     Public CreatedTime As Date
     Public ModifiedTime As Date
 
     Public ReadOnly Property StartSector As Integer
         Get
-            Return lSeekIndex
+            Return lStartSector
         End Get
     End Property
 
     Public ReadOnly Property FirstSector As Integer
         Get
-            Return lSeekIndex
+            Return lStartSector
         End Get
     End Property
 
     Public ReadOnly Property StreamSize As Integer
         Get
-            Return lSeekVal
+            Return lStreamSize
         End Get
     End Property
 
-    Public ReadOnly Property Last As Integer
+    Public ReadOnly Property StreamByteCount As Integer
         Get
-            Return lSeekVal
+            Return lStreamSize
         End Get
     End Property
 End Structure
 
 ''' <summary>Thumbs.db catalog row: item number, file name, time.</summary>
-Public Structure clsFilterItem1
+Public Structure CatalogRow
     Public ItemNumber As Integer
     Public ItemFileName As String
     Public ItemTime As Date
@@ -66,18 +66,18 @@ Partial Module AppGlobals
     ''' <summary>Sector allocation table (FAT).</summary>
     Public SectorTable() As Integer
     ''' <summary>Directory entries in directory order; slot 0 is the root.</summary>
-    Public siImageInfo() As clsExportImage1
+    Public DirectorySlots() As CompoundDirEntry
     ''' <summary>Number of directory slots read.</summary>
     Public DirectoryEntryCount As Integer
     ''' <summary>Catalog rows and their number.</summary>
-    Public CatalogEntries() As clsFilterItem1
+    Public CatalogEntries() As CatalogRow
     Public CatalogEntryCount As Integer
     ''' <summary>Master allocation table: the sectors that hold the FAT.</summary>
-    Public g_ZoomPercentage() As Integer
+    Public MasterSectorTable() As Integer
     ''' <summary>Mini-sector allocation table.</summary>
-    Public g_ZoomLeft() As Integer
+    Public MiniSectorTable() As Integer
     ''' <summary>Sectors of the extended master table.</summary>
-    Public g_ZoomTop() As Integer
+    Public ExtMasterSectors() As Integer
 
     Public ReadOnly Property CompoundFileHeader As CompoundHeader
         Get
@@ -85,40 +85,22 @@ Partial Module AppGlobals
         End Get
     End Property
 
-    Public Property DirectoryEntries As clsExportImage1()
+    Public Property DirectoryEntries As CompoundDirEntry()
         Get
-            Return siImageInfo
+            Return DirectorySlots
         End Get
-        Set(ByVal value As clsExportImage1())
-            siImageInfo = value
+        Set(ByVal value As CompoundDirEntry())
+            DirectorySlots = value
         End Set
     End Property
 
-    Public ReadOnly Property g_uDB As clsExportImage1()
+    Public ReadOnly Property g_uDB As CompoundDirEntry()
         Get
-            Return siImageInfo
+            Return DirectorySlots
         End Get
     End Property
 
-    Public Property g_Export As clsExportImage1()
-        Get
-            Return siImageInfo
-        End Get
-        Set(ByVal value As clsExportImage1())
-            siImageInfo = value
-        End Set
-    End Property
-
-    Public Property g_FilterItems As clsFilterItem1()
-        Get
-            Return CatalogEntries
-        End Get
-        Set(ByVal value As clsFilterItem1())
-            CatalogEntries = value
-        End Set
-    End Property
-
-    ''' <summary>Reads the header into gCacheHeader and its 109 master-table entries into g_ZoomPercentage.</summary>
+    ''' <summary>Reads the header into gCacheHeader and its 109 master-table entries into MasterSectorTable.</summary>
     Public Function ReadHeader(ByVal fs As System.IO.Stream) As Boolean
         Dim h(511) As Byte
         If Not CfRead(fs, 0, h, 0, 512) Then Return False
@@ -128,38 +110,38 @@ Partial Module AppGlobals
         If shift < 7 OrElse shift > 16 OrElse miniShift >= shift Then Return False
 
         With gCacheHeader
-            .lThumbSize = 1 << shift
+            .lSectorSize = 1 << shift
             .lMiniBlockSize = 1 << miniShift
             .lFatSectors = BitConverter.ToInt32(h, 44)
             .lDirStart = BitConverter.ToInt32(h, 48)
-            .lMaxCacheIndex = BitConverter.ToInt32(h, 56)
+            .lMiniStreamCutoff = BitConverter.ToInt32(h, 56)
             .lMiniFatStart = BitConverter.ToInt32(h, 60)
             .lExtStart = BitConverter.ToInt32(h, 68)
             .lExtSectors = BitConverter.ToInt32(h, 72)
         End With
         If gCacheHeader.lFatSectors < 1 Then Return False
 
-        ReDim g_ZoomPercentage(Math.Min(gCacheHeader.lFatSectors, 109) - 1)
-        For i As Integer = 0 To UBound(g_ZoomPercentage)
-            g_ZoomPercentage(i) = BitConverter.ToInt32(h, 76 + 4 * i)
+        ReDim MasterSectorTable(Math.Min(gCacheHeader.lFatSectors, 109) - 1)
+        For i As Integer = 0 To UBound(MasterSectorTable)
+            MasterSectorTable(i) = BitConverter.ToInt32(h, 76 + 4 * i)
         Next
-        g_ZoomTop = New Integer(-1) {}
+        ExtMasterSectors = New Integer(-1) {}
         Return True
     End Function
 
     ''' <summary>Reads the FAT sectors that the header lists into SectorTable.</summary>
     Public Function ReadAllocationTable(ByVal fs As System.IO.Stream) As Boolean
         SectorTable = New Integer(-1) {}
-        If g_ZoomPercentage Is Nothing OrElse g_ZoomPercentage.Length = 0 Then Return False
+        If MasterSectorTable Is Nothing OrElse MasterSectorTable.Length = 0 Then Return False
         Return CfReadFat(fs, 0)
     End Function
 
     ''' <summary>Follows the extended master table and appends the FAT sectors it lists to SectorTable.</summary>
     Public Function ReadExtendedTable(ByVal fs As System.IO.Stream) As Boolean
-        Dim first As Integer = g_ZoomPercentage.Length
-        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim first As Integer = MasterSectorTable.Length
+        Dim size As Integer = gCacheHeader.lSectorSize
         Dim buf(size - 1) As Byte
-        Dim master As New List(Of Integer)(g_ZoomPercentage)
+        Dim master As New List(Of Integer)(MasterSectorTable)
         Dim ext As New List(Of Integer)
         Dim sector As Integer = gCacheHeader.lExtStart
 
@@ -173,43 +155,43 @@ Partial Module AppGlobals
             sector = BitConverter.ToInt32(buf, size - 4)
         Loop
 
-        g_ZoomTop = ext.ToArray()
-        g_ZoomPercentage = master.ToArray()
+        ExtMasterSectors = ext.ToArray()
+        MasterSectorTable = master.ToArray()
         Return CfReadFat(fs, first)
     End Function
 
-    ''' <summary>Reads the mini-sector allocation table into g_ZoomLeft.</summary>
+    ''' <summary>Reads the mini-sector allocation table into MiniSectorTable.</summary>
     Public Function ReadMiniAllocationTable(ByVal fs As System.IO.Stream) As Boolean
         Dim chain() As Integer = Nothing
-        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim size As Integer = gCacheHeader.lSectorSize
         Dim buf(size - 1) As Byte
 
-        GetCacheIndex(gCacheHeader.lMiniFatStart, False, chain)
-        ReDim g_ZoomLeft(chain.Length * (size \ 4) - 1)
+        FollowSectorChain(gCacheHeader.lMiniFatStart, False, chain)
+        ReDim MiniSectorTable(chain.Length * (size \ 4) - 1)
         For i As Integer = 0 To chain.Length - 1
             If Not CfReadSector(fs, chain(i), buf) Then Return False
-            System.Buffer.BlockCopy(buf, 0, g_ZoomLeft, i * size, size)
+            System.Buffer.BlockCopy(buf, 0, MiniSectorTable, i * size, size)
         Next
         Return True
     End Function
 
-    ''' <summary>Reads every directory slot, in order, into siImageInfo; DirectoryEntryCount is their number.</summary>
+    ''' <summary>Reads every directory slot, in order, into DirectorySlots; DirectoryEntryCount is their number.</summary>
     Public Function ReadDirectoryEntries(ByVal fs As System.IO.Stream) As Boolean
         Dim chain() As Integer = Nothing
-        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim size As Integer = gCacheHeader.lSectorSize
         Dim perSector As Integer = size \ 128
         Dim buf(size - 1) As Byte
 
-        GetCacheIndex(gCacheHeader.lDirStart, False, chain)
+        FollowSectorChain(gCacheHeader.lDirStart, False, chain)
         If chain.Length = 0 Then Return False
-        ReDim siImageInfo(chain.Length * perSector - 1)
+        ReDim DirectorySlots(chain.Length * perSector - 1)
         For i As Integer = 0 To chain.Length - 1
             If Not CfReadSector(fs, chain(i), buf) Then Return False
             For j As Integer = 0 To perSector - 1
-                siImageInfo(i * perSector + j) = CfDirEntry(buf, j * 128)
+                DirectorySlots(i * perSector + j) = CfDirEntry(buf, j * 128)
             Next
         Next
-        DirectoryEntryCount = siImageInfo.Length
+        DirectoryEntryCount = DirectorySlots.Length
         Return True
     End Function
 
@@ -218,18 +200,18 @@ Partial Module AppGlobals
         CatalogEntryCount = 0
         ReDim CatalogEntries(0)
         Dim index As Integer
-        For index = 0 To UBound(siImageInfo)
-            If siImageInfo(index).EntryType = 2 AndAlso String.Compare(siImageInfo(index).EntryName, "Catalog", True) = 0 Then Exit For
+        For index = 0 To UBound(DirectorySlots)
+            If DirectorySlots(index).EntryType = 2 AndAlso String.Compare(DirectorySlots(index).EntryName, "Catalog", True) = 0 Then Exit For
         Next
-        If index > UBound(siImageInfo) Then Return False
-        siImageInfo(index).IsUnused = True
+        If index > UBound(DirectorySlots) Then Return False
+        DirectorySlots(index).IsUnused = True
 
-        Dim data() As Byte = CfReadStream(fs, siImageInfo(index))
+        Dim data() As Byte = CfReadStream(fs, DirectorySlots(index))
         If data Is Nothing OrElse data.Length < 16 Then Return False
         Dim pos As Integer = BitConverter.ToUInt16(data, 0)
         Dim count As Integer = BitConverter.ToInt32(data, 4)
-        Dim rows As New List(Of clsFilterItem1)
-        Dim row As clsFilterItem1
+        Dim rows As New List(Of CatalogRow)
+        Dim row As CatalogRow
 
         Do While rows.Count < count AndAlso pos + 16 <= data.Length
             Dim length As Integer = BitConverter.ToInt32(data, pos)
@@ -252,10 +234,10 @@ Partial Module AppGlobals
     End Function
 
     ''' <summary>Sector chain (FAT, mini = False) or mini-sector chain (mini FAT) from start; empty when start is no sector.</summary>
-    Public Sub GetCacheIndex(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
+    Public Sub FollowSectorChain(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
         Dim table() As Integer
         If mini Then
-            table = g_ZoomLeft
+            table = MiniSectorTable
         Else
             table = SectorTable
         End If
@@ -271,27 +253,23 @@ Partial Module AppGlobals
     End Sub
 
     Public Sub GetSectorChain(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
-        GetCacheIndex(start, mini, chain)
-    End Sub
-
-    Public Sub GetActualData(ByVal start As Integer, ByVal mini As Boolean, ByRef chain() As Integer)
-        GetCacheIndex(start, mini, chain)
+        FollowSectorChain(start, mini, chain)
     End Sub
 
     Private Function CfReadFat(ByVal fs As System.IO.Stream, ByVal first As Integer) As Boolean
-        Dim size As Integer = gCacheHeader.lThumbSize
+        Dim size As Integer = gCacheHeader.lSectorSize
         Dim buf(size - 1) As Byte
         Dim start As Integer = SectorTable.Length
-        ReDim Preserve SectorTable(start + (g_ZoomPercentage.Length - first) * (size \ 4) - 1)
-        For i As Integer = first To g_ZoomPercentage.Length - 1
-            If Not CfReadSector(fs, g_ZoomPercentage(i), buf) Then Return False
+        ReDim Preserve SectorTable(start + (MasterSectorTable.Length - first) * (size \ 4) - 1)
+        For i As Integer = first To MasterSectorTable.Length - 1
+            If Not CfReadSector(fs, MasterSectorTable(i), buf) Then Return False
             System.Buffer.BlockCopy(buf, 0, SectorTable, start * 4 + (i - first) * size, size)
         Next
         Return True
     End Function
 
-    Private Function CfDirEntry(ByVal b() As Byte, ByVal p As Integer) As clsExportImage1
-        Dim entry As clsExportImage1
+    Private Function CfDirEntry(ByVal b() As Byte, ByVal p As Integer) As CompoundDirEntry
+        Dim entry As CompoundDirEntry
         Dim nameChars As Integer = Math.Min(CInt(BitConverter.ToUInt16(b, p + 64)), 64) \ 2 - 1
         If nameChars > 0 Then
             entry.EntryName = System.Text.Encoding.Unicode.GetString(b, p, nameChars * 2)
@@ -302,16 +280,16 @@ Partial Module AppGlobals
         entry.IsUnused = (entry.EntryType = 0)
         entry.CreatedTime = CfDate(BitConverter.ToInt64(b, p + 100))
         entry.ModifiedTime = CfDate(BitConverter.ToInt64(b, p + 108))
-        entry.lSeekIndex = BitConverter.ToInt32(b, p + 116)
-        entry.lSeekVal = BitConverter.ToInt32(b, p + 120)
+        entry.lStartSector = BitConverter.ToInt32(b, p + 116)
+        entry.lStreamSize = BitConverter.ToInt32(b, p + 120)
         Return entry
     End Function
 
     ''' <summary>Whole stream of a directory entry: big sectors from its chain, or mini sectors inside the root's stream (slot 0).</summary>
-    Private Function CfReadStream(ByVal fs As System.IO.Stream, ByVal entry As clsExportImage1) As Byte()
-        If entry.lSeekVal <= 0 OrElse entry.lSeekVal > fs.Length Then Return Nothing
-        Dim size As Integer = gCacheHeader.lThumbSize
-        Dim mini As Boolean = entry.lSeekVal < gCacheHeader.lMaxCacheIndex
+    Private Function CfReadStream(ByVal fs As System.IO.Stream, ByVal entry As CompoundDirEntry) As Byte()
+        If entry.lStreamSize <= 0 OrElse entry.lStreamSize > fs.Length Then Return Nothing
+        Dim size As Integer = gCacheHeader.lSectorSize
+        Dim mini As Boolean = entry.lStreamSize < gCacheHeader.lMiniStreamCutoff
         Dim unit As Integer
         If mini Then
             unit = gCacheHeader.lMiniBlockSize
@@ -320,12 +298,12 @@ Partial Module AppGlobals
         End If
         Dim chain() As Integer = Nothing
         Dim rootChain() As Integer = Nothing
-        Dim data(entry.lSeekVal - 1) As Byte
+        Dim data(entry.lStreamSize - 1) As Byte
         Dim pos, count As Integer
         Dim offset As Long
 
-        GetCacheIndex(entry.lSeekIndex, mini, chain)
-        If mini Then GetCacheIndex(siImageInfo(0).lSeekIndex, False, rootChain)
+        FollowSectorChain(entry.lStartSector, mini, chain)
+        If mini Then FollowSectorChain(DirectorySlots(0).lStartSector, False, rootChain)
         For i As Integer = 0 To chain.Length - 1
             count = Math.Min(unit, data.Length - pos)
             If count <= 0 Then Exit For
@@ -345,7 +323,7 @@ Partial Module AppGlobals
 
     Private Function CfReadSector(ByVal fs As System.IO.Stream, ByVal sector As Integer, ByVal buf() As Byte) As Boolean
         If sector < 0 Then Return False
-        Return CfRead(fs, 512L + CLng(sector) * gCacheHeader.lThumbSize, buf, 0, buf.Length)
+        Return CfRead(fs, 512L + CLng(sector) * gCacheHeader.lSectorSize, buf, 0, buf.Length)
     End Function
 
     Private Function CfRead(ByVal fs As System.IO.Stream, ByVal offset As Long, ByVal buf() As Byte, ByVal start As Integer, ByVal count As Integer) As Boolean
@@ -370,11 +348,11 @@ End Module
 Partial Module CACHE
     Public ReadOnly Property gBlockSize As Integer
         Get
-            Return gCacheHeader.lThumbSize
+            Return gCacheHeader.lSectorSize
         End Get
     End Property
 
-    Public ReadOnly Property gBlockThumb As Integer
+    Public ReadOnly Property gMiniSectorSize As Integer
         Get
             Return gCacheHeader.lMiniBlockSize
         End Get
@@ -382,14 +360,14 @@ Partial Module CACHE
 
     Public ReadOnly Property gMiniCutoff As Integer
         Get
-            Return gCacheHeader.lMaxCacheIndex
+            Return gCacheHeader.lMiniStreamCutoff
         End Get
     End Property
 End Module
 
 Partial Module AppCore
     ''' <summary>Checks HeaderBytes as a compound file: -1 not one, 0 a version whose sectors are not 512 bytes, 1 readable.</summary>
-    Public Function GetDuplicateFiles() As Integer
+    Public Function CheckCompoundHeader() As Integer
         If HeaderBytes Is Nothing OrElse HeaderBytes.Length < 512 Then Return -1
         If BitConverter.ToUInt64(HeaderBytes, 0) <> &HE11AB1A1E011CFD0UL Then Return -1
         If BitConverter.ToUInt16(HeaderBytes, 28) <> &HFFFE Then Return -1

@@ -55,7 +55,7 @@ Partial Module AppCore
     ''' Copies source to target in chunks while dlg's bar shows the progress; Cancel (dlg.CancelledOp) stops it.
     ''' False when the copy failed or was cancelled (the caller deletes the target).
     ''' </summary>
-    Public Function ExportReportDatabase(ByVal source As String, ByVal target As String, ByVal dlg As frmProgress) As Boolean
+    Public Function CopyWithProgress(ByVal source As String, ByVal target As String, ByVal dlg As frmProgress) As Boolean
         Const Chunk As Integer = 65536
         Dim buf(Chunk - 1) As Byte
         Dim done As Long = 0
@@ -92,7 +92,7 @@ Partial Module AppCore
         End Get
     End Property
 
-    ''' <summary>The report of the open file (LoadPics finds it by the file's MD5); while it is set no other is created for the file.</summary>
+    ''' <summary>The report of the open file (MatchFileToReports finds it by the file's MD5); while it is set no other is created for the file.</summary>
     Public Property CurrentReport As ReportStore.ReportHeader
         Get
             Return AppGlobals.objTempReport
@@ -203,12 +203,12 @@ Module ReportNames
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function dsType(ByVal r As ReportStore.ReportHeader) As Integer
+    Public Function dsReportId(ByVal r As ReportStore.ReportHeader) As Integer
         Return r.Id
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function MatchDirCol(ByVal r As ReportStore.ReportHeader) As Integer
+    Public Function MatchReportId(ByVal r As ReportStore.ReportHeader) As Integer
         Return r.Id
     End Function
 
@@ -219,23 +219,23 @@ Module ReportNames
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function LibDbPath(ByVal r As ReportStore.ReportHeader) As String
+    Public Function LibSourceFileName(ByVal r As ReportStore.ReportHeader) As String
         Return r.SourceFileName
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function ReportName(ByVal r As ReportStore.ReportHeader) As String
+    Public Function ReportSourceName(ByVal r As ReportStore.ReportHeader) As String
         Return r.SourceFileName
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function MetaDatatypeDate(ByVal r As ReportStore.ReportHeader) As String
+    Public Function MetaSourceFileName(ByVal r As ReportStore.ReportHeader) As String
         Return r.SourceFileName
     End Function
 
     ''' <summary>MD5 of the report's source file.</summary>
     <Runtime.CompilerServices.Extension()>
-    Public Function ReportTitle(ByVal r As ReportStore.ReportHeader) As String
+    Public Function ReportSourceHash(ByVal r As ReportStore.ReportHeader) As String
         Return r.SourceHash
     End Function
 End Module

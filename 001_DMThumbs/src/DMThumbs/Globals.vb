@@ -262,7 +262,7 @@ Partial Module AppGlobals
         End Get
     End Property
 
-    Public ReadOnly Property g_bShowIcons As Boolean
+    Public ReadOnly Property g_bUseTaskDialogs As Boolean
         Get
             Return UseCustomMsgBox
         End Get
@@ -440,7 +440,7 @@ Partial Module AppGlobals
 
     ''' <summary>Copies a file while the progress form shows how far it got; False when it failed or was cancelled.</summary>
     Public Function CopyFileWithProgress(ByVal source As String, ByVal target As String, ByVal dlg As ProgressDialog) As Boolean
-        Return AppCore.ExportReportDatabase(source, target, dlg)
+        Return AppCore.CopyWithProgress(source, target, dlg)
     End Function
 #End Region
 
@@ -459,7 +459,7 @@ Partial Module AppGlobals
     Public gnCurrentPage As Integer = 1
     ''' <summary>Thumbnails per page.</summary>
     Public ThumbsPerPage As Integer = 15
-    ''' <summary>The active report as the report panel edits it; "a report is selected" = its source file MD5 (WorkingFolder) is set.</summary>
+    ''' <summary>The active report as the report panel edits it; "a report is selected" = its source file MD5 (SourceFileMD5) is set.</summary>
     Public objCurrentReport As ReportStore.ReportInfo
     ''' <summary>The active report under the store's record type (selecting a report fills it).</summary>
     Public Property ActiveReport As ReportStore.ReportHeader
@@ -489,15 +489,6 @@ Partial Module AppGlobals
     End Property
 
     Public Property CurrentImageData As Byte()
-        Get
-            Return g_ImageBytes
-        End Get
-        Set(ByVal value As Byte())
-            g_ImageBytes = value
-        End Set
-    End Property
-
-    Public Property BMPInfo As Byte()
         Get
             Return g_ImageBytes
         End Get
@@ -578,15 +569,6 @@ Partial Module AppGlobals
         End Set
     End Property
 
-    Public Property gTvwValue As Integer
-        Get
-            Return g_SelectedImageIndex
-        End Get
-        Set(ByVal value As Integer)
-            g_SelectedImageIndex = value
-        End Set
-    End Property
-
     Public Property CurrentPage As Integer
         Get
             Return gnCurrentPage
@@ -617,7 +599,7 @@ Partial Module AppGlobals
         End Get
     End Property
 
-    Public ReadOnly Property gnThumbCols As Integer
+    Public ReadOnly Property gnThumbsPerPage As Integer
         Get
             Return ThumbsPerPage
         End Get
@@ -645,9 +627,9 @@ Partial Module AppGlobals
         Get
             Dim r As ExportRecord = g_ExportMetadata
             Dim t As ReportStore.sThumbInfo
-            t.ThumbID = ActiveReport.Id
-            t.ReportEntryID = r.ReportId
-            t.PathFirstLevel = r.EntryHash
+            t.ParentReportID = ActiveReport.Id
+            t.ReportEntryID = r.ReportThumbId
+            t.sEntryKeyHex = r.EntryHash
             t.LastEntryName = r.FileName
             t.LastEntryExt = r.Extension
             t.LastModified = r.ModifiedDate
@@ -656,17 +638,17 @@ Partial Module AppGlobals
             t.pHeight = r.ThumbHeight
             t.fileSize = r.DataSize
             t.AsWIDstring = r.DataChecksum
-            t.PageID = r.HeaderChecksum
+            t.sHeaderChecksumHex = r.HeaderChecksum
             t.ThumbCopynumberInReport = r.ThumbFileName
             t.pData = r.ThumbData
             Return t
         End Get
         Set(ByVal value As ReportStore.sThumbInfo)
-            g_ExportMetadata.ReportId = value.ReportEntryID
+            g_ExportMetadata.ReportThumbId = value.ReportEntryID
         End Set
     End Property
 
-    ' Other names of the active report (ActiveReport) and of the open file's report (gOptions, AppDefault: the listing colours the
+    ' Other names of the active report (ActiveReport) and of the open file's report (gFileReport, OpenFileReport: the listing colours the
     ' file's thumbnails by it); their members are the extension functions in ReportNames.
     Public Property selectedReport As ReportStore.ReportHeader
         Get
@@ -677,14 +659,14 @@ Partial Module AppGlobals
         End Set
     End Property
 
-    Public ReadOnly Property gOptions As ReportStore.ReportHeader
+    Public ReadOnly Property gFileReport As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get
     End Property
 
     ''' <summary>The report of the open file (AppCore.CurrentReport), not the one shown: closing a file clears it.</summary>
-    Public Property g_CurrentTypeIndex1 As ReportStore.ReportHeader
+    Public Property g_OpenFileReport As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get
@@ -693,7 +675,7 @@ Partial Module AppGlobals
         End Set
     End Property
 
-    Public ReadOnly Property AppDefault As ReportStore.ReportHeader
+    Public ReadOnly Property OpenFileReport As ReportStore.ReportHeader
         Get
             Return AppCore.CurrentReport
         End Get
@@ -719,10 +701,6 @@ Partial Module AppGlobals
     End Function
 
     Public Function FinalResize(ByVal img As Image, ByVal width As Integer, ByVal height As Integer, ByVal back As Color) As Image
-        Return ResizeImage(img, width, height, back)
-    End Function
-
-    Public Function cropped(ByVal img As Image, ByVal width As Integer, ByVal height As Integer, ByVal back As Color) As Image
         Return ResizeImage(img, width, height, back)
     End Function
 

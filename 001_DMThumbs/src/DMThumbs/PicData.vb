@@ -113,7 +113,7 @@ End Module
 
 ''' <summary>Thumbs.db thumbnail decoder under its other name.</summary>
 Public Module ThumbDecoder
-    Public Function GetBMPDataFromStream() As Image
+    Public Function DecodeJpegThumb() As Image
         Return PicData.GrabImage()
     End Function
 End Module

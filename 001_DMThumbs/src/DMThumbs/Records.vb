@@ -97,7 +97,7 @@ Public Structure IndexRecord
             Return Offset1024
         End Get
     End Property
-    ''' <summary>The key under the name the report colouring of LoadPics reads it by (DataOut).</summary>
+    ''' <summary>The key under the name the report colouring of MatchFileToReports reads it by (DataOut).</summary>
     Public ReadOnly Property CachePlacement As ULong
         Get
             Return PathHash
@@ -150,7 +150,7 @@ Public Structure IndexRecord
             Return Offset32
         End Get
     End Property
-    Public ReadOnly Property intKeyDataSize As ULong
+    Public ReadOnly Property intPathHash As ULong
         Get
             Return PathHash
         End Get
@@ -210,13 +210,13 @@ Public Structure stuCacheDirs
     Public DataChecksum As ULong
     Public HeaderChecksum As ULong
 
-    ''' <summary>The key under the name the report colouring of LoadPics reads it by (p_AryDEV).</summary>
+    ''' <summary>The key under the name the report colouring of MatchFileToReports reads it by (p_AryDEV).</summary>
     Public ReadOnly Property CachePlacement As ULong
         Get
             Return Hash
         End Get
     End Property
-    ''' <summary>The same entry under the names the 96 (CacheFileItems), 32 (SdbIndex), 256/1024 (arrIndexPath) previews and the selection details (patDatabaseThumbs) read it by.</summary>
+    ''' <summary>The same entry under the names the 96 (CacheFileItems), 32 (SdbIndex), 256/1024 (arrSizeCacheEntries) previews and the selection details (patDatabaseThumbs) read it by.</summary>
     Public ReadOnly Property itemIndex As ULong
         Get
             Return Hash
@@ -227,17 +227,17 @@ Public Structure stuCacheDirs
             Return Extension
         End Get
     End Property
-    Public ReadOnly Property ParentPath As String
+    Public ReadOnly Property EntryIdentifier As String
         Get
             Return Identifier
         End Get
     End Property
-    Public ReadOnly Property PictureIndexHigh As ULong
+    Public ReadOnly Property EntryDataChecksum As ULong
         Get
             Return DataChecksum
         End Get
     End Property
-    Public ReadOnly Property PictureIndexLow As ULong
+    Public ReadOnly Property EntryHeaderChecksum As ULong
         Get
             Return HeaderChecksum
         End Get
@@ -282,27 +282,27 @@ Public Structure stuCacheDirs
             Return DataLength
         End Get
     End Property
-    Public ReadOnly Property intWidth As ULong
+    Public ReadOnly Property intDataChecksum As ULong
         Get
             Return DataChecksum
         End Get
     End Property
-    Public ReadOnly Property intHeight As ULong
+    Public ReadOnly Property intHeaderChecksum As ULong
         Get
             Return HeaderChecksum
         End Get
     End Property
-    Public ReadOnly Property sStatusCode As String
+    Public ReadOnly Property sExtension As String
         Get
             Return Extension
         End Get
     End Property
-    Public ReadOnly Property lLatitude As ULong
+    Public ReadOnly Property lDataChecksum As ULong
         Get
             Return DataChecksum
         End Get
     End Property
-    Public ReadOnly Property lLongitude As ULong
+    Public ReadOnly Property lHeaderChecksum As ULong
         Get
             Return HeaderChecksum
         End Get
@@ -333,17 +333,17 @@ Public Structure stuCacheDirs
             Return DataStart
         End Get
     End Property
-    Public ReadOnly Property WoWID As ULong
+    Public ReadOnly Property aDataChecksum As ULong
         Get
             Return DataChecksum
         End Get
     End Property
-    Public ReadOnly Property PageID As ULong
+    Public ReadOnly Property aHeaderChecksum As ULong
         Get
             Return HeaderChecksum
         End Get
     End Property
-    Public ReadOnly Property chrDataLength As String
+    Public ReadOnly Property chrIdentifier As String
         Get
             Return Identifier
         End Get
@@ -372,14 +372,14 @@ End Structure
 
 ''' <summary>Size cache entry as GetNewCacheInfo fills it.</summary>
 Public Structure CacheThumbsInfo
-    Public fileMD5Hash As ULong
-    Public strFilename As String
-    Public strPath As String
-    Public lngExifSize As Integer
-    Public lngIPTCSize As Integer
-    Public lngExifOffset As Integer
-    Public lngUpdateDateTime As ULong
-    Public lngModifiedDateTime As ULong
+    Public lngEntryHash As ULong
+    Public strExtension As String
+    Public strIdentifier As String
+    Public lngDataSize As Integer
+    Public lngReserved As Integer
+    Public lngDataOffset As Integer
+    Public lngDataChecksum As ULong
+    Public lngHeaderChecksum As ULong
 End Structure
 
 #End Region
@@ -521,16 +521,7 @@ Public Class ExportRecord
     Public HeaderChecksum As String
     Public ThumbFileName As String
     Public CaseId As Integer
-    Public ReportId As Integer
-
-    Public Property ImportStringDateNew As String
-        Get
-            Return SourceFile
-        End Get
-        Set(ByVal value As String)
-            SourceFile = value
-        End Set
-    End Property
+    Public ReportThumbId As Integer
 
     Public Property ImportDateLong As Date
         Get
@@ -577,25 +568,7 @@ Public Class ExportRecord
         End Set
     End Property
 
-    Public Property chrKeyDataSize As String
-        Get
-            Return EntryHash
-        End Get
-        Set(ByVal value As String)
-            EntryHash = value
-        End Set
-    End Property
-
     Public Property ImportPath As String
-        Get
-            Return FileName
-        End Get
-        Set(ByVal value As String)
-            FileName = value
-        End Set
-    End Property
-
-    Public Property chrThumbDataLength As String
         Get
             Return FileName
         End Get
@@ -694,75 +667,12 @@ Public Class ExportRecord
         End Set
     End Property
 
-    Public Property PictureIndexHigh As String
-        Get
-            Return DataChecksum
-        End Get
-        Set(ByVal value As String)
-            DataChecksum = value
-        End Set
-    End Property
-
-    Public Property chrWidthHex As String
-        Get
-            Return DataChecksum
-        End Get
-        Set(ByVal value As String)
-            DataChecksum = value
-        End Set
-    End Property
-
-    Public Property PictureIndexLow As String
-        Get
-            Return HeaderChecksum
-        End Get
-        Set(ByVal value As String)
-            HeaderChecksum = value
-        End Set
-    End Property
-
-    Public Property chrHeightHex As String
-        Get
-            Return HeaderChecksum
-        End Get
-        Set(ByVal value As String)
-            HeaderChecksum = value
-        End Set
-    End Property
-
-    Public Property ImportHashData As String
-        Get
-            Return ThumbFileName
-        End Get
-        Set(ByVal value As String)
-            ThumbFileName = value
-        End Set
-    End Property
-
-    Public Property chrCacheFileName As String
-        Get
-            Return ThumbFileName
-        End Get
-        Set(ByVal value As String)
-            ThumbFileName = value
-        End Set
-    End Property
-
     Public Property intCaseId As Integer
         Get
             Return CaseId
         End Get
         Set(ByVal value As Integer)
             CaseId = value
-        End Set
-    End Property
-
-    Public Property intReportId As Integer
-        Get
-            Return ReportId
-        End Get
-        Set(ByVal value As Integer)
-            ReportId = value
         End Set
     End Property
 End Class

@@ -79,15 +79,15 @@ Public Class ReportStore
         Public Ref2 As String
         Public Ref1Title As String
         Public Ref2Title As String
-        Public ShortReportFilename As String
-        Public WorkingFolder As String              ' the source file's MD5 (ReportHeader.SourceHash)
+        Public ShortSourceFilename As String
+        Public SourceFileMD5 As String              ' the source file's MD5 (ReportHeader.SourceHash)
         Public ReportOriginalCreationDate As Date
         Public ReportOriginalCreationOADate As Double
-        Public ReportSourceFileTypeLength As Integer ' the source file kind (ReportHeader.SourceKind)
+        Public ReportSourceFileKind As Integer ' the source file kind (ReportHeader.SourceKind)
         Public ReportHasSourceFileType As Boolean
         Public Comments As String
         Public ReportThumbCount As Integer
-        Public IncludePathInFilename As Boolean      ' thumbnails kept in the store (ReportHeader.ThumbsInStore)
+        Public ThumbsKeptInStore As Boolean      ' thumbnails kept in the store (ReportHeader.ThumbsInStore)
         Public ReportLocationType As LocationType    ' not kept by the store
 
         Public Shared Widening Operator CType(ByVal r As ReportInfo) As ReportHeader
@@ -100,13 +100,13 @@ Public Class ReportStore
             h.Reference2 = r.Ref2
             h.Reference1Caption = r.Ref1Title
             h.Reference2Caption = r.Ref2Title
-            h.SourceFileName = r.ShortReportFilename
-            h.SourceHash = r.WorkingFolder
+            h.SourceFileName = r.ShortSourceFilename
+            h.SourceHash = r.SourceFileMD5
             h.SourceCreated = r.ReportOriginalCreationDate
-            h.SourceKind = CType(r.ReportSourceFileTypeLength, SourceFileKind)
+            h.SourceKind = CType(r.ReportSourceFileKind, SourceFileKind)
             h.Comments = r.Comments
             h.ThumbCount = r.ReportThumbCount
-            h.ThumbsInStore = r.IncludePathInFilename
+            h.ThumbsInStore = r.ThumbsKeptInStore
             Return h
         End Operator
 
@@ -121,22 +121,22 @@ Public Class ReportStore
             r.Ref2 = h.Reference2
             r.Ref1Title = h.Reference1Caption
             r.Ref2Title = h.Reference2Caption
-            r.ShortReportFilename = h.SourceFileName
-            r.WorkingFolder = h.SourceHash
+            r.ShortSourceFilename = h.SourceFileName
+            r.SourceFileMD5 = h.SourceHash
             r.ReportOriginalCreationDate = h.SourceCreated
             r.ReportOriginalCreationOADate = h.SourceCreated.ToOADate
-            r.ReportSourceFileTypeLength = h.SourceKind
+            r.ReportSourceFileKind = h.SourceKind
             r.ReportHasSourceFileType = (h.SourceKind <> 0)
             r.Comments = h.Comments
             r.ReportThumbCount = h.ThumbCount
-            r.IncludePathInFilename = h.ThumbsInStore
+            r.ThumbsKeptInStore = h.ThumbsInStore
             Return r
         End Operator
     End Structure
 
     ''' <summary>Report found by CoreGetReportRow: the source file kind.</summary>
     Public Structure ReportRow
-        Public ReportParentFileTypeLength As Integer
+        Public FoundSourceKind As Integer
     End Structure
 
     ''' <summary>One line of the reports list.</summary>
@@ -152,7 +152,7 @@ Public Class ReportStore
     Public Structure ReportThumb
         Public OwnerReportId As Integer               ' report id
         Public ReportEntryID As Integer     ' thumbnail id
-        Public PathFirstLevel As String     ' entry key (File ID)
+        Public EntryKeyHex As String     ' entry key (File ID)
         Public LastEntryName As String      ' entry name (File Ref)
         Public LastEntryExt As String       ' File Type
         Public LastModified As Date         ' Date
@@ -160,7 +160,7 @@ Public Class ReportStore
         Public pHeight As Short
         Public fileSize As Integer          ' File Offset column
         Public AsWIDstring As String        ' TData1
-        Public PageID As String             ' TData2
+        Public HeaderChecksumHex As String             ' TData2
         Public Comments As String
         Public VistaFilename As String      ' mapped file name (Vista Filemapping)
         Public pData As Byte()              ' image bytes
@@ -171,12 +171,12 @@ Public Class ReportStore
     Public Structure ThumbInfo
         Public ThumbID As Integer
         Public ReportRowID As Integer
-        Public FullFilenamePath As String
+        Public FileEntryKey As String
         Public NewFilename As String
-        Public NewDescription As String
-        Public NewDateAdded As Date
-        Public ThumbNarrowColX As Integer
-        Public ThumbNarrowColY As Integer
+        Public NewExtension As String
+        Public NewEntryDate As Date
+        Public NewThumbWidth As Integer
+        Public NewThumbHeight As Integer
         Public OrigFileLength As Integer
         Public NewComments As String
         Public NewThumb As Byte()
@@ -190,12 +190,12 @@ Public Class ReportStore
             Dim c As ReportThumb
             c.ReportEntryID = t.ThumbID
             c.OwnerReportId = t.ReportRowID
-            c.PathFirstLevel = t.FullFilenamePath
+            c.EntryKeyHex = t.FileEntryKey
             c.LastEntryName = t.NewFilename
-            c.LastEntryExt = t.NewDescription
-            c.LastModified = t.NewDateAdded
-            c.pWidth = CShort(t.ThumbNarrowColX)
-            c.pHeight = CShort(t.ThumbNarrowColY)
+            c.LastEntryExt = t.NewExtension
+            c.LastModified = t.NewEntryDate
+            c.pWidth = CShort(t.NewThumbWidth)
+            c.pHeight = CShort(t.NewThumbHeight)
             c.fileSize = t.OrigFileLength
             c.Comments = t.NewComments
             c.pData = t.NewThumb
@@ -207,12 +207,12 @@ Public Class ReportStore
             Dim i As ThumbInfo
             i.ThumbID = t.ReportEntryID
             i.ReportRowID = t.OwnerReportId
-            i.FullFilenamePath = t.PathFirstLevel
+            i.FileEntryKey = t.EntryKeyHex
             i.NewFilename = t.LastEntryName
-            i.NewDescription = t.LastEntryExt
-            i.NewDateAdded = t.LastModified
-            i.ThumbNarrowColX = t.pWidth
-            i.ThumbNarrowColY = t.pHeight
+            i.NewExtension = t.LastEntryExt
+            i.NewEntryDate = t.LastModified
+            i.NewThumbWidth = t.pWidth
+            i.NewThumbHeight = t.pHeight
             i.OrigFileLength = t.fileSize
             i.NewComments = t.Comments
             i.NewThumb = t.pData
@@ -223,9 +223,9 @@ Public Class ReportStore
 
     ''' <summary>Report thumbnail under the names of cDirectoryInfo (≡ ReportThumb; converts both ways).</summary>
     Public Structure sThumbInfo
-        Public ThumbID As Integer                   ' report id
+        Public ParentReportID As Integer                   ' report id
         Public ReportEntryID As Integer             ' thumbnail id
-        Public PathFirstLevel As String
+        Public sEntryKeyHex As String
         Public LastEntryName As String
         Public LastEntryExt As String
         Public LastModified As Date
@@ -234,15 +234,15 @@ Public Class ReportStore
         Public pHeight As Short
         Public fileSize As Integer
         Public AsWIDstring As String
-        Public PageID As String
+        Public sHeaderChecksumHex As String
         Public ThumbCopynumberInReport As String    ' shown in the Vista Filemapping column
         Public pData As Byte()
 
         Public Shared Widening Operator CType(ByVal s As sThumbInfo) As ReportThumb
             Dim t As ReportThumb
-            t.OwnerReportId = s.ThumbID
+            t.OwnerReportId = s.ParentReportID
             t.ReportEntryID = s.ReportEntryID
-            t.PathFirstLevel = s.PathFirstLevel
+            t.EntryKeyHex = s.sEntryKeyHex
             t.LastEntryName = s.LastEntryName
             t.LastEntryExt = s.LastEntryExt
             t.LastModified = s.LastModified
@@ -250,7 +250,7 @@ Public Class ReportStore
             t.pHeight = s.pHeight
             t.fileSize = s.fileSize
             t.AsWIDstring = s.AsWIDstring
-            t.PageID = s.PageID
+            t.HeaderChecksumHex = s.sHeaderChecksumHex
             t.VistaFilename = s.ThumbCopynumberInReport
             t.pData = s.pData
             Return t
@@ -258,9 +258,9 @@ Public Class ReportStore
 
         Public Shared Widening Operator CType(ByVal t As ReportThumb) As sThumbInfo
             Dim s As sThumbInfo
-            s.ThumbID = t.OwnerReportId
+            s.ParentReportID = t.OwnerReportId
             s.ReportEntryID = t.ReportEntryID
-            s.PathFirstLevel = t.PathFirstLevel
+            s.sEntryKeyHex = t.EntryKeyHex
             s.LastEntryName = t.LastEntryName
             s.LastEntryExt = t.LastEntryExt
             s.LastModified = t.LastModified
@@ -269,7 +269,7 @@ Public Class ReportStore
             s.pHeight = t.pHeight
             s.fileSize = t.fileSize
             s.AsWIDstring = t.AsWIDstring
-            s.PageID = t.PageID
+            s.sHeaderChecksumHex = t.HeaderChecksumHex
             s.ThumbCopynumberInReport = t.VistaFilename
             s.pData = t.pData
             Return s
@@ -293,7 +293,7 @@ Public Class ReportStore
         Public RowId As Integer       ' row id
     End Structure
 
-    ''' <summary>Mapping header found by FindParentFiles: the number of mapped entries.</summary>
+    ''' <summary>Mapping header found by GetMappedEntryCount: the number of mapped entries.</summary>
     Public Structure ParentResult
         Public MatchCount As Integer
     End Structure
@@ -306,8 +306,8 @@ Public Class ReportStore
     ''' <summary>Out-records of the thumbnail lookups; their callers never read them.</summary>
     Public Class ThumbResult : End Class
     Public Class udtReportRecord : End Class
-    Public Class TypeArtist : End Class
-    Public Class mspLocatProperty : End Class
+    Public Class ThumbLookupResult : End Class
+    Public Class ThumbWidthResult : End Class
 
 #End Region
 
@@ -545,7 +545,7 @@ Public Class ReportStore
         Dim t As ReportThumb
         t.ReportEntryID = Num(r, "Id")
         t.OwnerReportId = Num(r, "ReportId")
-        t.PathFirstLevel = Txt(r, "EntryKey")
+        t.EntryKeyHex = Txt(r, "EntryKey")
         t.LastEntryName = Txt(r, "EntryName")
         t.LastEntryExt = Txt(r, "EntryType")
         t.LastModified = Dat(r, "EntryDate")
@@ -553,7 +553,7 @@ Public Class ReportStore
         t.pHeight = CShort(Num(r, "Height"))
         t.fileSize = Num(r, "DataSize")
         t.AsWIDstring = Txt(r, "TData1")
-        t.PageID = Txt(r, "TData2")
+        t.HeaderChecksumHex = Txt(r, "TData2")
         t.Comments = Txt(r, "Comments")
         t.VistaFilename = Txt(r, "VistaFilename")
         t.ImageFileName = Txt(r, "ThumbFile")
@@ -564,7 +564,7 @@ Public Class ReportStore
     Private Shared Sub WriteThumb(ByVal r As DataRow, ByVal t As ReportThumb)
         r("Id") = t.ReportEntryID
         r("ReportId") = t.OwnerReportId
-        If t.PathFirstLevel Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = t.PathFirstLevel
+        If t.EntryKeyHex Is Nothing Then r("EntryKey") = "" Else r("EntryKey") = t.EntryKeyHex
         If t.LastEntryName Is Nothing Then r("EntryName") = "" Else r("EntryName") = t.LastEntryName
         If t.LastEntryExt Is Nothing Then r("EntryType") = "" Else r("EntryType") = t.LastEntryExt
         r("EntryDate") = t.LastModified
@@ -572,7 +572,7 @@ Public Class ReportStore
         r("Height") = t.pHeight
         r("DataSize") = t.fileSize
         If t.AsWIDstring Is Nothing Then r("TData1") = "" Else r("TData1") = t.AsWIDstring
-        If t.PageID Is Nothing Then r("TData2") = "" Else r("TData2") = t.PageID
+        If t.HeaderChecksumHex Is Nothing Then r("TData2") = "" Else r("TData2") = t.HeaderChecksumHex
         If t.Comments Is Nothing Then r("Comments") = "" Else r("Comments") = t.Comments
         If t.VistaFilename Is Nothing Then r("VistaFilename") = "" Else r("VistaFilename") = t.VistaFilename
         If t.ImageFileName Is Nothing Then r("ThumbFile") = "" Else r("ThumbFile") = t.ImageFileName
@@ -584,7 +584,7 @@ Public Class ReportStore
 #Region " Reports "
 
     ''' <summary>Highest report id (the number of reports while none was deleted); the next id is one more; -1 on error.</summary>
-    Public Function CoreGetNextReportID() As Integer
+    Public Function CoreGetLastReportID() As Integer
         If Not Ready() Then Return -1
         Try
             Return LastId(TReports)
@@ -630,7 +630,7 @@ Public Class ReportStore
     End Function
 
     ''' <summary>The first report of the source file whose MD5 is key, or when key is empty the report with that id (fill: blank when none).</summary>
-    Public Function FindSession(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
+    Public Function FindSourceReport(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
         If fill Then report = Nothing
         If Not Ready() Then Return False
         Try
@@ -650,8 +650,8 @@ Public Class ReportStore
 
     Public Function CoreGetReportRow(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef row As ReportRow) As Boolean
         Dim h As ReportHeader
-        If Not FindSession(key, id, True, h) Then Return False
-        If fill Then row.ReportParentFileTypeLength = h.SourceKind
+        If Not FindSourceReport(key, id, True, h) Then Return False
+        If fill Then row.FoundSourceKind = h.SourceKind
         Return True
     End Function
 
@@ -750,7 +750,7 @@ Public Class ReportStore
     Public Function AddFileToReport(ByRef thumb As sThumbInfo) As Boolean
         If Not Ready() Then Return False
         Dim report As ReportHeader
-        If Not FindSession("", thumb.ThumbID, True, report) Then Return False
+        If Not FindSourceReport("", thumb.ParentReportID, True, report) Then Return False
         Dim t As ReportThumb = thumb
         If Not AddThumb(t, report.ThumbsInStore) Then Return False
         thumb.ReportEntryID = t.ReportEntryID
@@ -854,8 +854,8 @@ Public Class ReportStore
                 If t.pWidth > 0 AndAlso t.pHeight > 0 Then thumbSize = CStr(t.pWidth) & " x " & CStr(t.pHeight) Else thumbSize = ""
                 Dim offset As String
                 If t.fileSize > 0 Then offset = "0x" & Hex(t.fileSize) Else offset = ""
-                Dim i As Integer = grid.Rows.Add(picture, t.PathFirstLevel, t.LastEntryName,
-                    entryDate, t.LastEntryExt, thumbSize, offset, t.AsWIDstring, t.PageID, t.Comments, t.VistaFilename)
+                Dim i As Integer = grid.Rows.Add(picture, t.EntryKeyHex, t.LastEntryName,
+                    entryDate, t.LastEntryExt, thumbSize, offset, t.AsWIDstring, t.HeaderChecksumHex, t.Comments, t.VistaFilename)
                 grid.Rows(i).Height = 76
                 grid.Rows(i).Tag = t.ReportEntryID
             Next
@@ -922,7 +922,7 @@ Public Class ReportStore
         End Try
     End Function
 
-    Public Function FindParentFiles(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef result As ParentResult) As Boolean
+    Public Function GetMappedEntryCount(ByVal hash As String, ByVal id As Integer, ByVal fill As Boolean, ByRef result As ParentResult) As Boolean
         Dim header As MappingHeader
         If Not FindMappingHeader(hash, id, True, header) Then Return False
         If fill Then result.MatchCount = header.EntryCount
@@ -1064,9 +1064,6 @@ Public Class ReportStore
     Public Function CoreOpenReportTable(ByVal key As String) As Boolean
         Return OpenDatabase(key)
     End Function
-    Public Function AddReportDir(ByVal key As String) As Boolean
-        Return OpenDatabase(key)
-    End Function
     Public Function bOpenMDBconnect(ByVal key As String) As Boolean
         Return OpenDatabase(key)
     End Function
@@ -1082,9 +1079,6 @@ Public Class ReportStore
     Public Sub CoreCloseReportTable()
         CloseDatabase()
     End Sub
-    Public Sub ReleaseReportDir()
-        CloseDatabase()
-    End Sub
     Public Sub CloseMDBFile()
         CloseDatabase()
     End Sub
@@ -1095,24 +1089,24 @@ Public Class ReportStore
         CloseDatabase()
     End Sub
     Public Function GetLastReportId() As Integer
-        Return CoreGetNextReportID()
+        Return CoreGetLastReportID()
     End Function
     Public Function FindReport(ByVal key As String, ByVal id As Integer, ByVal fill As Boolean, ByRef report As ReportHeader) As Boolean
-        Return FindSession(key, id, fill, report)
+        Return FindSourceReport(key, id, fill, report)
     End Function
     Public Function AddReport(ByVal report As ReportHeader) As Boolean
         Return CoreAddNewReportRecord(report)
     End Function
-    Public Function FoundSong(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
-                              ByVal fill As Boolean, ByRef result As TypeArtist) As Boolean
+    Public Function FindThumbInReport(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                              ByVal fill As Boolean, ByRef result As ThumbLookupResult) As Boolean
         Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
     End Function
     Public Function FindReportEntry(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
                                     ByVal fill As Boolean, ByRef result As udtReportRecord) As Boolean
         Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
     End Function
-    Public Function ReadExifWidthByKey(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
-                                       ByVal fill As Boolean, ByRef result As mspLocatProperty) As Boolean
+    Public Function FindThumbOfWidth(ByVal key As String, ByVal width As Integer, ByVal reportId As Integer, ByRef thumbId As Integer,
+                                       ByVal fill As Boolean, ByRef result As ThumbWidthResult) As Boolean
         Return FindThumb(key, width, reportId, thumbId, fill, Nothing)
     End Function
 

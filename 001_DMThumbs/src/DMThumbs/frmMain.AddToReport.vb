@@ -26,7 +26,7 @@ Partial Public Class frmMain
         Started_Copy = False
 
         jj = 0
-        If funclist_is_wait = False Then
+        If ReportStoreAvailable = False Then
             mnuAddToReport.Enabled = False
             Exit Sub
         End If
@@ -44,20 +44,20 @@ Partial Public Class frmMain
         Next li
         If Not Started_Copy Then
             mnuAddToReport.Enabled = False
-            funclist_is_wait = False
+            ReportStoreAvailable = False
             ReportListDisplay()
-            ClearList()
+            ClearSelectedCacheThumbs()
             Exit Sub
         Else
             Started_Copy = False
         End If
-        If Abort_Add Or Abort_Load Then
+        If ReportStoreBusy Or ReportStoreBusy Then
             ShowMessage(getResourceString("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), _
                             "RENRITIA Thumbs", Handle, getResourceString(""))
             Exit Sub
         End If
 
-        If selectedReport.ReportName = "" Or selectedReport.ReportTitle = "" Then
+        If selectedReport.ReportSourceName = "" Or selectedReport.ReportSourceHash = "" Then
             ShowMessage()
             mnuAddToReport.Enabled = False
             Exit Sub
@@ -65,14 +65,14 @@ Partial Public Class frmMain
 
         Dim repDir As String
 
-        repDir = SetReportDir()
+        repDir = GetReversedStoreKey()
 
-        repDir = AssignWorkDir(repDir)
-        ok2add = DirInfo.AddReportDir(repDir)
+        repDir = ReverseString(repDir)
+        ok2add = DirInfo.OpenDatabase(repDir)
         If Not ok2add Then
-            funclist_is_wait = False
+            ReportStoreAvailable = False
             ReportListDisplay()
-            ClearList()
+            ClearSelectedCacheThumbs()
             Exit Sub
         End If
 
@@ -91,7 +91,7 @@ Partial Public Class frmMain
                         ok2add = DirInfo.AddFileToReport(thumbTMP)
                     End If
                 End If
-            ElseIf Me.listOfIDX = ListSource.ThumbCache And Me.lvwCacheThumbs.SelectedItems.Count = 1 Then
+            ElseIf Me.OpenListSource = ListSource.ThumbCache And Me.lvwCacheThumbs.SelectedItems.Count = 1 Then
                 ok2add = DirInfo.AddFileToReport(selectedFile)
             Else
                 cleanFilename = False
@@ -100,19 +100,19 @@ Partial Public Class frmMain
             If Not ok2add Then
                 If DirInfo.InternalError = cDirectoryInfo.ErrorNumbers.ERR_NUM_CLEAN_DIR_VAL Then
                     mnuAddToReport.Enabled = False
-                    DirInfo.ReleaseReportDir()
+                    DirInfo.CloseDatabase()
                     Exit Sub
                 ElseIf DirInfo.InternalError = cDirectoryInfo.ErrorNumbers.ERR_NUM_CLEAN_DIR_CRITICAL_VAL Then
                     ShowException(DirInfo.InternalException, Handle, getResourceString(""))
                     mnuAddToReport.Enabled = False
-                    DirInfo.ReleaseReportDir()
+                    DirInfo.CloseDatabase()
                     Exit Sub
                 Else
                     ShowMessage(getResourceString("6KIWKb_J]fM[iTbcaeoVZ[agavpegr fpwv#& w)#sq-%t%%),,5zx1z!!4'L"), _
                                 getResourceString(""), Handle, _
                                 getResourceString(""))
 
-                    DirInfo.ReleaseReportDir()
+                    DirInfo.CloseDatabase()
                     mnuAddToReport.Enabled = False
                     Exit Sub
                 End If
@@ -121,15 +121,15 @@ Partial Public Class frmMain
 
             li.ForeColor = Color.Red
             If cleanFilename Then
-                funclist_previewImage(selectedFile)
+                funclist_addGridRow(selectedFile)
             Else
-                funclist_previewImage(thumbTMP)
+                funclist_addGridRow(thumbTMP)
             End If
             cleanFilename = False
             jj = jj + 1
         Next
 
-        DirInfo.ReleaseReportDir()
+        DirInfo.CloseDatabase()
         DirInfo = Nothing
 
         Thread.Sleep(200)
@@ -141,9 +141,9 @@ Partial Public Class frmMain
     Private Function funclist_getSelectedFile(ByVal actualThumbNumberInList As Integer,
                                                  ByVal actualThumbCopy As Integer,
                                                  ByRef actualThumbInfos As cDirectoryInfo.sThumbInfo) As Boolean
-        actualThumbInfos.ThumbID = selectedReport.ReportID
+        actualThumbInfos.ParentReportID = selectedReport.ReportID
 
-        If Me.listOfIDX = ListSource.ThumbCache Then
+        If Me.OpenListSource = ListSource.ThumbCache Then
 
 
             Dim lastwroteFltTime As Long
@@ -165,7 +165,7 @@ Partial Public Class frmMain
             lastwroteFltTime = part1 + part2
             actualThumbInfos.LastModified = DateTime.FromFileTime(lastwroteFltTime)
             actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
-            actualThumbInfos.PathFirstLevel = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
+            actualThumbInfos.sEntryKeyHex = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
 
 
 
@@ -265,7 +265,7 @@ Partial Public Class frmMain
 
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
-            presentImg = GetImagefromThumbsDBnum(ftdmodFulls,
+            presentImg = ReadCacheEntryImage(ftdmodFulls,
                                                  currthumbsDBEntry2.Filesize,
                                                  currthumbsDBEntry2.offsetofFile,
                                                  jpegFileData,
@@ -285,16 +285,16 @@ Partial Public Class frmMain
 
             actualThumbInfos.fileSize = currthumbsDBEntry2.Filesize
 
-            actualThumbInfos.AsWIDstring = Hex(currthumbsDBEntry2.WoWID)
-            actualThumbInfos.PageID = Hex(currthumbsDBEntry2.PageID)
+            actualThumbInfos.AsWIDstring = Hex(currthumbsDBEntry2.aDataChecksum)
+            actualThumbInfos.sHeaderChecksumHex = Hex(currthumbsDBEntry2.aHeaderChecksum)
 
             actualThumbInfos.ThumbCopynumberInReport = GetCopyNumberString(actualThumbCopy, False)
 
 
-        ElseIf Me.listOfIDX = ListSource.ThumbsDB Then
+        ElseIf Me.OpenListSource = ListSource.ThumbsDB Then
             actualThumbInfos.LastModified = listOfThumbsDBEntries(actualThumbNumberInList).ThumbDateTime
             actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
-            actualThumbInfos.PathFirstLevel = CStr(actualThumbNumberInList)
+            actualThumbInfos.sEntryKeyHex = CStr(actualThumbNumberInList)
 
             actualThumbInfos.LastEntryName = listOfThumbsDBEntries(actualThumbNumberInList).ThumbName
             actualThumbInfos.LastEntryExt = System.IO.Path.GetExtension(actualThumbInfos.LastEntryName)
@@ -318,7 +318,7 @@ Partial Public Class frmMain
             End If
 
             actualThumbInfos.AsWIDstring = ""
-            actualThumbInfos.PageID = ""
+            actualThumbInfos.sHeaderChecksumHex = ""
 
 
             actualThumbInfos.fileSize = 0
@@ -326,20 +326,20 @@ Partial Public Class frmMain
         Else
             actualThumbInfos.LastModified = Nothing
             actualThumbInfos.LastModifiedFlt = 0
-            actualThumbInfos.PathFirstLevel = Hex(listOfDBEntries(actualThumbNumberInList).PathHashKey)
+            actualThumbInfos.sEntryKeyHex = Hex(listOfDBEntries(actualThumbNumberInList).PathHashKey)
 
             actualThumbInfos.LastEntryName = (listOfDBEntries(actualThumbNumberInList).aFileName)
             actualThumbInfos.LastEntryExt = (listOfDBEntries(actualThumbNumberInList).aExtension)
             actualThumbInfos.fileSize = listOfDBEntries(actualThumbNumberInList).Filesize
 
-            actualThumbInfos.AsWIDstring = Hex(listOfDBEntries(actualThumbNumberInList).WoWID)
-            actualThumbInfos.PageID = Hex(listOfDBEntries(actualThumbNumberInList).PageID)
+            actualThumbInfos.AsWIDstring = Hex(listOfDBEntries(actualThumbNumberInList).aDataChecksum)
+            actualThumbInfos.sHeaderChecksumHex = Hex(listOfDBEntries(actualThumbNumberInList).aHeaderChecksum)
 
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
+            presentImg = ReadCacheEntryImage("", listOfDBEntries(actualThumbNumberInList).Filesize, _
                                                  listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
                                                  fs)
             If Not (gRegistered) And actualThumbNumberInList > _ntNoThumb Then presentImg = Nothing
@@ -363,10 +363,10 @@ Partial Public Class frmMain
                                                  ByVal actualThumbSize As Integer, _
                                                  ByRef actualThumbInfos As cDirectoryInfo.sThumbInfo) As Boolean
 
-        actualThumbInfos.ThumbID = selectedReport.ReportID
+        actualThumbInfos.ParentReportID = selectedReport.ReportID
 
 
-        If Me.listOfIDX = ListSource.ThumbCache Then
+        If Me.OpenListSource = ListSource.ThumbCache Then
 
 
             Dim lastwroteFltTime As Long
@@ -389,7 +389,7 @@ Partial Public Class frmMain
             actualThumbInfos.LastModified = DateTime.FromFileTime(lastwroteFltTime)
             actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
 
-            actualThumbInfos.PathFirstLevel = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
+            actualThumbInfos.sEntryKeyHex = Hex(listOfIDXEntries(actualThumbNumberInList).thumbFilePathHashVal)
 
             If (listOfIDXEntries(actualThumbNumberInList).thumbs1024offset <> Int32.MaxValue) And (actualThumbSize = 1024) Then
                 ftdmodFulls = dbPath.Replace("idx", "1024")
@@ -488,7 +488,7 @@ Partial Public Class frmMain
 
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
-            presentImg = GetImagefromThumbsDBnum(ftdmodFulls, _
+            presentImg = ReadCacheEntryImage(ftdmodFulls, _
                                                  currthumbsDBEntry2.Filesize, _
                                                  currthumbsDBEntry2.offsetofFile, jpegFileData, _
                                                  Nothing)
@@ -507,14 +507,14 @@ Partial Public Class frmMain
 
             actualThumbInfos.fileSize = currthumbsDBEntry2.Filesize
 
-            actualThumbInfos.AsWIDstring = Hex(currthumbsDBEntry2.WoWID)
-            actualThumbInfos.PageID = Hex(currthumbsDBEntry2.PageID)
+            actualThumbInfos.AsWIDstring = Hex(currthumbsDBEntry2.aDataChecksum)
+            actualThumbInfos.sHeaderChecksumHex = Hex(currthumbsDBEntry2.aHeaderChecksum)
 
-        ElseIf Me.listOfIDX = ListSource.ThumbsDB Then
+        ElseIf Me.OpenListSource = ListSource.ThumbsDB Then
 
             actualThumbInfos.LastModified = listOfThumbsDBEntries(actualThumbNumberInList).ThumbDateTime
             actualThumbInfos.LastModifiedFlt = actualThumbInfos.LastModified.ToOADate
-            actualThumbInfos.PathFirstLevel = CStr(actualThumbNumberInList)
+            actualThumbInfos.sEntryKeyHex = CStr(actualThumbNumberInList)
 
             actualThumbInfos.LastEntryName = listOfThumbsDBEntries(actualThumbNumberInList).ThumbName
             actualThumbInfos.LastEntryExt = System.IO.Path.GetExtension(actualThumbInfos.LastEntryName)
@@ -539,7 +539,7 @@ Partial Public Class frmMain
             End If
 
             actualThumbInfos.AsWIDstring = ""
-            actualThumbInfos.PageID = ""
+            actualThumbInfos.sHeaderChecksumHex = ""
 
             actualThumbInfos.fileSize = 0
 
@@ -547,21 +547,21 @@ Partial Public Class frmMain
 
             actualThumbInfos.LastModified = Nothing
             actualThumbInfos.LastModifiedFlt = 0
-            actualThumbInfos.PathFirstLevel = Hex(listOfDBEntries(actualThumbNumberInList).PathHashKey)
+            actualThumbInfos.sEntryKeyHex = Hex(listOfDBEntries(actualThumbNumberInList).PathHashKey)
 
             actualThumbInfos.LastEntryName = (listOfDBEntries(actualThumbNumberInList).aFileName)
             actualThumbInfos.LastEntryExt = (listOfDBEntries(actualThumbNumberInList).aExtension)
             actualThumbInfos.fileSize = listOfDBEntries(actualThumbNumberInList).Filesize
 
-            actualThumbInfos.AsWIDstring = Hex(listOfDBEntries(actualThumbNumberInList).WoWID)
-            actualThumbInfos.PageID = Hex(listOfDBEntries(actualThumbNumberInList).PageID)
+            actualThumbInfos.AsWIDstring = Hex(listOfDBEntries(actualThumbNumberInList).aDataChecksum)
+            actualThumbInfos.sHeaderChecksumHex = Hex(listOfDBEntries(actualThumbNumberInList).aHeaderChecksum)
 
 
             Dim jpegFileData() As Byte
             ReDim jpegFileData(0)
 
             Dim presentImg As Image
-            presentImg = GetImagefromThumbsDBnum("", listOfDBEntries(actualThumbNumberInList).Filesize, _
+            presentImg = ReadCacheEntryImage("", listOfDBEntries(actualThumbNumberInList).Filesize, _
                                                  listOfDBEntries(actualThumbNumberInList).offsetofFile, jpegFileData, _
                                                  fs)
             If presentImg Is Nothing Then
@@ -579,7 +579,7 @@ Partial Public Class frmMain
         Return True
     End Function
 
-    Private Sub funclist_previewImage(ByVal actualThumbInfos As cDirectoryInfo.sThumbInfo)
+    Private Sub funclist_addGridRow(ByVal actualThumbInfos As cDirectoryInfo.sThumbInfo)
 
         dgv1.Rows.Add()
 
@@ -625,7 +625,7 @@ Partial Public Class frmMain
         End If
 
         dgv1.Rows(rownum).Tag = actualThumbInfos.ReportEntryID
-        dgv1.Item(1, rownum).Value = actualThumbInfos.PathFirstLevel
+        dgv1.Item(1, rownum).Value = actualThumbInfos.sEntryKeyHex
         dgv1.Item(2, rownum).Value = actualThumbInfos.LastEntryName
         If actualThumbInfos.LastModified <> Nothing Then
             dgv1.Item(3, rownum).Value = actualThumbInfos.LastModified
@@ -653,8 +653,8 @@ Partial Public Class frmMain
         Else
             dgv1.Item(7, rownum).Value = getResourceString("q3f")
         End If
-        If actualThumbInfos.PageID <> "" Then
-            dgv1.Item(8, rownum).Value = (actualThumbInfos.PageID)
+        If actualThumbInfos.sHeaderChecksumHex <> "" Then
+            dgv1.Item(8, rownum).Value = (actualThumbInfos.sHeaderChecksumHex)
         Else
             dgv1.Item(8, rownum).Value = getResourceString("q3f")
         End If

@@ -8,8 +8,8 @@ Partial Public Class frmMain
     Inherits Form
 
     Dim _NextSearchByteLoc As Integer
-    Dim _SelectedDirs() As stuCacheDirs
-    Dim _nTotalDirs As Integer
+    Dim _SizeCacheEntries() As stuCacheDirs
+    Dim _nSizeCacheEntries As Integer
 
     Dim _ntFoundSubDirs As Integer
     Dim _ntNoThumb As Integer
@@ -27,7 +27,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub ClearSelectedExifs()
+    Private Sub ClearSelectedReportRows()
         'clear highlight from any selected exifs
         Dim dgvRow As DataGridViewRow
 
@@ -36,7 +36,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub ClearSelectedReportThumbs()
+    Private Sub ClearSelectedReports()
         'clear highlight of selected report thumbs
         Dim lvi As ListViewItem
         For Each lvi In lvwReports.SelectedItems
@@ -51,7 +51,7 @@ Partial Public Class frmMain
         lvwCacheThumbs.LargeImageList = Nothing
         IL1.Images.Clear()
         Dim copyOnAdd As IntPtr = IL1.Handle ' the page builders dispose each image after adding it
-        pShowSelectedInfo()
+        PopulateImagelist()
     End Sub
 
     Private Sub ClrDetailLV()
@@ -135,22 +135,22 @@ Partial Public Class frmMain
         ntHdrLen = TransferArray(nxtAdd) + TransferArray(nxtAdd + 1) * 256 +
             TransferArray(nxtAdd + 2) * 256 * 256 +
             (TransferArray(nxtAdd + 3) And &H7F) * 256 * 256 * 256
-        _nTotalDirs = TransferArray(nxtAdd + 16) + TransferArray(nxtAdd + 17) * 256 +
+        _nSizeCacheEntries = TransferArray(nxtAdd + 16) + TransferArray(nxtAdd + 17) * 256 +
             TransferArray(nxtAdd + 18) * 256 * 256 +
             (TransferArray(nxtAdd + 19) And &H7F) * 256 * 256 * 256
         nxtAdd = nxtAdd + ntHdrLen
-        If _nTotalDirs = 0 Then Exit Sub
-        If _nTotalDirs >= 200 Then
+        If _nSizeCacheEntries = 0 Then Exit Sub
+        If _nSizeCacheEntries >= 200 Then
             blIsBigTable = True
             lblLoadIndex.Text = DecodeText("")
             lblLoadIndex.Left = 178
             lblLoadIndex.Top = 18
             lblLoadIndex.Visible = True
-            DoDelay(1)
+            PB1Init(1)
             PB1.Value = 0
             PB1.Visible = True
         End If
-        ReDim _SelectedDirs(63)
+        ReDim _SizeCacheEntries(63)
         lvwCacheDetails.BeginUpdate()
         Dim lvi As ListViewItem
         Dim ntArraySizeOld As Integer
@@ -170,12 +170,12 @@ Partial Public Class frmMain
             ntThisIndexLen = TransferArray(nxtAdd + 4) + TransferArray(nxtAdd + 5) * 256 +
                 TransferArray(nxtAdd + 6) * 256 * 256 +
                 (TransferArray(nxtAdd + 7) And &H7F) * 256 * 256 * 256
-            If nextAddRebased > _SelectedDirs.Length - 1 Then
-                ReDim Preserve _SelectedDirs(_SelectedDirs.Length - 1 + 64)
+            If nextAddRebased > _SizeCacheEntries.Length - 1 Then
+                ReDim Preserve _SizeCacheEntries(_SizeCacheEntries.Length - 1 + 64)
             End If
             blRepeatRead = False
             Do
-                blReadOk = RdCacheDirInf(TransferArray, nxtAdd, _NextSearchByteLoc, _SelectedDirs(nextAddRebased))
+                blReadOk = RdCacheDirInf(TransferArray, nxtAdd, _NextSearchByteLoc, _SizeCacheEntries(nextAddRebased))
                 If blReadOk Then
                     Exit Do
                 End If
@@ -202,14 +202,14 @@ Partial Public Class frmMain
             End If
 
             lvi = New ListViewItem
-            If _SelectedDirs(nextAddRebased).Hash <> 0 Then
-                lvi = lvwCacheDetails.Items.Add(Hex(_SelectedDirs(nextAddRebased).Hash), _
+            If _SizeCacheEntries(nextAddRebased).Hash <> 0 Then
+                lvi = lvwCacheDetails.Items.Add(Hex(_SizeCacheEntries(nextAddRebased).Hash), _
                     "K" & nextAddRebased)
             Else
                 lvi = lvwCacheDetails.Items.Add("0000000000000000", _
                     "K" & nextAddRebased)
             End If
-            If _SelectedDirs(nextAddRebased).DataLength > 0 Then
+            If _SizeCacheEntries(nextAddRebased).DataLength > 0 Then
                 lvi.SubItems.Add(DecodeText("\ix"))
                 _ntFoundSubDirs = _ntFoundSubDirs + 1
             Else
@@ -222,13 +222,13 @@ Partial Public Class frmMain
                     End If
                 End If
             End If
-            If _SelectedDirs(nextAddRebased).Identifier <> "" Then
-                lvi.SubItems.Add(_SelectedDirs(nextAddRebased).Identifier)
+            If _SizeCacheEntries(nextAddRebased).Identifier <> "" Then
+                lvi.SubItems.Add(_SizeCacheEntries(nextAddRebased).Identifier)
             Else
                 lvi.SubItems.Add("-")
             End If
-            If _SelectedDirs(nextAddRebased).DataStart > 0 Then
-                lvi.SubItems.Add("0x" & Hex(_SelectedDirs(nextAddRebased).DataStart))
+            If _SizeCacheEntries(nextAddRebased).DataStart > 0 Then
+                lvi.SubItems.Add("0x" & Hex(_SizeCacheEntries(nextAddRebased).DataStart))
             Else
                 lvi.SubItems.Add(DecodeText("q3f"))
             End If
@@ -263,13 +263,13 @@ Partial Public Class frmMain
         Loop
 
         lvwCacheDetails.EndUpdate()
-        If _nTotalDirs <> nextAddRebased Then _nTotalDirs = nextAddRebased
-        ReDim Preserve _SelectedDirs(nextAddRebased)
-        SortDetailLV()
+        If _nSizeCacheEntries <> nextAddRebased Then _nSizeCacheEntries = nextAddRebased
+        ReDim Preserve _SizeCacheEntries(nextAddRebased)
+        CalculatePageCount2()
         LastSelectedIndex = -1
-        ShowPrevPage(1)
-        _LocPageNumber = 1
-        ShowCurrPage()
+        ShowPage(1)
+        zoomValue = 1
+        SetZoomButtons()
         CkCmds()
         ShowCacheStats()
 
@@ -283,7 +283,7 @@ Partial Public Class frmMain
         Dim ntThumbResultSq As Integer
         Dim iRowCtr As Integer
 
-        If _SelectedDirs(0).Hash = 0 Then
+        If _SizeCacheEntries(0).Hash = 0 Then
             Return False
         End If
         ClrThumbLV()
@@ -296,7 +296,7 @@ Partial Public Class frmMain
         IndexFrom = ((atq - 1) * ThumbsPerPage)
         IndexTo = IndexFrom + ThumbsPerPage - 1
         If atq = _MaxThumbsPageNumber Then
-            If _nTotalDirs Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _nTotalDirs Mod ThumbsPerPage - 1
+            If _nSizeCacheEntries Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _nSizeCacheEntries Mod ThumbsPerPage - 1
         End If
 
         Dim Img As Image
@@ -309,22 +309,22 @@ Partial Public Class frmMain
         For iRowCtr = IndexFrom To IndexTo
             If (Not (gRegistered) And iRowCtr > _ntNoThumb) Then
                 lvi = New ListViewItem
-                lvi.Text = _SelectedDirs(iRowCtr).Identifier
+                lvi.Text = _SizeCacheEntries(iRowCtr).Identifier
                 lvi.ImageKey = "need"
                 lvi.Tag = "NEED"
                 lvwCacheThumbs.Items.Add(lvi)
                 lvi = Nothing
-            ElseIf _SelectedDirs(iRowCtr).DataLength > 0 Then
-                Img = RdCacheDirImg("", _SelectedDirs(iRowCtr).DataStart,
-                                                  _SelectedDirs(iRowCtr).DataLength,
+            ElseIf _SizeCacheEntries(iRowCtr).DataLength > 0 Then
+                Img = RdCacheDirImg("", _SizeCacheEntries(iRowCtr).DataStart,
+                                                  _SizeCacheEntries(iRowCtr).DataLength,
                                                   _StreamCacheFile)
-                Img32 = cropped(Img, 64, 64, Color.White)
+                Img32 = ResizeImage(Img, 64, 64, Color.White)
                 IL1.Images.Add("th" & iRowCtr, Img32)
                 Img32.Dispose()
 
                 'Add a New Item to The ListView
                 lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
-                    _SelectedDirs(iRowCtr).Identifier, ("th" & iRowCtr))
+                    _SizeCacheEntries(iRowCtr).Identifier, ("th" & iRowCtr))
 
                 If _CacheThumbType = enuDbThumbType.DbThumb32X32 Then
                     lvi.Tag = "32"
@@ -336,19 +336,19 @@ Partial Public Class frmMain
                     lvi.Tag = "1024"
                 End If
 
-                If gOptions.LibDbPath <> "" Then
+                If gFileReport.LibSourceFileName <> "" Then
                     If Not (btnCreateReport.Enabled) Then
                         Dim bTemp As Boolean
                         Dim cdb As New clsDatabase
                         Dim sTestPath As String
-                        Dim tempArt As clsDatabase.TypeArtist = Nothing
+                        Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
 
-                        sTestPath = ForExistingPath()
-                        sTestPath = GetPathTrimSlash(sTestPath)
+                        sTestPath = GetReversedStoreKey()
+                        sTestPath = ReverseString(sTestPath)
 
                         bTemp = cdb.bOpenMDBconnect(sTestPath)
                         If bTemp Then
-                            bTemp = cdb.FoundSong(Hex(_SelectedDirs(iRowCtr).Hash), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
+                            bTemp = cdb.FindThumbInReport(Hex(_SizeCacheEntries(iRowCtr).Hash), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
                             If bTemp Then
                                 lvi.ForeColor = Color.Red
                             End If
@@ -361,7 +361,7 @@ Partial Public Class frmMain
 
             Else
                 lvi = New ListViewItem
-                lvi.Text = _SelectedDirs(iRowCtr).Identifier
+                lvi.Text = _SizeCacheEntries(iRowCtr).Identifier
                 lvi.ImageKey = DecodeText("")
                 lvi.Tag = "NO"
                 lvwCacheThumbs.Items.Add(lvi)
@@ -370,7 +370,7 @@ Partial Public Class frmMain
             End If
         Next iRowCtr
         If LastSelectedIndex <> -1 Then
-            ntThumbResultSq = GetIndexDirListView()
+            ntThumbResultSq = getCacheSelectedIndex()
             If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
                 lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
                 lvwCacheThumbs.Select()
@@ -379,7 +379,7 @@ Partial Public Class frmMain
         Return True
     End Function
 
-    Private Function RdCacheThumbVidInfo(ByVal atq As Integer) As Boolean
+    Private Function FillThumbsDbPage(ByVal atq As Integer) As Boolean
         Dim ntThumbResultSq As Integer
         Dim iRowCtr As Integer
 
@@ -387,13 +387,13 @@ Partial Public Class frmMain
         lvwCacheThumbs.LargeImageList = IL1
 
 
-        If atq > _MaxVidPageNumber Then atq = _MaxVidPageNumber
+        If atq > m_CachePageCount Then atq = m_CachePageCount
         Dim IndexFrom As Integer
         Dim IndexTo As Integer
         IndexFrom = ((atq - 1) * ThumbsPerPage)
         IndexTo = IndexFrom + ThumbsPerPage - 1
-        If atq = _MaxVidPageNumber Then
-            If _ntVideos Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _ntVideos Mod ThumbsPerPage - 1
+        If atq = m_CachePageCount Then
+            If ThumbsDbEntryCount Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + ThumbsDbEntryCount Mod ThumbsPerPage - 1
         End If
 
         Dim Img As Image
@@ -402,41 +402,41 @@ Partial Public Class frmMain
         Dim nTempnum As Integer
         _ntNoThumb = 5
         For iRowCtr = IndexFrom To IndexTo
-            If _AllVidSongs(iRowCtr).DataSize > 0 Then
+            If _AllThumbsDbRows(iRowCtr).DataSize > 0 Then
                 If Not (gRegistered) And (atq > 1 Or iRowCtr > _ntNoThumb) Then
                     lvi = New ListViewItem
-                    lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
+                    lvi.Text = _AllThumbsDbRows(iRowCtr).sNameInTag
                     lvi.ImageKey = DecodeText("rjkk")
                     lvi.Tag = DecodeText("RJKK")
                     lvwCacheThumbs.Items.Add(lvi)
                     lvi = Nothing
                 Else
-                    Img = RdCacheVidImg(iRowCtr + 1)
+                    Img = CreateThumbnail(iRowCtr + 1)
                     If Img Is Nothing Then
                         lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
-                            _AllVidSongs(iRowCtr).sNameInTag, DecodeText(""))
+                            _AllThumbsDbRows(iRowCtr).sNameInTag, DecodeText(""))
                         lvi.Tag = "XX"
                     Else
-                        Img32 = cropped(Img, 64, 64, Color.White)
+                        Img32 = ResizeImage(Img, 64, 64, Color.White)
                         IL1.Images.Add("th" & iRowCtr, Img32)
 
                         'Add a New Item to The ListView
                         lvi = lvwCacheThumbs.Items.Add("th" & iRowCtr,
-                            _AllVidSongs(iRowCtr).sNameInTag, ("th" & iRowCtr))
+                            _AllThumbsDbRows(iRowCtr).sNameInTag, ("th" & iRowCtr))
 
-                        If gOptions.LibDbPath <> "" Then
+                        If gFileReport.LibSourceFileName <> "" Then
                             If Not (btnCreateReport.Enabled) Then
                                 Dim bTemp As Boolean
                                 Dim cdb As New clsDatabase
                                 Dim sTestPath As String
-                                Dim tempArt As clsDatabase.TypeArtist = Nothing
+                                Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
 
-                                sTestPath = ForExistingPath()
-                                sTestPath = GetPathTrimSlash(sTestPath)
+                                sTestPath = GetReversedStoreKey()
+                                sTestPath = ReverseString(sTestPath)
 
                                 bTemp = cdb.bOpenMDBconnect(sTestPath)
                                 If bTemp Then
-                                    bTemp = cdb.FoundSong(CStr(iRowCtr), 0, gOptions.MatchDirCol, nTempnum, False, tempArt)
+                                    bTemp = cdb.FindThumbInReport(CStr(iRowCtr), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
                                     If bTemp Then
                                         lvi.ForeColor = Color.Red
                                     End If
@@ -450,7 +450,7 @@ Partial Public Class frmMain
                 End If
             Else
                 lvi = New ListViewItem
-                lvi.Text = _AllVidSongs(iRowCtr).sNameInTag
+                lvi.Text = _AllThumbsDbRows(iRowCtr).sNameInTag
                 lvi.ImageKey = DecodeText("")
                 lvi.Tag = "NO"
                 lvwCacheThumbs.Items.Add(lvi)
@@ -464,7 +464,7 @@ Partial Public Class frmMain
             End If
         Next iRowCtr
         If LastSelectedIndex <> -1 Then
-            ntThumbResultSq = GetIndexDirListView()
+            ntThumbResultSq = getCacheSelectedIndex()
             If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
                 lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
                 lvwCacheThumbs.Select()

@@ -32,14 +32,14 @@ Partial Public Class frmMain
         Dim strFileNameNum As String
         If g_bUpdate Then
             Dim strMsg As String = DecodeMessage("=T[bPJ`Pg[]ckdSiYYqXe^h_iblss!vr$ynl(l$""#r!(!/2+y& z1##;3'337:P") & vbNewLine & vbNewLine & DecodeMessage("l=JI@GNK>I?SMIVO>TD[UJHQ`HLNX\PgPZ^cZ`Z3")
-            If Not g_bShowIcons Then
+            If Not g_bUseTaskDialogs Then
                 Dim objRetVal As MsgBoxResult = MsgBox(strMsg, vbYesNoCancel Or vbQuestion, "RENRITIA Thumbs")
                 If objRetVal = MsgBoxResult.Cancel Then
                     e.Cancel = True
                     Exit Sub
                 End If
                 If objRetVal = MsgBoxResult.Yes Then
-                    Call mnuSavePreset_Click(sender, New System.EventArgs)
+                    Call btnUpdateReport_Click(sender, New System.EventArgs)
                 End If
             Else
                 Select Case ShowYesNoCancel(Me.Handle, "RENRITIA Thumbs", DecodeMessage(""), strMsg, TDButtons.YesNoCancel, TDIcon.Question)
@@ -47,7 +47,7 @@ Partial Public Class frmMain
                         e.Cancel = True
                         Exit Sub
                     Case TDResult.Yes
-                        Call mnuSavePreset_Click(sender, New System.EventArgs)
+                        Call btnUpdateReport_Click(sender, New System.EventArgs)
                 End Select
             End If
         End If

@@ -42,16 +42,16 @@ Partial Public Class frmMain
         lvwCacheThumbs.LargeImageList = IL1
 
         ' Make sure we do not exceed the end of the cache
-        If ipPageNum > pnNumOfSavePics Then
-            ipPageNum = pnNumOfSavePics
+        If ipPageNum > m_PageCount Then
+            ipPageNum = m_PageCount
         End If
 
-        intPageStart = (ipPageNum - 1) * gnThumbCols
-        intPageEnd = intPageStart + gnThumbCols - 1
+        intPageStart = (ipPageNum - 1) * gnThumbsPerPage
+        intPageEnd = intPageStart + gnThumbsPerPage - 1
 
         'Adjust intPageEnd if we are on the last page
-        If (ipPageNum = pnNumOfSavePics) AndAlso (pnTotalCacheThumbs Mod gnThumbCols <> 0) Then
-            intPageEnd = intPageStart + pnTotalCacheThumbs Mod gnThumbCols - 1
+        If (ipPageNum = m_PageCount) AndAlso (pnTotalCacheThumbs Mod gnThumbsPerPage <> 0) Then
+            intPageEnd = intPageStart + pnTotalCacheThumbs Mod gnThumbsPerPage - 1
         End If
 
         ' Prepare to load the 32px thumbnails
@@ -166,21 +166,21 @@ Partial Public Class frmMain
                                         ' we set tag to type of 256px thumbnail
                                         w8.Tag = "256"
 
-                                        If AppDefault.dsFrom <> "" Then
+                                        If OpenFileReport.dsFrom <> "" Then
                                             If btnCreateReport.Enabled = False Then
                                                 Dim flExifLocate As New FileListExif
-                                                Dim iExifStatus As New FileListExif.mspLocatProperty
+                                                Dim iExifStatus As New FileListExif.ThumbWidthResult
                                                 Dim sDatasetID As String
                                                 Dim iExifWidth As Integer
-                                                sDatasetID = GetDatasetID()
-                                                sDatasetID = NewName(sDatasetID)
+                                                sDatasetID = GetReversedStoreKey()
+                                                sDatasetID = ReverseString(sDatasetID)
                                                 bResult = flExifLocate.OpenDataBase(sDatasetID)
                                                 If bResult Then
-                                                    bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), piBitmap.Width, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                    bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), piBitmap.Width, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                     If bResult Then
                                                         w8.ForeColor = Color.Red
                                                     Else
-                                                        bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), 0, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                        bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), 0, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                         If bResult Then w8.ForeColor = Color.Red
                                                     End If
                                                 End If
@@ -273,17 +273,17 @@ Partial Public Class frmMain
                                         ' we set tag to type of 96px thumbnail
                                         w8.Tag = "96"
 
-                                        If AppDefault.dsFrom <> "" Then
+                                        If OpenFileReport.dsFrom <> "" Then
                                             If btnCreateReport.Enabled = False Then
                                                 Dim flExifLocate As New FileListExif
-                                                Dim iExifStatus As New FileListExif.mspLocatProperty
+                                                Dim iExifStatus As New FileListExif.ThumbWidthResult
                                                 Dim sDatasetID As String
                                                 Dim iExifWidth As Integer
-                                                sDatasetID = GetDatasetID()
-                                                sDatasetID = NewName(sDatasetID)
+                                                sDatasetID = GetReversedStoreKey()
+                                                sDatasetID = ReverseString(sDatasetID)
                                                 bResult = flExifLocate.OpenDataBase(sDatasetID)
                                                 If bResult Then
-                                                    bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), 0, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                    bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), 0, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                     If bResult Then w8.ForeColor = Color.Red
                                                 End If
                                                 If flExifLocate.IsOpen Then flExifLocate.Close()
@@ -376,21 +376,21 @@ Partial Public Class frmMain
                                         ' we set tag to type of 32px thumbnail
                                         w8.Tag = "32"
 
-                                        If AppDefault.dsFrom <> "" Then
+                                        If OpenFileReport.dsFrom <> "" Then
                                             If btnCreateReport.Enabled = False Then
                                                 Dim flExifLocate As New FileListExif
-                                                Dim iExifStatus As New FileListExif.mspLocatProperty
+                                                Dim iExifStatus As New FileListExif.ThumbWidthResult
                                                 Dim sDatasetID As String
                                                 Dim iExifWidth As Integer
-                                                sDatasetID = GetDatasetID()
-                                                sDatasetID = NewName(sDatasetID)
+                                                sDatasetID = GetReversedStoreKey()
+                                                sDatasetID = ReverseString(sDatasetID)
                                                 bResult = flExifLocate.OpenDataBase(sDatasetID)
                                                 If bResult Then
-                                                    bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), piBitmap.Width, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                    bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), piBitmap.Width, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                     If bResult Then
                                                         w8.ForeColor = Color.Red
                                                     Else
-                                                        bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), 0, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                        bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), 0, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                         If bResult Then w8.ForeColor = Color.Red
                                                     End If
                                                 End If
@@ -483,17 +483,17 @@ Partial Public Class frmMain
                                         ' we set tag to type of 1024px thumbnail
                                         w8.Tag = "1024"
 
-                                        If AppDefault.dsFrom <> "" Then
+                                        If OpenFileReport.dsFrom <> "" Then
                                             If btnCreateReport.Enabled = False Then
                                                 Dim flExifLocate As New FileListExif
-                                                Dim iExifStatus As New FileListExif.mspLocatProperty
+                                                Dim iExifStatus As New FileListExif.ThumbWidthResult
                                                 Dim sDatasetID As String
                                                 Dim iExifWidth As Integer
-                                                sDatasetID = GetDatasetID()
-                                                sDatasetID = NewName(sDatasetID)
+                                                sDatasetID = GetReversedStoreKey()
+                                                sDatasetID = ReverseString(sDatasetID)
                                                 bResult = flExifLocate.OpenDataBase(sDatasetID)
                                                 If bResult Then
-                                                    bResult = flExifLocate.ReadExifWidthByKey(Hex(patCacheThumbs(w).lKey), 0, AppDefault.dsType, iExifWidth, False, iExifStatus)
+                                                    bResult = flExifLocate.FindThumbOfWidth(Hex(patCacheThumbs(w).lKey), 0, OpenFileReport.dsReportId, iExifWidth, False, iExifStatus)
                                                     If bResult Then w8.ForeColor = Color.Red
                                                 End If
                                                 If flExifLocate.IsOpen Then flExifLocate.Close()
@@ -689,26 +689,26 @@ Partial Public Class frmMain
                         Exit Sub
                     Else
                         lstResults.Items.Add("Key: " & Hex(patCacheThumbs(gMainFormSelectedIndex).lKey))
-                        lstResults.Items.Add("Image Status: " & sInfo.sStatusCode)
-                        lstResults.Items.Add("Latitude: " & Hex(sInfo.lLatitude))
-                        lstResults.Items.Add("Longitude: " & Hex(sInfo.lLongitude))
+                        lstResults.Items.Add("Image Status: " & sInfo.sExtension)
+                        lstResults.Items.Add("Latitude: " & Hex(sInfo.lDataChecksum))
+                        lstResults.Items.Add("Longitude: " & Hex(sInfo.lHeaderChecksum))
                         lstResults.Items.Add("Filename: " & sInfo.sFilename)
                         fsr.Close()
 
                         If CStr(lvwCacheThumbs.SelectedItems(0).Tag) = "NO" Then
-                            Dim picPic As String = ImageUnavailableURL(0, True)
+                            Dim picPic As String = ReadCacheFileName(0, True)
                         End If
                         Exit Sub
 
                     End If
                 End If
             ElseIf pbCacheLoaded Then
-                lstResults.Items.Add("Key: " & patDatabaseThumbs(gMainFormSelectedIndex).sStatusCode)
-                lstResults.Items.Add("Latitude: " & Hex(patDatabaseThumbs(gMainFormSelectedIndex).lLatitude))
-                lstResults.Items.Add("Longitude: " & Hex(patDatabaseThumbs(gMainFormSelectedIndex).lLongitude))
+                lstResults.Items.Add("Key: " & patDatabaseThumbs(gMainFormSelectedIndex).sExtension)
+                lstResults.Items.Add("Latitude: " & Hex(patDatabaseThumbs(gMainFormSelectedIndex).lDataChecksum))
+                lstResults.Items.Add("Longitude: " & Hex(patDatabaseThumbs(gMainFormSelectedIndex).lHeaderChecksum))
 
                 If CStr(lvwCacheThumbs.SelectedItems(0).Tag) = "NO" Then
-                    Dim picPic As String = ImageUnavailableURL(0, True)
+                    Dim picPic As String = ReadCacheFileName(0, True)
                 End If
                 Exit Sub
             End If
@@ -782,7 +782,7 @@ Partial Public Class frmMain
 
         ' calculate the array index 
         Dim i As Integer
-        i = (gnCurrentPage - 1) * gnThumbCols + lvwCacheThumbs.SelectedIndices(0)
+        i = (gnCurrentPage - 1) * gnThumbsPerPage + lvwCacheThumbs.SelectedIndices(0)
 
         ' make sure that we do not accidently exceed
         If (i + 1) > iTotalPicks Then
@@ -794,7 +794,7 @@ Partial Public Class frmMain
 
     Private Function getCacheSelectedIndex() As Integer
 
-        Dim selectedIdx As Integer = gMainFormSelectedIndex - ((gnCurrentPage - 1) * gnThumbCols)
+        Dim selectedIdx As Integer = gMainFormSelectedIndex - ((gnCurrentPage - 1) * gnThumbsPerPage)
 
         If selectedIdx < 0 Then
             Return (-1)

@@ -36,35 +36,11 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Open and list"
-    Private Sub UpDate_lblFN()
-        ClrDetailLV()
-    End Sub
-    Private Sub Set_pnlHOverView()
-        LoadIndexFile()
-    End Sub
-    Private Sub UpDate_DEL()
-        ClrDetailLIM3LV()
-    End Sub
-    Private Sub ReDimDelimEntryArray()
-        RdCacheInf()
-    End Sub
-    Private Sub ReadOldFormat()
-        ClrDirLV()
-    End Sub
     Private Sub LoadOldThumbs()
         LoadThumbsDbFile()
     End Sub
-    Private Sub UpdateMenuState()
-        UpdatePagingButtons()
-    End Sub
-    Private Sub AryReset()
-        SetMenuStatus()
-    End Sub
     Private Sub UpdateReportButtons()
-        SetMenuStatus()
-    End Sub
-    Private Sub SetFormCancelBtnTextState()
-        PictureArraysInit()
+        SetReportButtonStates()
     End Sub
     Private Sub ClearState()
         PictureArraysInit()
@@ -75,42 +51,21 @@ Partial Public Class frmMain
     Private Sub PlaceProgressBar(ByVal caller As Integer)
         PB1Init(caller)
     End Sub
-    Private Sub DoDelay(ByVal caller As Integer)
-        PB1Init(caller)
-    End Sub
     Private Sub CountIndexPages()
         CalculatePageCount()
-    End Sub
-    Private Sub SortDetailLV()
-        CalculatePageCount2()
     End Sub
     Private Sub CountThumbsDbPages()
         CalculatePageCount3()
     End Sub
-    Private Sub ShowPrevPage(ByVal pageNo As Integer)
-        ShowPage(pageNo)
-    End Sub
     Private Sub ShowCacheStats()
-        ShowFileInfo()
-    End Sub
-    Private Sub PictureTransformPlayback()
         ShowFileInfo()
     End Sub
     Private Function FindIndex(ByVal atv As Integer) As Integer
         Return FindEntryIndex(atv)
     End Function
-    Private Function GetIDState(ByVal atv As Integer) As Integer
-        Return FindEntryIndex(atv)
-    End Function
-    Private Sub pShowSelectedInfo()
-        PopulateImagelist()
-    End Sub
     Private Sub initCacheThumbs()
         ClrThumbLV()
     End Sub
-    Private Function GetIndexDirListView() As Integer
-        Return getCacheSelectedIndex()
-    End Function
 #End Region
 
 #Region "Pages"
@@ -121,7 +76,7 @@ Partial Public Class frmMain
         Return RdCacheThumbInfo(pageNo)
     End Function
     Private Function LoadThumbsDbPage(ByVal pageNo As Integer) As Boolean
-        Return RdCacheThumbVidInfo(pageNo)
+        Return FillThumbsDbPage(pageNo)
     End Function
 
     ''' <summary>Selects the first thumbnail when nothing is selected (Timer1, once).</summary>
@@ -137,23 +92,8 @@ Partial Public Class frmMain
     Private Sub DeselectThumbnails()
         ClearSelectedCacheThumbs()
     End Sub
-    Private Sub ThumbSelectDetailsClick()
-        ClearSelectedCacheThumbs()
-    End Sub
-    Private Sub ClearList()
-        ClearSelectedCacheThumbs()
-    End Sub
     Private Sub DeselectGridRows()
-        ClearSelectedExifs()
-    End Sub
-    Private Function ThumbSelect() As Integer
-        Return getGlobalSelectedIndex()
-    End Function
-    Private Sub SetCacheCount()
-        ShowCurrentCacheThumbProps()
-    End Sub
-    Private Sub PictureSelectInit()
-        ShowCurrentCacheThumbProps()
+        ClearSelectedReportRows()
     End Sub
     Private Sub ResetViewer()
         PictureImageInit()
@@ -164,41 +104,14 @@ Partial Public Class frmMain
     Private Sub EmptyThumb()
         PictureImageInit()
     End Sub
-    Private Sub LoadData()
-        ValidateFunctionButtons()
-    End Sub
     Private Sub UpdateImageButtons()
         ValidateFunctionButtons()
     End Sub
     Private Sub CkCmds()
         ValidateFunctionButtons()
     End Sub
-    Private Sub PictureTransformScroll()
-        ValidateFunctionButtons()
-    End Sub
-    Private Sub ThumbDraw()
-        ValidateFunctionButtons()
-    End Sub
-    Private Sub CreateXAndYIsolation()
-        ValidateFunctionButtons()
-    End Sub
-    Private Sub ResetThumbPicture()
-        ValidateFunctionButtons()
-    End Sub
     Private Sub EnableZoomButtons()
-        PictureTransformZoom()
-    End Sub
-    Private Sub HorizontalZoom()
-        PictureTransformZoom()
-    End Sub
-    Private Sub ResetTrackBar()
-        PictureTransformZoom()
-    End Sub
-    Private Sub frmClear()
-        PictureTransformZoom()
-    End Sub
-    Private Sub ShowCurrPage()
-        PictureTransformZoom()
+        SetZoomButtons()
     End Sub
     Private Sub ZoomReset()
         PictureResetPanZoom()
@@ -209,11 +122,8 @@ Partial Public Class frmMain
     Private Sub SetInternalZoomFalse()
         PictureResetPanZoom()
     End Sub
-    Private Sub ProgressBar1()
-        PictureTransformPan()
-    End Sub
     Private Sub BuildZoomedBitmap()
-        frmMainImages()
+        DrawZoomedBitmap()
     End Sub
     Private Sub UpdateScrollBars()
         PosNoneBig()
@@ -239,15 +149,6 @@ Partial Public Class frmMain
     Private Sub ThumbListContextMenu2()
         SetReportMenuState()
     End Sub
-    Private Function HashStringPP(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
-        Return ReadCacheFileName(intItem, bolShowResults)
-    End Function
-    Private Function GetNextFreeFileName(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
-        Return ReadCacheFileName(intItem, bolShowResults)
-    End Function
-    Private Function ImageUnavailableURL(ByVal intItem As Integer, ByVal bolShowResults As Boolean) As String
-        Return ReadCacheFileName(intItem, bolShowResults)
-    End Function
 
     ''' <summary>Resets the metadata record of the shown thumbnail.</summary>
     Private Sub ClearImageDetail(Of T)(ByRef detail As T)
@@ -255,7 +156,7 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>Resets the record of the active report.</summary>
-    Private Sub ClearTypeIndex(Of T)(ByRef report As T)
+    Private Sub ClearReportRecord(Of T)(ByRef report As T)
         report = Nothing
     End Sub
 #End Region
@@ -278,7 +179,7 @@ Partial Public Class frmMain
         Return GetThumbFromFile(Filename, thumboffset, thumblength, fsSource)
     End Function
     ''' <summary>Its callers pass the size before the offset.</summary>
-    Private Function GetImagefromThumbsDBnum(ByVal Filename As String, ByVal thumblength As Integer, ByVal thumboffset As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
+    Private Function ReadCacheEntryImage(ByVal Filename As String, ByVal thumblength As Integer, ByVal thumboffset As Integer, ByRef arThumb() As Byte, Optional ByVal fsSource As System.IO.FileStream = Nothing) As Image
         Return GetThumbFromFile(Filename, thumboffset, thumblength, arThumb, fsSource)
     End Function
     ''' <summary>A 32-bit copy of a preview image (Nothing stays Nothing): libgdiplus (Mono) paints no 24-bit picture in
@@ -291,10 +192,7 @@ Partial Public Class frmMain
     Private Function ThumbReadOther(ByVal ThumbNum As Integer) As Image
         Return Copy32(CreateThumbnail(ThumbNum))
     End Function
-    Private Function RdCacheVidImg(ByVal ThumbNum As Integer) As Image
-        Return CreateThumbnail(ThumbNum)
-    End Function
-    ''' <summary>Thumbnail ThumbID (from 1) of the Thumbs.db; Nothing for an entry the trial lists without one (RdCacheThumbVidInfo).</summary>
+    ''' <summary>Thumbnail ThumbID (from 1) of the Thumbs.db; Nothing for an entry the trial lists without one (FillThumbsDbPage).</summary>
     Private Function GetImagefromThumbsDB(ByVal ThumbID As Integer, ByRef OutputBuffer() As Byte) As Image
         If Not (gRegistered) And (PageNumber > 1 Or ThumbID - 1 > _ntNoThumb) Then Return Nothing
         Return GetThumb(ThumbID, OutputBuffer)
@@ -305,13 +203,13 @@ Partial Public Class frmMain
     Private Function RdCacheDirInf(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As stuCacheDirs) As Boolean
         Dim info As CacheThumbsInfo
         RdCacheDirInf = GetNewCacheInfo(CacheBuffer, Offset, FilePos, info)
-        Entry.Hash = info.fileMD5Hash
-        Entry.Identifier = info.strPath
-        Entry.DataLength = info.lngExifSize
-        Entry.DataStart = info.lngExifOffset
-        Entry.Extension = info.strFilename
-        Entry.DataChecksum = info.lngUpdateDateTime
-        Entry.HeaderChecksum = info.lngModifiedDateTime
+        Entry.Hash = info.lngEntryHash
+        Entry.Identifier = info.strIdentifier
+        Entry.DataLength = info.lngDataSize
+        Entry.DataStart = info.lngDataOffset
+        Entry.Extension = info.strExtension
+        Entry.DataChecksum = info.lngDataChecksum
+        Entry.HeaderChecksum = info.lngHeaderChecksum
     End Function
 
     Private Function ReadCacheHeader(ByVal CacheBuffer() As Byte, ByVal Offset As Integer, ByVal FilePos As Integer, ByRef Entry As udtCacheHeader) As Boolean
@@ -348,9 +246,6 @@ Partial Public Class frmMain
     Private Sub SaveReportChanges(ByVal sender As Object, ByVal e As System.EventArgs)
         btnUpdateReport_Click(sender, e)
     End Sub
-    Private Sub mnuSavePreset_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        btnUpdateReport_Click(sender, e)
-    End Sub
     Private Sub RecentFileOpen()
         CloseFile()
     End Sub
@@ -360,42 +255,6 @@ Partial Public Class frmMain
     Private Sub UpdateCaseControls()
         ClearReportsTab()
     End Sub
-    Private Function BuildReportsPath() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function GetCaseFolder() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function GetDatasetID() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function GetReportTableName() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function ForExistingPath() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function SetReportDir() As String
-        Return GetReversedStoreKey()
-    End Function
-    Private Function VerifyReportPath(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
-    Private Function GetDatabasePath(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
-    Private Function NewName(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
-    Private Function FixToFilenameViewable(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
-    Private Function GetPathTrimSlash(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
-    Private Function AssignWorkDir(ByVal source As String) As String
-        Return ReverseString(source)
-    End Function
 
     ''' <summary>The reports store failed: marks it unusable and clears the reports panel, as the
     ''' start-up thread does (ok).</summary>
@@ -429,9 +288,6 @@ Partial Public Class frmMain
     Private Sub PlaceToolTipPopup()
         PlaceHelpPopup(frmToolTip)
     End Sub
-    Private Sub StopMainFormDisable()
-        PlaceToolTipPopup()
-    End Sub
     Private Sub PrepareHelpForm()
         PlaceHelpPopup(My.Forms.frmHelp)
     End Sub
@@ -460,7 +316,7 @@ Partial Public Class frmMain
             .Left = Me.Left + (Me.TabC.Left) + txtSubject.Left
             .Top = Me.Top + (Me.TabC.Top) + fieldTop + txtSubject.Height
             .Height = 110 + lngTopAdd
-            Call StopMainFormDisable()
+            Call PlaceToolTipPopup()
             .ShowDialog()
         End With
     End Sub

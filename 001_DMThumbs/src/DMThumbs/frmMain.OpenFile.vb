@@ -8,7 +8,7 @@ Partial Public Class frmMain
     Private p_Fs1 As System.IO.FileStream
     Private p_FullPath As String
     Private p_MD5HashStr As String
-    Private p_Ver4 As Boolean
+    Private p_IsCacheFile As Boolean
     Private p_MyPicHeader As MyPicHeader
     Private tb_Is_Cache As Boolean
     Private p_ThumbLoadYes As Boolean
@@ -48,7 +48,7 @@ Partial Public Class frmMain
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Show()
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -69,7 +69,7 @@ Partial Public Class frmMain
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -90,7 +90,7 @@ Partial Public Class frmMain
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -111,7 +111,7 @@ Partial Public Class frmMain
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("[-/9*0*?9.<5+-,/53.^^[76")
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -132,7 +132,7 @@ Partial Public Class frmMain
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -153,7 +153,7 @@ Partial Public Class frmMain
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
-                varRes = AppCore.ExportReportDatabase(strPicName, dbFile, report)
+                varRes = AppCore.CopyWithProgress(strPicName, dbFile, report)
                 If varRes = False Then
                     If .CancelledOp = True Then
                         If My.Computer.FileSystem.FileExists(dbFile) Then
@@ -258,11 +258,11 @@ Partial Public Class frmMain
                     TabC.Refresh()
                 End If
                 If p_FullPath <> "" Then
-                    SetFormCancelBtnTextState()
-                    AryReset()
-                    LoadData()
-                    SetCacheCount()
-                    UpdateMenuState()
+                    PictureArraysInit()
+                    SetReportButtonStates()
+                    ValidateFunctionButtons()
+                    ShowCurrentCacheThumbProps()
+                    UpdatePagingButtons()
                 End If
             Else
                 Exit Sub
@@ -306,45 +306,45 @@ Partial Public Class frmMain
             If AppCore.HeaderBytes(1) = 77 And AppCore.HeaderBytes(2) = 77 And AppCore.HeaderBytes(3) = 77 Then
             Else
                 AppCore.ShowAlert(AppCore.DecodeStr(""), AppCore.DecodeStr(""), Me.Handle, AppCore.DecodeStr(""))
-                SetFormCancelBtnTextState()
+                PictureArraysInit()
                 Exit Sub
             End If
-            p_Ver4 = True
+            p_IsCacheFile = True
             p_MyPicHeader = MyPicHeader.IndexFile
 
         ElseIf AppCore.HeaderBytes(0) = 67 Then          'third version of MyPic document
             If AppCore.HeaderBytes(1) = 77 And AppCore.HeaderBytes(2) = 77 And AppCore.HeaderBytes(3) = 77 Then
             Else
                 AppCore.ShowAlert(AppCore.DecodeStr(""), AppCore.DecodeStr(""), Me.Handle, AppCore.DecodeStr(""))
-                SetFormCancelBtnTextState()
+                PictureArraysInit()
                 Exit Sub
             End If
-            p_Ver4 = True
+            p_IsCacheFile = True
             p_MyPicHeader = MyPicHeader.SizeCache
 
         ElseIf AppCore.HeaderBytes(0) = 208 Then         'prior version of MyPic document
-            Dim tmpCheck As Integer = AppCore.GetDuplicateFiles()
+            Dim tmpCheck As Integer = AppCore.CheckCompoundHeader()
             If tmpCheck = -1 Then
                 AppCore.ShowAlert(AppCore.DecodeStr(""), AppCore.DecodeStr(""), Me.Handle, AppCore.DecodeStr(""))
-                SetFormCancelBtnTextState()
+                PictureArraysInit()
                 Exit Sub
             ElseIf tmpCheck = 0 Then
                 AppCore.ShowAlert("$9;FOK;IKBIIWLDZ4IWPFXoKJdS^g[]ckdgcddhk]](", "RENRITIA Thumbs", Me.Handle, AppCore.DecodeStr(""))
-                SetFormCancelBtnTextState()
+                PictureArraysInit()
                 Exit Sub
             End If
-            p_Ver4 = False
+            p_IsCacheFile = False
             p_MyPicHeader = MyPicHeader.CompoundFile
         Else
             AppCore.ShowAlert(AppCore.DecodeStr(""), AppCore.DecodeStr(""), Me.Handle, AppCore.DecodeStr(""))
-            SetFormCancelBtnTextState()
+            PictureArraysInit()
             Exit Sub
         End If
         Dim t As Thread
-        If p_Ver4 = True Then
+        If p_IsCacheFile = True Then
             If p_MyPicHeader = MyPicHeader.IndexFile Then
-                UpDate_lblFN()
-                Set_pnlHOverView()
+                ClrDetailLV()
+                LoadIndexFile()
                 If p_cmdCancel = True Then
                     p_cmdCancel = False
                     Exit Sub
@@ -356,11 +356,11 @@ Partial Public Class frmMain
                     Else
                         Dim answer As AppCore.MsgResult = AppCore.ShowMessageBox(Me.Handle, "RENRITIA Thumbs", AppCore.DecodeStr(""), msg, AppCore.MsgButtons.OkOnly, AppCore.MsgIcon.Information)
                     End If
-                    SetFormCancelBtnTextState()
-                    AryReset()
-                    LoadData()
-                    SetCacheCount()
-                    UpdateMenuState()
+                    PictureArraysInit()
+                    SetReportButtonStates()
+                    ValidateFunctionButtons()
+                    ShowCurrentCacheThumbProps()
+                    UpdatePagingButtons()
                     Exit Sub
                 End If
             Else
@@ -373,35 +373,35 @@ Partial Public Class frmMain
                 ElseIf p_FullPath.IndexOf(AppCore.DecodeStr("55")) > 0 Then
                     p_MyPicHeader = MyPicHeader.Cache32
                 End If
-                UpDate_DEL()
-                ReDimDelimEntryArray()
+                ClrDetailLIM3LV()
+                RdCacheInf()
                 If p_NumDelimetedRecords = 0 Then ''If file contains no data
                     Dim msg As String = AppCore.DecodeStr(" 57BK7;?9P:F=LUIKQYBOOVDMSaHVbePZa`XUd ")
                     MsgBox(msg, MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "RENRITIA Thumbs")
-                    SetFormCancelBtnTextState()
-                    AryReset()
-                    LoadData()
-                    SetCacheCount()
-                    UpdateMenuState()
+                    PictureArraysInit()
+                    SetReportButtonStates()
+                    ValidateFunctionButtons()
+                    ShowCurrentCacheThumbProps()
+                    UpdatePagingButtons()
                     Exit Sub
                 End If
             End If
         Else
             cdtb = False
             tb_Is_Cache = False
-            ReadOldFormat()
+            ClrDirLV()
             LoadOldThumbs()
         End If
         'Enable Menu 
         TS1.Btn1Close.Enabled = True
-        LoadData()
-        SetCacheCount()
-        UpdateMenuState()
+        ValidateFunctionButtons()
+        ShowCurrentCacheThumbProps()
+        UpdatePagingButtons()
         If TabC.SelectedIndex <> 0 Then
             TabC.SelectedIndex = 0
         End If
         'Load available thumbs 
-        t = New Thread(New ThreadStart(AddressOf LoadPics))
+        t = New Thread(New ThreadStart(AddressOf MatchFileToReports))
         t.IsBackground = True
         t.Start()
     End Sub
@@ -418,20 +418,20 @@ Partial Public Class frmMain
         Next
         Exit Sub
     End Sub
-    Private Sub LoadPics()
+    Private Sub MatchFileToReports()
         Dim objMD5 As New System.Security.Cryptography.MD5CryptoServiceProvider
         Dim hash As Byte()
         Dim myFile As New FileStream(p_FullPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         hash = objMD5.ComputeHash(myFile)
         p_MD5HashStr = ByteArrayToString(hash)
         myFile.Close()
-        If b_Compare_Mode = True Then
+        If ReportStoreAvailable = True Then
             Dim varRes As Boolean
             Dim objRep As New clsReportsDB
-            Dim strPicName As String = BuildReportsPath()
-            strPicName = VerifyReportPath(strPicName)
+            Dim strPicName As String = GetReversedStoreKey()
+            strPicName = ReverseString(strPicName)
             objRep.OpenDB(strPicName)
-            varRes = objRep.FindSession(p_MD5HashStr, 0, True, AppCore.CurrentReport)
+            varRes = objRep.FindSourceReport(p_MD5HashStr, 0, True, AppCore.CurrentReport)
             objRep.CloseCon()
             If varRes = True Then
                 If lvwReports.InvokeRequired Then
@@ -449,10 +449,10 @@ Partial Public Class frmMain
             End If
         End If
         If lvwReports.InvokeRequired Then
-            Dim dAryReset As New DelegateNoArgs(AddressOf AryReset)
+            Dim dAryReset As New DelegateNoArgs(AddressOf SetReportButtonStates)
             lvwReports.Invoke(dAryReset)
         Else
-            AryReset()
+            SetReportButtonStates()
         End If
         If lvwCacheThumbs.InvokeRequired Then
             Dim dDraw_lvwCacheThumbsColor As New DelegateNoArgs(AddressOf Draw_lvwCacheThumbsColor)
@@ -467,21 +467,21 @@ Partial Public Class frmMain
             Dim objReports As New clsReportsDB
             dcp = Nothing
             blnRes = False
-            Dim strPicName As String = BuildReportsPath()
-            strPicName = VerifyReportPath(strPicName)
+            Dim strPicName As String = GetReversedStoreKey()
+            strPicName = ReverseString(strPicName)
             blnRes = objReports.OpenDB(strPicName)
             If blnRes = True Then
-                blnRes = objReports.FindParentFiles(p_MD5HashStr, 0, True, dcp)
+                blnRes = objReports.GetMappedEntryCount(p_MD5HashStr, 0, True, dcp)
                 If blnRes = True Then
                     If lstResults.InvokeRequired Then
-                        Dim del As New DelegateAddlstParentFilesResults(AddressOf AddlstParentFilesResults)
+                        Dim del As New DelegateAddlstParentFilesResults(AddressOf AddResultLine)
                         lstResults.Invoke(del, AppCore.DecodeStr("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & dcp.MatchCount & AppCore.DecodeStr(")oy%$wt(?"))
                     Else
                         Me.lstResults.Items.Add(AppCore.DecodeStr("i260G6AJ&:EG5P<@D>H<IBYLAQRHH`]P\Qe") & dcp.MatchCount & AppCore.DecodeStr(")oy%$wt(?"))
                     End If
                 Else
                     If lstResults.InvokeRequired Then
-                        Dim del As New DelegateAddlstParentFilesResults(AddressOf AddlstParentFilesResults)
+                        Dim del As New DelegateAddlstParentFilesResults(AddressOf AddResultLine)
                         lstResults.Invoke(del, AppCore.DecodeStr("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
                     Else
                         Me.lstResults.Items.Add(AppCore.DecodeStr("h15/F5@I=?EM)=HJ8S?CGAK?LE\ODTUKKq"))
@@ -493,7 +493,7 @@ Partial Public Class frmMain
         p_ThumbLoadYes = False
     End Sub
 
-    Private Sub AddlstParentFilesResults(ByVal atr As String)
+    Private Sub AddResultLine(ByVal atr As String)
         Me.lstResults.Items.Add(atr)
     End Sub
     Private Sub Draw_lvwCacheThumbsColor()
@@ -506,8 +506,8 @@ Partial Public Class frmMain
                         Dim objReports As New clsReportsDB
                         Dim dcp As clsReportsDB.ThumbResult = Nothing
                         Dim varRes As Boolean
-                        Dim strPicName As String = BuildReportsPath()
-                        strPicName = VerifyReportPath(strPicName)
+                        Dim strPicName As String = GetReversedStoreKey()
+                        strPicName = ReverseString(strPicName)
                         varRes = objReports.OpenDB(strPicName)
                         If varRes = True Then
                             varRes = objReports.FindThumb(CStr(x), 0, AppCore.CurrentReport.ReportID, thumbCount, False, dcp)
@@ -525,8 +525,8 @@ Partial Public Class frmMain
                         Dim objReports As New clsReportsDB
                         Dim dcp As clsReportsDB.ThumbResult = Nothing
                         Dim varRes As Boolean
-                        Dim strPicName As String = BuildReportsPath()
-                        strPicName = VerifyReportPath(strPicName)
+                        Dim strPicName As String = GetReversedStoreKey()
+                        strPicName = ReverseString(strPicName)
                         varRes = objReports.OpenDB(strPicName)
                         If varRes = True Then
                             varRes = objReports.FindThumb(Hex(DataOut(x).CachePlacement), 0, AppCore.CurrentReport.ReportID, thumbCount, False, dcp)
@@ -544,8 +544,8 @@ Partial Public Class frmMain
                         Dim objReports As New clsReportsDB
                         Dim dcp As clsReportsDB.ThumbResult = Nothing
                         Dim varRes As Boolean
-                        Dim strPicName As String = BuildReportsPath()
-                        strPicName = VerifyReportPath(strPicName)
+                        Dim strPicName As String = GetReversedStoreKey()
+                        strPicName = ReverseString(strPicName)
                         varRes = objReports.OpenDB(strPicName)
                         If varRes = True Then
                             varRes = objReports.FindThumb(Hex(p_AryDEV(x).CachePlacement), 0, AppCore.CurrentReport.ReportID, thumbCount, False, dcp)

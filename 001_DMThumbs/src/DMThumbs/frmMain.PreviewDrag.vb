@@ -42,7 +42,7 @@ Partial Public Class frmMain
             ' Reset zoom variables
             SetInternalZoomFalse()
 
-            If Me.bolIsCacheFolder = True And Me.udtReadingMode = enuReadingMode.Details Then
+            If Me.p_IsCacheFile = True And Me.udtReadingMode = enuReadingMode.Details Then
 
                 Dim byt(1023) As Byte
 
@@ -96,17 +96,17 @@ Partial Public Class frmMain
                         Me.picThumb.Image = modGlobals.bmpThumb
                         dblZoom = 1
 
-                        ResetTrackBar()
-                        ResetThumbPicture()
+                        SetZoomButtons()
+                        ValidateFunctionButtons()
                         If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
                             Me.lblResults.Text = modGlobals.Translate("Image Details")
                         End If
                         Me.lstResults.Items.Clear()
-                        Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & Hex(arrCacheList(modGlobals.intSelectedIndex).intKeyDataSize))     ' Total size of original thumb data
+                        Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & Hex(arrCacheList(modGlobals.intSelectedIndex).intPathHash))     ' Total size of original thumb data
                         Me.lstResults.Items.Add(modGlobals.Translate("Type: ") & udtThumbHead.chrDataType)                                          ' Data Type
-                        Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(udtThumbHead.intWidth))                                       ' Width
-                        Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(udtThumbHead.intHeight))                                     ' Height
-                        Me.lstResults.Items.Add(modGlobals.Translate("Data Length: ") & udtThumbHead.chrDataLength)                                 ' Image Data Length
+                        Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(udtThumbHead.intDataChecksum))                                       ' Width
+                        Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(udtThumbHead.intHeaderChecksum))                                     ' Height
+                        Me.lstResults.Items.Add(modGlobals.Translate("Data Length: ") & udtThumbHead.chrIdentifier)                                 ' Image Data Length
 
                         subThumb.Close()
 
@@ -118,12 +118,12 @@ Partial Public Class frmMain
                             Dim lngFileTime As Long = CLng(arrCacheList(modGlobals.intSelectedIndex).udtFileWriteTime.dwLowDateTime) + CLng(arrCacheList(modGlobals.intSelectedIndex).udtFileWriteTime.dwHighDateTime) * 256 * 256 * 256 * 256
                             modGlobals.udtReportEntry.dtFileWriteTime = Date.FromFileTime(lngFileTime)
                             modGlobals.udtReportEntry.dblFileWriteTime = modGlobals.udtReportEntry.dtFileWriteTime.ToOADate()
-                            modGlobals.udtReportEntry.chrKeyDataSize = Hex(arrCacheList(modGlobals.intSelectedIndex).intKeyDataSize)
+                            modGlobals.udtReportEntry.EntryHash = Hex(arrCacheList(modGlobals.intSelectedIndex).intPathHash)
 
-                            If udtThumbHead.chrDataLength <> Nothing Then
-                                modGlobals.udtReportEntry.chrThumbDataLength = udtThumbHead.chrDataLength
+                            If udtThumbHead.chrIdentifier <> Nothing Then
+                                modGlobals.udtReportEntry.FileName = udtThumbHead.chrIdentifier
                             Else
-                                modGlobals.udtReportEntry.chrThumbDataLength = ""
+                                modGlobals.udtReportEntry.FileName = ""
                             End If
 
                             If udtThumbHead.chrDataType <> Nothing Then
@@ -142,9 +142,9 @@ Partial Public Class frmMain
                             End If
 
                             modGlobals.udtReportEntry.intThumbDataSize = udtThumbHead.intDataSize
-                            modGlobals.udtReportEntry.chrWidthHex = Hex(udtThumbHead.intWidth)
-                            modGlobals.udtReportEntry.chrHeightHex = Hex(udtThumbHead.intHeight)
-                            modGlobals.udtReportEntry.chrCacheFileName = chrSize
+                            modGlobals.udtReportEntry.DataChecksum = Hex(udtThumbHead.intDataChecksum)
+                            modGlobals.udtReportEntry.HeaderChecksum = Hex(udtThumbHead.intHeaderChecksum)
+                            modGlobals.udtReportEntry.ThumbFileName = chrSize
                         End If
 
                     Else
@@ -162,9 +162,9 @@ Partial Public Class frmMain
                 ' For added safety just in case something hangs up during processing
                 subThumb.Close()
 
-            ElseIf Me.bolIsCacheFolder = True Then
+            ElseIf Me.p_IsCacheFile = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataSize, arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -179,16 +179,16 @@ Partial Public Class frmMain
                 Me.lblPicThumb.Visible = False
                 Me.picThumb.Image = modGlobals.bmpThumb
                 dblZoom = 1
-                ResetTrackBar()
-                ResetThumbPicture()
+                SetZoomButtons()
+                ValidateFunctionButtons()
                 If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
                     Me.lblResults.Text = modGlobals.Translate("Image Details")
                 End If
 
                 Me.lstResults.Items.Clear()
-                Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & arrIndexPath(modGlobals.intSelectedIndex).chrDataType)                 ' Size
-                Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(arrIndexPath(modGlobals.intSelectedIndex).intWidth))              ' Width
-                Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(arrIndexPath(modGlobals.intSelectedIndex).intHeight))            ' Height
+                Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & arrSizeCacheEntries(modGlobals.intSelectedIndex).chrDataType)                 ' Size
+                Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataChecksum))              ' Width
+                Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(arrSizeCacheEntries(modGlobals.intSelectedIndex).intHeaderChecksum))            ' Height
 
                 chrSize = ReadCacheFileName(0, True)
 
@@ -221,7 +221,7 @@ Partial Public Class frmMain
             ' Reset zoom variables
             SetInternalZoomFalse()
 
-            If Me.bolIsCacheFolder = True And Me.udtReadingMode = enuReadingMode.Details Then
+            If Me.p_IsCacheFile = True And Me.udtReadingMode = enuReadingMode.Details Then
 
                 Dim byt(1023) As Byte
 
@@ -273,17 +273,17 @@ Partial Public Class frmMain
                             Me.picThumb.Image = modGlobals.bmpThumb
                             dblZoom = 1
 
-                            ResetTrackBar()
-                            ResetThumbPicture()
+                            SetZoomButtons()
+                            ValidateFunctionButtons()
                             If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
                                 Me.lblResults.Text = modGlobals.Translate("Image Details")
                             End If
                             Me.lstResults.Items.Clear()
-                            Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & Hex(arrCacheList(modGlobals.intSelectedIndex).intKeyDataSize))     ' Total size of original thumb data
+                            Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & Hex(arrCacheList(modGlobals.intSelectedIndex).intPathHash))     ' Total size of original thumb data
                             Me.lstResults.Items.Add(modGlobals.Translate("Type: ") & udtThumbHead.chrDataType)                                          ' Data Type
-                            Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(udtThumbHead.intWidth))                                       ' Width
-                            Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(udtThumbHead.intHeight))                                     ' Height
-                            Me.lstResults.Items.Add(modGlobals.Translate("Data Length: ") & udtThumbHead.chrDataLength)                                 ' Image Data Length
+                            Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(udtThumbHead.intDataChecksum))                                       ' Width
+                            Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(udtThumbHead.intHeaderChecksum))                                     ' Height
+                            Me.lstResults.Items.Add(modGlobals.Translate("Data Length: ") & udtThumbHead.chrIdentifier)                                 ' Image Data Length
 
                             subThumb.Close()
                         End If
@@ -296,12 +296,12 @@ Partial Public Class frmMain
                             Dim lngFileTime As Long = CLng(arrCacheList(modGlobals.intSelectedIndex).udtFileWriteTime.dwLowDateTime) + CLng(arrCacheList(modGlobals.intSelectedIndex).udtFileWriteTime.dwHighDateTime) * 256 * 256 * 256 * 256
                             modGlobals.udtReportEntry.dtFileWriteTime = Date.FromFileTime(lngFileTime)
                             modGlobals.udtReportEntry.dblFileWriteTime = modGlobals.udtReportEntry.dtFileWriteTime.ToOADate()
-                            modGlobals.udtReportEntry.chrKeyDataSize = Hex(arrCacheList(modGlobals.intSelectedIndex).intKeyDataSize)
+                            modGlobals.udtReportEntry.EntryHash = Hex(arrCacheList(modGlobals.intSelectedIndex).intPathHash)
 
-                            If udtThumbHead.chrDataLength <> Nothing Then
-                                modGlobals.udtReportEntry.chrThumbDataLength = udtThumbHead.chrDataLength
+                            If udtThumbHead.chrIdentifier <> Nothing Then
+                                modGlobals.udtReportEntry.FileName = udtThumbHead.chrIdentifier
                             Else
-                                modGlobals.udtReportEntry.chrThumbDataLength = ""
+                                modGlobals.udtReportEntry.FileName = ""
                             End If
 
                             If udtThumbHead.chrDataType <> Nothing Then
@@ -320,9 +320,9 @@ Partial Public Class frmMain
                             End If
 
                             modGlobals.udtReportEntry.intThumbDataSize = udtThumbHead.intDataSize
-                            modGlobals.udtReportEntry.chrWidthHex = Hex(udtThumbHead.intWidth)
-                            modGlobals.udtReportEntry.chrHeightHex = Hex(udtThumbHead.intHeight)
-                            modGlobals.udtReportEntry.chrCacheFileName = chrSize
+                            modGlobals.udtReportEntry.DataChecksum = Hex(udtThumbHead.intDataChecksum)
+                            modGlobals.udtReportEntry.HeaderChecksum = Hex(udtThumbHead.intHeaderChecksum)
+                            modGlobals.udtReportEntry.ThumbFileName = chrSize
                         End If
 
                     Else
@@ -340,9 +340,9 @@ Partial Public Class frmMain
                 ' For added safety just in case something hangs up during processing
                 subThumb.Close()
 
-            ElseIf Me.bolIsCacheFolder = True Then
+            ElseIf Me.p_IsCacheFile = True Then
 
-                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrIndexPath(modGlobals.intSelectedIndex).intDataSize, arrIndexPath(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
+                modGlobals.bmpThumb = GetThumbnailFromCache(String.Empty, arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataSize, arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataOffset, Me.subThumbDb)
 
                 If modGlobals.bmpThumb Is Nothing Then
                     If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
@@ -357,16 +357,16 @@ Partial Public Class frmMain
                 Me.lblPicThumb.Visible = False
                 Me.picThumb.Image = modGlobals.bmpThumb
                 dblZoom = 1
-                ResetTrackBar()
-                ResetThumbPicture()
+                SetZoomButtons()
+                ValidateFunctionButtons()
                 If Me.lblResults.Text <> modGlobals.Translate("Image Details") Then
                     Me.lblResults.Text = modGlobals.Translate("Image Details")
                 End If
 
                 Me.lstResults.Items.Clear()
-                Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & arrIndexPath(modGlobals.intSelectedIndex).chrDataType)                 ' Size
-                Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(arrIndexPath(modGlobals.intSelectedIndex).intWidth))              ' Width
-                Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(arrIndexPath(modGlobals.intSelectedIndex).intHeight))            ' Height
+                Me.lstResults.Items.Add(modGlobals.Translate("Size: ") & arrSizeCacheEntries(modGlobals.intSelectedIndex).chrDataType)                 ' Size
+                Me.lstResults.Items.Add(modGlobals.Translate("Width: ") & Hex(arrSizeCacheEntries(modGlobals.intSelectedIndex).intDataChecksum))              ' Width
+                Me.lstResults.Items.Add(modGlobals.Translate("Height: ") & Hex(arrSizeCacheEntries(modGlobals.intSelectedIndex).intHeaderChecksum))            ' Height
 
                 chrSize = ReadCacheFileName(0, True)
 
@@ -386,12 +386,12 @@ Partial Public Class frmMain
             Dim bolResult As Boolean
             Dim udtCacheInfo As clsDatabase.udtCacheFileInfo = Nothing
             Dim dbCase As New clsDatabase()
-            Dim chrDbPath As String = GetCaseFolder()
-            chrDbPath = GetDatabasePath(chrDbPath)
+            Dim chrDbPath As String = GetReversedStoreKey()
+            chrDbPath = ReverseString(chrDbPath)
             bolResult = dbCase.OpenDatabase(chrDbPath)
 
             If bolResult Then
-                bolResult = dbCase.GetCacheFileInfo(Me.chrFilePath, 0, True, udtCacheInfo)
+                bolResult = dbCase.GetCacheFileInfo(Me.p_MD5HashStr, 0, True, udtCacheInfo)
 
                 If bolResult Then
                     bolResult = dbCase.GetThumbFileName(udtCacheInfo.intCacheFileId, Me.lvwCacheThumbs.SelectedItems(intItem).Text, chrFileName)
@@ -462,8 +462,8 @@ Partial Public Class frmMain
         End If
 
         Dim bolResult As Boolean
-        Dim chrDbPath As String = GetCaseFolder()
-        chrDbPath = GetDatabasePath(chrDbPath)
+        Dim chrDbPath As String = GetReversedStoreKey()
+        chrDbPath = ReverseString(chrDbPath)
 
         Me.mnuAddToReport.Text = modGlobals.Translate("")
         Me.mnuRemoveFromReport.Text = modGlobals.Translate("")
@@ -544,7 +544,7 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            bolResult = dbCase.FindReportEntry(modGlobals.udtReportEntry.chrKeyDataSize, modGlobals.udtReportEntry.shtThumbWidth, modGlobals.udtCurrentCase.intCaseId, modGlobals.udtReportEntry.intReportId, False, udtRecord)
+            bolResult = dbCase.FindReportEntry(modGlobals.udtReportEntry.EntryHash, modGlobals.udtReportEntry.shtThumbWidth, modGlobals.udtCurrentCase.intCaseId, modGlobals.udtReportEntry.ReportThumbId, False, udtRecord)
 
             If bolResult Then
                 Me.mnuAddToReport.Enabled = False
@@ -754,12 +754,12 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        If Not bolInternalZoom Then
+        If Not scrollbarsNeeded Then
             modGlobals.bmpThumb.RotateFlip(RotateFlipType.Rotate270FlipNone)
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
             If dblZoom <> 1 Then
-                frmMainImages()
+                DrawZoomedBitmap()
             End If
             Me.picThumb.Visible = True
         Else
@@ -776,7 +776,7 @@ Partial Public Class frmMain
             Me.picThumb.Visible = False
             Me.picThumb.Image = modGlobals.bmpThumb
             If dblZoom <> 1 Then
-                frmMainImages()
+                DrawZoomedBitmap()
             End If
             Me.picThumb.Left = intNewLeft
             Me.picThumb.Top = -intNewTop

@@ -46,7 +46,7 @@ Partial Public Class frmMain
         Call SetBlankVariableReport(objCurrentReport)
         R_FileWasUpdated = False
 
-        Call SetMenuStatus()
+        Call SetReportButtonStates()
 
     End Sub
 
@@ -60,11 +60,11 @@ Partial Public Class frmMain
         objReportObj.Ref2Title = ""
         objReportObj.ReportCreatedDate = Nothing
         objReportObj.ReportOriginalCreationDate = Nothing
-        objReportObj.IncludePathInFilename = False
+        objReportObj.ThumbsKeptInStore = False
         objReportObj.Comments = ""
         With objReportObj
-            .WorkingFolder = ""
-            .ShortReportFilename = ""
+            .SourceFileMD5 = ""
+            .ShortSourceFilename = ""
             .ReportLocationType = ReportDB.LocationType.NoLocation
             .ReportRowID = 0
             .ReportThumbCount = 0
@@ -74,26 +74,26 @@ Partial Public Class frmMain
 
     Private Sub SetBlankCurrentThumb(ByRef objThumbObj As ReportDB.ThumbInfo)
 
-        objThumbObj.NewDateAdded = Nothing
+        objThumbObj.NewEntryDate = Nothing
         objThumbObj.OrigFileLength = 0
-        objThumbObj.NewDescription = ""
+        objThumbObj.NewExtension = ""
         objThumbObj.NewFilename = ""
         objThumbObj.ReportLocationType = ""
         objThumbObj.ThumbID = 0
-        objThumbObj.FullFilenamePath = ""
+        objThumbObj.FileEntryKey = ""
         objThumbObj.ShortFilenamePath = ""
         objThumbObj.ReportHash = ""
         objThumbObj.NewThumb = New Byte(0) {}
         objThumbObj.NewThumbSizeX = 0
         objThumbObj.ReportRowID = 0
-        objThumbObj.ThumbNarrowColX = 0
-        objThumbObj.ThumbNarrowColY = 0
+        objThumbObj.NewThumbWidth = 0
+        objThumbObj.NewThumbHeight = 0
         objThumbObj.NewKeywords = ""
         objThumbObj.NewComments = ""
 
     End Sub
 
-    Private Sub SetMenuStatus()
+    Private Sub SetReportButtonStates()
 
         'there are no reports while there is no database open..
 
@@ -104,8 +104,8 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        If objTempReport.WorkingFolder = "" Then
-            If FullRepFilename <> "" Then
+        If objTempReport.SourceFileMD5 = "" Then
+            If p_FullPath <> "" Then
                 btnCreateReport.Enabled = True
             Else
                 btnCreateReport.Enabled = False
@@ -114,7 +114,7 @@ Partial Public Class frmMain
             btnCreateReport.Enabled = False
         End If
 
-        If (objCurrentReport.WorkingFolder <> "") And (lvwReports.SelectedItems.Count = 1) Then
+        If (objCurrentReport.SourceFileMD5 <> "") And (lvwReports.SelectedItems.Count = 1) Then
             btnDeleteReport.Enabled = True
         Else
             btnDeleteReport.Enabled = False
@@ -180,7 +180,7 @@ Partial Public Class frmMain
                 .Left = Me.Left + (Me.TabC.Left) + btnDeleteReport.Left
                 .Top = Me.Top + (Me.TabC.Top) + btnDeleteReport.Top
                 .Height = 110 + lngTopAdd
-                Call StopMainFormDisable()
+                Call PlaceToolTipPopup()
                 .ShowDialog()
             End With
             Exit Sub
@@ -189,14 +189,14 @@ Partial Public Class frmMain
         'disable the menu if we need to.
         If (DatabaseIsOpen = False) Or (lvwReports.SelectedItems.Count = 0) Then btnDeleteReport.Enabled = False : Exit Sub
 
-        If CacheInUse Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
+        If ReportStoreBusy Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
 
         objReportsCollection = New ReportDB
         theSelectedReport = False
         'get the selected item
         lngReportSelected = lvwReports.SelectedIndices.Item(0)
 
-        strReportFile = GetReportTableName()
+        strReportFile = GetReversedStoreKey()
 
         If dgv1.Rows.Count = 1 Then
             strDeleteReportLine1 = DecryptText("")
@@ -221,11 +221,11 @@ Partial Public Class frmMain
             End If
         End If
 
-        If objCurrentReport.WorkingFolder = objTempReport.WorkingFolder Then
+        If objCurrentReport.SourceFileMD5 = objTempReport.SourceFileMD5 Then
             theSelectedReport = True
         End If
 
-        strReportFile = FixToFilenameViewable(strReportFile)
+        strReportFile = ReverseString(strReportFile)
 
         blnResult = objReportsCollection.CoreOpenReportTable(strReportFile)
         If blnResult = False Then
@@ -283,7 +283,7 @@ Partial Public Class frmMain
         End If
 
         'set the menus appropriately.
-        Call SetMenuStatus()
+        Call SetReportButtonStates()
 
         'set the r_fileupdated flag to false
         R_FileWasUpdated = False
@@ -328,20 +328,20 @@ Partial Public Class frmMain
                 .Left = Me.Left + (Me.TabC.Left) + btnCreateReport.Left
                 .Top = Me.Top + (Me.TabC.Top) + btnCreateReport.Top
                 .Height = 190 + intMessageHeight
-                Call StopMainFormDisable()
+                Call PlaceToolTipPopup()
                 .ShowDialog()
             End With
             Exit Sub
         End If
 
-        If (FullRepFilename = "") Or (R_ReportCurrentLocation = "") Or (DatabaseIsOpen = False) Then btnCreateReport.Enabled = False : Exit Sub
+        If (p_FullPath = "") Or (p_MD5HashStr = "") Or (DatabaseIsOpen = False) Then btnCreateReport.Enabled = False : Exit Sub
 
-        If CacheInUse Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
+        If ReportStoreBusy Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
 
         'check if the report already exists
         objReportsCollection = New ReportDB
-        strReportFile = GetReportTableName()
-        strReportFile = FixToFilenameViewable(strReportFile)
+        strReportFile = GetReversedStoreKey()
+        strReportFile = ReverseString(strReportFile)
 
         blnReportExists = objReportsCollection.CoreOpenReportTable(strReportFile)
         If blnReportExists = False Then
@@ -374,7 +374,7 @@ Partial Public Class frmMain
             End If
         End If
 
-        lngReportID = objReportsCollection.CoreGetNextReportID()
+        lngReportID = objReportsCollection.CoreGetLastReportID()
 
         If lngReportID < 0 Then
             If objReportsCollection.InternalError = ReportDB.ErrorCode.Database_Error Then
@@ -396,8 +396,8 @@ Partial Public Class frmMain
         objTempReport.ReportCreatedOADate = Now.ToOADate
         objTempReport.ReportCreatedDate = Date.FromOADate(objTempReport.ReportCreatedOADate)
         objTempReport.ReportRowID = lngReportID + 1
-        strPath = IO.Path.GetFileName(FullRepFilename)
-        objTempReport.ShortReportFilename = strPath
+        strPath = IO.Path.GetFileName(p_FullPath)
+        objTempReport.ShortSourceFilename = strPath
         If Trim(ReportPrefRef1) = "" Then
             ReportPrefRef1 = DecryptText("")
             txtPrefRef1.Text = DecryptText("")
@@ -414,39 +414,39 @@ Partial Public Class frmMain
         End If
         objTempReport.PreparedBy = ReportPreparedBy
         objTempReport.Subject = ReportSubject
-        objTempReport.WorkingFolder = R_ReportCurrentLocation
-        objTempReport.ReportOriginalCreationDate = File.GetCreationTime(FullRepFilename)
+        objTempReport.SourceFileMD5 = p_MD5HashStr
+        objTempReport.ReportOriginalCreationDate = File.GetCreationTime(p_FullPath)
         objTempReport.ReportOriginalCreationOADate = objTempReport.ReportOriginalCreationDate.ToOADate
-        objTempReport.ReportLocationType = R_ReportDestinationID
+        objTempReport.ReportLocationType = R_ReportSourceLocation
 
         'save the thumb count
-        If R_ReportDestinationID = ReportLocation.ThumbsFile Then
+        If R_ReportSourceLocation = ReportLocation.ThumbsFile Then
             objTempReport.ReportThumbCount = R_ReportThumbCount
-        ElseIf R_ReportDestinationID = ReportLocation.RecursiveSearch Then
+        ElseIf R_ReportSourceLocation = ReportLocation.RecursiveSearch Then
             objTempReport.ReportThumbCount = R_ReportRecurseThumbCount
-        ElseIf R_ReportDestinationID <> ReportLocation.NoLocation Then
+        ElseIf R_ReportSourceLocation <> ReportLocation.NoLocation Then
             objTempReport.ReportThumbCount = R_ReportDestinationCount
         End If
 
         'get the report file type
-        If (R_ReportDestinationID <> ReportLocation.RecursiveSearch) And (R_ReportDestinationID <> ReportLocation.NoLocation) Then
+        If (R_ReportSourceLocation <> ReportLocation.RecursiveSearch) And (R_ReportSourceLocation <> ReportLocation.NoLocation) Then
             objReportBufferClass = New ReportDB
             objReportBufferRet = Nothing
             blnReportExists = objReportBufferClass.CoreOpenReportTable(strReportFile)
-            If blnReportExists = False Then objTempReport.ReportHasSourceFileType = False : objTempReport.ReportSourceFileTypeLength = 0 : GoTo SkipReportFileTypeCheck
-            blnReportExists = objReportBufferClass.CoreGetReportRow(R_ReportCurrentLocation, 0, True, objReportBufferRet)
+            If blnReportExists = False Then objTempReport.ReportHasSourceFileType = False : objTempReport.ReportSourceFileKind = 0 : GoTo SkipReportFileTypeCheck
+            blnReportExists = objReportBufferClass.CoreGetReportRow(p_MD5HashStr, 0, True, objReportBufferRet)
             If blnReportExists = True Then
                 objTempReport.ReportHasSourceFileType = True
-                objTempReport.ReportSourceFileTypeLength = objReportBufferRet.ReportParentFileTypeLength
+                objTempReport.ReportSourceFileKind = objReportBufferRet.FoundSourceKind
             Else
                 objTempReport.ReportHasSourceFileType = False
-                objTempReport.ReportSourceFileTypeLength = FileKind
+                objTempReport.ReportSourceFileKind = FileKind
             End If
             objReportBufferClass.CoreCloseReportTable()
 
         Else
             objTempReport.ReportHasSourceFileType = False
-            objTempReport.ReportSourceFileTypeLength = 0
+            objTempReport.ReportSourceFileKind = 0
         End If
 SkipReportFileTypeCheck:
 
@@ -459,9 +459,9 @@ SkipReportFileTypeCheck:
                 strMessageText = DecryptText("xIVULSZWBPW_YUb[]Y]QhbWe^TaU^br\Zn\wflztig#hfzhjj""p:") & vbCrLf & vbCrLf & DecryptText("+I_^U\cLVTOXi=_xmg\jcYfZcgoxuhlm""ei%y w oo,n&/(v't+v/!8$(,&5L")
                 msResult = MsgBox(strMessageText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "RENRITIA Thumbs")
                 If msResult = MsgBoxResult.Yes Then
-                    objTempReport.IncludePathInFilename = True
+                    objTempReport.ThumbsKeptInStore = True
                 Else
-                    objTempReport.IncludePathInFilename = False
+                    objTempReport.ThumbsKeptInStore = False
                 End If
             Else
                 strMessageText = DecryptText("Wlzsivjsw$-qp#1tx4-/+/##;8+7,.4B<1/F>2>>BEEN86J8::M@WLPZTIG\_HGUcKOf_a]aUUmTgpi\hZl\pbyeimgv2%") & DecryptText("")
@@ -470,16 +470,16 @@ SkipReportFileTypeCheck:
                 strCheckText = DecryptText("Y!%t0uw,u#'/")
                 intMsgBoxResult = MsgBoxCustom_Fn(Me.Handle, "RENRITIA Thumbs", DecryptText("ez-&w)x&*:n515%,+"), strMessageText, "", strButtons, strCheckText, strMoreInfo, MsgBoxIconType.Information, Nothing)
                 If intMsgBoxResult = 1 Then
-                    objTempReport.IncludePathInFilename = True
+                    objTempReport.ThumbsKeptInStore = True
                 Else
-                    objTempReport.IncludePathInFilename = False
+                    objTempReport.ThumbsKeptInStore = False
                 End If
             End If
 
         ElseIf ReportUserSettings = 1 Then
-            objTempReport.IncludePathInFilename = True
+            objTempReport.ThumbsKeptInStore = True
         Else
-            objTempReport.IncludePathInFilename = False
+            objTempReport.ThumbsKeptInStore = False
         End If
 
         'save the report information
@@ -567,7 +567,7 @@ SkipReportFileTypeCheck:
                 .Left = Me.Left + (Me.TabC.Left) + btnUpdateReport.Left - 20
                 .Top = Me.Top + (Me.TabC.Top) + btnUpdateReport.Top
                 .Height = 150 + lngTopAdd
-                Call StopMainFormDisable()
+                Call PlaceToolTipPopup()
                 .ShowDialog()
             End With
             Exit Sub
@@ -575,10 +575,10 @@ SkipReportFileTypeCheck:
 
         If (DatabaseIsOpen = False) Or (objCurrentReport.ReportRowID = 0) Then btnUpdateReport.Enabled = False : Exit Sub
 
-        If CacheInUse Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
+        If ReportStoreBusy Then ShowMessageBox(DecryptText("%:8OG;GGKNNWA?SACCVI`OZc\^TXYiQUZ`Zojf[Ym__*"), "RENRITIA Thumbs", Me.Handle, DecryptText("")) : Exit Sub
 
-        strReportFullName = GetReportTableName()
-        strReportFullName = FixToFilenameViewable(strReportFullName)
+        strReportFullName = GetReversedStoreKey()
+        strReportFullName = ReverseString(strReportFullName)
 
         If R_FileWasUpdated = False Then btnUpdateReport.Enabled = False : Exit Sub
 
@@ -613,7 +613,7 @@ SkipReportFileTypeCheck:
         objReportsCollection = Nothing
 
         'update the main form
-        If R_StartingReport = False Then
+        If ReportSavePrompted = False Then
             lvwReports.SelectedItems(0).SubItems.Item(1).Text = txtSubject.Text
             lvwReports.SelectedItems(0).SubItems.Item(2).Text = txtPreparedBy.Text
         Else
@@ -671,7 +671,7 @@ SkipReportFileTypeCheck:
                 .Left = Me.Left + (Me.TabC.Left) + txtComments.Left + 40
                 .Top = Me.Top + (Me.TabC.Top) + txtComments.Top + 30
                 .Height = 170 + lngTopAdd
-                Call StopMainFormDisable()
+                Call PlaceToolTipPopup()
                 .ShowDialog()
             End With
             Exit Sub

@@ -48,17 +48,17 @@ Partial Public Class frmMain
         Dim thumbId As Integer
         Dim found As New Dictionary(Of ListViewItem, Integer)
 
-        If funclist_is_wait = False Or lvwCacheThumbs.SelectedItems.Count = 0 Or selectedReport.ReportTitle = "" Then
+        If ReportStoreAvailable = False Or lvwCacheThumbs.SelectedItems.Count = 0 Or selectedReport.ReportSourceHash = "" Then
             mnuRemoveFromReport.Enabled = False
             Exit Sub
         End If
-        If Not DirInfo.AddReportDir(AssignWorkDir(SetReportDir())) Then ShowMessage() : Exit Sub
+        If Not DirInfo.OpenDatabase(ReverseString(GetReversedStoreKey())) Then ShowMessage() : Exit Sub
         For Each li As ListViewItem In lvwCacheThumbs.SelectedItems
             If funclist_getSelectedFile((PageNumber - 1) * 15 + li.Index, 0, thumbTMP) Then
-                If DirInfo.FindThumb(thumbTMP.PathFirstLevel, 0, selectedReport.ReportID, thumbId, False, Nothing) Then found.Add(li, thumbId)
+                If DirInfo.FindThumb(thumbTMP.sEntryKeyHex, 0, selectedReport.ReportID, thumbId, False, Nothing) Then found.Add(li, thumbId)
             End If
         Next
-        DirInfo.ReleaseReportDir()
+        DirInfo.CloseDatabase()
 
         For Each li As ListViewItem In found.Keys
             If Not UpdateReportEntry(found(li), Nothing) Then Exit For
@@ -69,7 +69,7 @@ Partial Public Class frmMain
     ''' <summary>Removes the report thumbnail thumbId (comment Nothing) or sets its comment, and updates its grid row.</summary>
     Private Function UpdateReportEntry(ByVal thumbId As Integer, ByVal comment As String) As Boolean
         Dim DirInfo As New cDirectoryInfo
-        Dim done As Boolean = DirInfo.AddReportDir(AssignWorkDir(SetReportDir()))
+        Dim done As Boolean = DirInfo.OpenDatabase(ReverseString(GetReversedStoreKey()))
         If done And comment Is Nothing Then
             done = DirInfo.RemoveFileFromReport(thumbId)
         ElseIf done Then
@@ -82,7 +82,7 @@ Partial Public Class frmMain
                 ShowMessage()
             End If
         End If
-        DirInfo.ReleaseReportDir()
+        DirInfo.CloseDatabase()
         If Not done Then Return False
 
         For Each row As DataGridViewRow In dgv1.Rows

@@ -130,16 +130,8 @@ Partial Public Class frmMain
             p_FullPath = value
         End Set
     End Property
-    Private Property FullRepFilename As String
-        Get
-            Return p_FullPath
-        End Get
-        Set(ByVal value As String)
-            p_FullPath = value
-        End Set
-    End Property
 
-    ' MD5 of the open file (LoadPics): the key of its report and mapping rows in the store. Stored in p_MD5HashStr.
+    ' MD5 of the open file (MatchFileToReports): the key of its report and mapping rows in the store. Stored in p_MD5HashStr.
     Private Property CurrentFileHash As String
         Get
             Return p_MD5HashStr
@@ -148,62 +140,22 @@ Partial Public Class frmMain
             p_MD5HashStr = value
         End Set
     End Property
-    Private Property chrFilePath As String
-        Get
-            Return p_MD5HashStr
-        End Get
-        Set(ByVal value As String)
-            p_MD5HashStr = value
-        End Set
-    End Property
-    Private Property R_ReportCurrentLocation As String
-        Get
-            Return p_MD5HashStr
-        End Get
-        Set(ByVal value As String)
-            p_MD5HashStr = value
-        End Set
-    End Property
 
-    ' True for an index or cache (CMMM) file read from its own stream, False for a Thumbs.db. Stored in p_Ver4.
+    ' True for an index or cache (CMMM) file read from its own stream, False for a Thumbs.db. Stored in p_IsCacheFile.
     Private Property IsThumbCacheFile As Boolean
         Get
-            Return p_Ver4
+            Return p_IsCacheFile
         End Get
         Set(ByVal value As Boolean)
-            p_Ver4 = value
+            p_IsCacheFile = value
         End Set
     End Property
     Private Property pbCacheLoaded As Boolean
         Get
-            Return p_Ver4
+            Return p_IsCacheFile
         End Get
         Set(ByVal value As Boolean)
-            p_Ver4 = value
-        End Set
-    End Property
-    Private Property FolderMatch As Boolean
-        Get
-            Return p_Ver4
-        End Get
-        Set(ByVal value As Boolean)
-            p_Ver4 = value
-        End Set
-    End Property
-    Private Property OpenedFile As Boolean
-        Get
-            Return p_Ver4
-        End Get
-        Set(ByVal value As Boolean)
-            p_Ver4 = value
-        End Set
-    End Property
-    Private Property bolIsCacheFolder As Boolean
-        Get
-            Return p_Ver4
-        End Get
-        Set(ByVal value As Boolean)
-            p_Ver4 = value
+            p_IsCacheFile = value
         End Set
     End Property
 
@@ -218,10 +170,10 @@ Partial Public Class frmMain
             Return IndexRecords
         End Get
     End Property
-    ' The size cache entries (RdCacheInf fills them). Stored in _SelectedDirs.
+    ' The size cache entries (RdCacheInf fills them). Stored in _SizeCacheEntries.
     Private ReadOnly Property p_AryDEV As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
     End Property
     Private Property CacheFileIndex As IndexRecord()
@@ -243,28 +195,28 @@ Partial Public Class frmMain
         End Get
     End Property
 
-    ' The size cache (CMMM) entries (RdCacheInf fills them). Stored in _SelectedDirs.
+    ' The size cache (CMMM) entries (RdCacheInf fills them). Stored in _SizeCacheEntries.
     Private Property CacheFileItems As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
         Set(ByVal value As stuCacheDirs())
-            _SelectedDirs = value
+            _SizeCacheEntries = value
         End Set
     End Property
     Private ReadOnly Property SdbIndex As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
     End Property
-    Private ReadOnly Property arrIndexPath As stuCacheDirs()
+    Private ReadOnly Property arrSizeCacheEntries As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
     End Property
     Private ReadOnly Property patDatabaseThumbs As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
     End Property
 
@@ -285,14 +237,6 @@ Partial Public Class frmMain
             IndexEntryCount = value
         End Set
     End Property
-    Private Property m_ReportsCount As Integer
-        Get
-            Return IndexEntryCount
-        End Get
-        Set(ByVal value As Integer)
-            IndexEntryCount = value
-        End Set
-    End Property
     Private Property CacheFileIndexLen As Integer
         Get
             Return IndexEntryCount
@@ -302,51 +246,33 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' Entry count of the cache (CMMM) file (RdCacheInf). Stored in _nTotalDirs.
+    ' Entry count of the cache (CMMM) file (RdCacheInf). Stored in _nSizeCacheEntries.
     Private Property p_NumDelimetedRecords As Integer
         Get
-            Return _nTotalDirs
+            Return _nSizeCacheEntries
         End Get
         Set(ByVal value As Integer)
-            _nTotalDirs = value
+            _nSizeCacheEntries = value
         End Set
     End Property
     Private Property SizeCacheEntryCount As Integer
         Get
-            Return _nTotalDirs
+            Return _nSizeCacheEntries
         End Get
         Set(ByVal value As Integer)
-            _nTotalDirs = value
+            _nSizeCacheEntries = value
         End Set
     End Property
     Private Property pnTotalDatabaseThumbs As Integer
         Get
-            Return _nTotalDirs
+            Return _nSizeCacheEntries
         End Get
         Set(ByVal value As Integer)
-            _nTotalDirs = value
-        End Set
-    End Property
-    Private Property m_ReportsFilteredCount As Integer
-        Get
-            Return _nTotalDirs
-        End Get
-        Set(ByVal value As Integer)
-            _nTotalDirs = value
-        End Set
-    End Property
-
-    ' Entry count of the Thumbs.db (LoadThumbsDbFile). Stored in ThumbsDbEntryCount.
-    Private Property _ntVideos As Integer
-        Get
-            Return ThumbsDbEntryCount
-        End Get
-        Set(ByVal value As Integer)
-            ThumbsDbEntryCount = value
+            _nSizeCacheEntries = value
         End Set
     End Property
     ' The Thumbs.db rows (LoadThumbsDbFile fills them). Stored in ThumbsDbRows.
-    Private ReadOnly Property _AllVidSongs As ThumbsDbRow()
+    Private ReadOnly Property _AllThumbsDbRows As ThumbsDbRow()
         Get
             Return ThumbsDbRows
         End Get
@@ -367,25 +293,9 @@ Partial Public Class frmMain
             ThumbsDbEntryCount = value
         End Set
     End Property
-    Private Property m_CacheThumbsCount As Integer
-        Get
-            Return ThumbsDbEntryCount
-        End Get
-        Set(ByVal value As Integer)
-            ThumbsDbEntryCount = value
-        End Set
-    End Property
 
     ' Page count of the index file (CalculatePageCount). Stored in m_PageCount.
     Private Property IndexPageCount As Integer
-        Get
-            Return m_PageCount
-        End Get
-        Set(ByVal value As Integer)
-            m_PageCount = value
-        End Set
-    End Property
-    Private Property pnNumOfSavePics As Integer
         Get
             Return m_PageCount
         End Get
@@ -414,14 +324,6 @@ Partial Public Class frmMain
 
     ' Page count of the Thumbs.db (CalculatePageCount3). Stored in m_CachePageCount.
     Private Property ThumbsDbPageCount As Integer
-        Get
-            Return m_CachePageCount
-        End Get
-        Set(ByVal value As Integer)
-            m_CachePageCount = value
-        End Set
-    End Property
-    Private Property _MaxVidPageNumber As Integer
         Get
             Return m_CachePageCount
         End Get
@@ -507,49 +409,9 @@ Partial Public Class frmMain
             EntriesNumberedInTens = value
         End Set
     End Property
-    Friend Property bCompressBMPS As Boolean
-        Get
-            Return EntriesNumberedInTens
-        End Get
-        Set(ByVal value As Boolean)
-            EntriesNumberedInTens = value
-        End Set
-    End Property
-    Friend Property m_25ReportMode As Boolean
-        Get
-            Return EntriesNumberedInTens
-        End Get
-        Set(ByVal value As Boolean)
-            EntriesNumberedInTens = value
-        End Set
-    End Property
-    Friend Property SelectAllResults As Boolean
-        Get
-            Return EntriesNumberedInTens
-        End Get
-        Set(ByVal value As Boolean)
-            EntriesNumberedInTens = value
-        End Set
-    End Property
 
     ' Zoom factor of the preview. Stored in zoomValue.
     Private Property ZoomFactor As Double
-        Get
-            Return zoomValue
-        End Get
-        Set(ByVal value As Double)
-            zoomValue = value
-        End Set
-    End Property
-    Private Property _LocPageNumber As Double
-        Get
-            Return zoomValue
-        End Get
-        Set(ByVal value As Double)
-            zoomValue = value
-        End Set
-    End Property
-    Private Property ImageRes As Double
         Get
             Return zoomValue
         End Get
@@ -587,35 +449,6 @@ Partial Public Class frmMain
             scrollbarsNeeded = value
         End Set
     End Property
-    ''' <summary>
-    ''' True while the last update found the image larger than the panel and left picThumb in
-    ''' AutoSize mode. False once it was reset to fill the panel. The first oversized update after
-    ''' False centres the view.
-    ''' </summary>
-    Private Property blLastZoom As Boolean
-        Get
-            Return scrollbarsNeeded
-        End Get
-        Set(ByVal value As Boolean)
-            scrollbarsNeeded = value
-        End Set
-    End Property
-    Private Property SourceCacheInitialLoadActive As Boolean
-        Get
-            Return scrollbarsNeeded
-        End Get
-        Set(ByVal value As Boolean)
-            scrollbarsNeeded = value
-        End Set
-    End Property
-    Private Property bolInternalZoom As Boolean
-        Get
-            Return scrollbarsNeeded
-        End Get
-        Set(ByVal value As Boolean)
-            scrollbarsNeeded = value
-        End Set
-    End Property
 
     ' The thumbnail handler is selecting the matching details row. Stored in IsSelectingItem.
     Private Property SelectingDetailsRow As Boolean
@@ -624,32 +457,6 @@ Partial Public Class frmMain
         End Get
         Set(ByVal value As Boolean)
             IsSelectingItem = value
-        End Set
-    End Property
-
-    ' The reports store is usable (set at start-up in LoadReportsInBackground, cleared when opening it fails). Stored in ReportStoreAvailable.
-    Private Property b_Compare_Mode As Boolean
-        Get
-            Return ReportStoreAvailable
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreAvailable = value
-        End Set
-    End Property
-    Private Property ExportMetadataEnabled As Boolean
-        Get
-            Return ReportStoreAvailable
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreAvailable = value
-        End Set
-    End Property
-    Private Property ExportData As Boolean
-        Get
-            Return ReportStoreAvailable
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreAvailable = value
         End Set
     End Property
     Private Property bolCaseOpen As Boolean
@@ -666,40 +473,6 @@ Partial Public Class frmMain
         End Get
         Set(ByVal value As Boolean)
             ReportStoreAvailable = value
-        End Set
-    End Property
-    Private Property funclist_is_wait As Boolean
-        Get
-            Return ReportStoreAvailable
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreAvailable = value
-        End Set
-    End Property
-
-    ' The reports store is busy (reports list or a report's thumbnails loading). Stored in ReportStoreBusy.
-    Private Property CacheInUse As Boolean
-        Get
-            Return ReportStoreBusy
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreBusy = value
-        End Set
-    End Property
-    Private Property Abort_Add As Boolean
-        Get
-            Return ReportStoreBusy
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreBusy = value
-        End Set
-    End Property
-    Private Property Abort_Load As Boolean
-        Get
-            Return ReportStoreBusy
-        End Get
-        Set(ByVal value As Boolean)
-            ReportStoreBusy = value
         End Set
     End Property
 
@@ -731,7 +504,7 @@ Partial Public Class frmMain
         End Set
     End Property
 
-    ' The open file's records under the names Add to Report reads them by: index (IndexRecords), size cache (_SelectedDirs), Thumbs.db (ThumbsDbRows).
+    ' The open file's records under the names Add to Report reads them by: index (IndexRecords), size cache (_SizeCacheEntries), Thumbs.db (ThumbsDbRows).
     Private ReadOnly Property listOfIDXEntries As IndexRecord()
         Get
             Return IndexRecords
@@ -739,7 +512,7 @@ Partial Public Class frmMain
     End Property
     Private ReadOnly Property listOfDBEntries As stuCacheDirs()
         Get
-            Return _SelectedDirs
+            Return _SizeCacheEntries
         End Get
     End Property
     Private ReadOnly Property listOfThumbsDBEntries As ThumbsDbRow()
@@ -749,9 +522,9 @@ Partial Public Class frmMain
     End Property
 
     ' Source of a new report: the open file (ThumbsFile) while one is loaded; its thumbnail count is the details list's.
-    Private ReadOnly Property R_ReportDestinationID As ReportLocation
+    Private ReadOnly Property R_ReportSourceLocation As ReportLocation
         Get
-            If FullRepFilename <> "" Then Return ReportLocation.ThumbsFile
+            If p_FullPath <> "" Then Return ReportLocation.ThumbsFile
             Return ReportLocation.NoLocation
         End Get
     End Property
@@ -768,16 +541,6 @@ Partial Public Class frmMain
         End Get
         Set(ByVal value As Integer)
             LastReportIndex = value
-        End Set
-    End Property
-
-    ' Saving was offered because another report was selected (update the previous row). Stored in ReportSavePrompted.
-    Private Property R_StartingReport As Boolean
-        Get
-            Return ReportSavePrompted
-        End Get
-        Set(ByVal value As Boolean)
-            ReportSavePrompted = value
         End Set
     End Property
 
@@ -879,7 +642,7 @@ Partial Public Class frmMain
             Return Nothing
         End Get
     End Property
-    Private ReadOnly Property listOfIDX As ListSource
+    Private ReadOnly Property OpenListSource As ListSource
         Get
             Select Case p_MyPicHeader
                 Case MyPicHeader.IndexFile : Return ListSource.ThumbCache

@@ -61,7 +61,7 @@ Partial Public Class frmMain
 
         Dim w4 As Int16
 
-        nIDState = GetIDState(ThumbID)
+        nIDState = FindEntryIndex(ThumbID)
 
         If nIDState = -1 Then
 
@@ -74,9 +74,9 @@ Partial Public Class frmMain
             Return Nothing
         End If
 
-        If g_uDB(nIDState).Last >= CACHE.gMiniCutoff Then
+        If g_uDB(nIDState).StreamByteCount >= CACHE.gMiniCutoff Then
 
-            GetActualData(g_uDB(nIDState).FirstSector, False, arSectors)
+            FollowSectorChain(g_uDB(nIDState).FirstSector, False, arSectors)
             nBegin = CACHE.gBlockSize * g_uDB(nIDState).FirstSector + 512
 
             hdrSize = 12
@@ -138,7 +138,7 @@ Partial Public Class frmMain
                 Next
 
                 gJPGHeader = info
-                Dim newImage As Image = ThumbDecoder.GetBMPDataFromStream()
+                Dim newImage As Image = ThumbDecoder.DecodeJpegThumb()
 
                 'Forget about the rest
                 ReDim info.CImage(0)
@@ -201,7 +201,7 @@ Partial Public Class frmMain
 
                 Return newImage
 
-            ElseIf m_Buffer(hdrSize - 12) = 24 And m_25ReportMode Then
+            ElseIf m_Buffer(hdrSize - 12) = 24 And EntriesNumberedInTens Then
 
 
                 info.Width = CInt(m_Buffer(hdrSize + 0)) + CInt(m_Buffer(hdrSize + 1)) * 256
@@ -344,15 +344,15 @@ Partial Public Class frmMain
 
             End If
         Else
-            GetActualData(g_uDB(nIDState).FirstSector, True, arMiniSectors)
-            GetActualData(g_uDB(0).FirstSector, False, arSectors)
+            FollowSectorChain(g_uDB(nIDState).FirstSector, True, arMiniSectors)
+            FollowSectorChain(g_uDB(0).FirstSector, False, arSectors)
 
             If arMiniSectors Is Nothing OrElse arMiniSectors.Length = 0 OrElse arSectors Is Nothing Then
                 Return Nothing
             End If
 
             BuffSize = UBound(arMiniSectors)
-            nMiniPos = arMiniSectors(0) * CACHE.gBlockThumb
+            nMiniPos = arMiniSectors(0) * CACHE.gMiniSectorSize
             nSectorIdx = CInt(Int(nMiniPos / CACHE.gBlockSize))
             If nSectorIdx < 0 OrElse nSectorIdx >= arSectors.Length Then
                 Return Nothing
@@ -384,13 +384,13 @@ Partial Public Class frmMain
                 info.Height = CInt(m_Buffer(hdrSize + 12)) + CInt(m_Buffer(hdrSize + 13)) * 256
 
                 nSize = m_Buffer(hdrSize + 4) + (m_Buffer(hdrSize + 5) * 256) + (m_Buffer(hdrSize + 6) * (256 * 256))
-                pd = CACHE.gBlockThumb - 28
+                pd = CACHE.gMiniSectorSize - 28
                 i = 0
                 ReDim info.CImage(nSize - 1)
                 OBn = nSize
                 For pCount = 0 To BuffSize
                     If pCount > 0 Then
-                        nMiniPos = arMiniSectors(pCount) * CACHE.gBlockThumb
+                        nMiniPos = arMiniSectors(pCount) * CACHE.gMiniSectorSize
                         nSectorIdx = CInt(Int(nMiniPos / CACHE.gBlockSize))
                         If nSectorIdx < 0 OrElse nSectorIdx >= arSectors.Length Then
                             Return Nothing
@@ -408,14 +408,14 @@ Partial Public Class frmMain
 
                     'Determine the next reading parameters
                     If (pCount + 1) < BuffSize Then
-                        pd = CACHE.gBlockThumb
+                        pd = CACHE.gMiniSectorSize
                     ElseIf (pCount + 1) = BuffSize Then
                         pd = OBn
                     End If
                 Next
 
                 gJPGHeader = info
-                Dim newImage As Image = ThumbDecoder.GetBMPDataFromStream()
+                Dim newImage As Image = ThumbDecoder.DecodeJpegThumb()
 
                 'Forget about the data
                 ReDim info.CImage(0)
@@ -428,13 +428,13 @@ Partial Public Class frmMain
                 Return newImage
             ElseIf m_Buffer(hdrSize) = &HFF And m_Buffer(hdrSize + 1) = &HD8 And m_Buffer(hdrSize + 2) = &HFF And m_Buffer(hdrSize + 3) = &HE0 Then
                 nSize = m_Buffer(hdrSize - 4) + (m_Buffer(hdrSize - 3) * 256) + (m_Buffer(hdrSize - 2) * (256 * 256))
-                pd = CACHE.gBlockThumb - 12
+                pd = CACHE.gMiniSectorSize - 12
                 i = 0
                 ReDim info.CImage(nSize - 1)
                 OBn = nSize
                 For pCount = 0 To BuffSize
                     If pCount > 0 Then
-                        nMiniPos = arMiniSectors(pCount) * CACHE.gBlockThumb
+                        nMiniPos = arMiniSectors(pCount) * CACHE.gMiniSectorSize
                         nSectorIdx = CInt(Int(nMiniPos / CACHE.gBlockSize))
                         If nSectorIdx < 0 OrElse nSectorIdx >= arSectors.Length Then
                             Return Nothing
@@ -451,7 +451,7 @@ Partial Public Class frmMain
 
                     'Determine the next reading parameters
                     If (pCount + 1) < BuffSize Then
-                        pd = CACHE.gBlockThumb
+                        pd = CACHE.gMiniSectorSize
                     ElseIf (pCount + 1) = BuffSize Then
                         pd = OBn
                     End If
@@ -659,7 +659,7 @@ Partial Public Class frmMain
             Return False
         End If
 
-        NewInfo.fileMD5Hash = CacheBuffer(Offset + 8) + (CULng(CacheBuffer(Offset + 9)) << 8) + (CULng(CacheBuffer(Offset + 10)) << 16) + (CULng(CacheBuffer(Offset + 11)) << 24) + _
+        NewInfo.lngEntryHash = CacheBuffer(Offset + 8) + (CULng(CacheBuffer(Offset + 9)) << 8) + (CULng(CacheBuffer(Offset + 10)) << 16) + (CULng(CacheBuffer(Offset + 11)) << 24) + _
             (CULng(CacheBuffer(Offset + 12)) << 32) + (CULng(CacheBuffer(Offset + 13)) << 40) + (CULng(CacheBuffer(Offset + 14)) << 48) + (CULng(CacheBuffer(Offset + 15)) << 56)
 
         ReDim tHash(7)
@@ -678,9 +678,9 @@ Partial Public Class frmMain
         Next i
 
         If Not mLast Then
-            NewInfo.strFilename = myUnicodeEncoding.GetString(tHash)
+            NewInfo.strExtension = myUnicodeEncoding.GetString(tHash)
         Else
-            NewInfo.strFilename = ""
+            NewInfo.strExtension = ""
             mLast = False
         End If
 
@@ -701,32 +701,32 @@ Partial Public Class frmMain
                 tHash(i) = CacheBuffer(Offset + 56 + i)
             Next i
 
-            NewInfo.strPath = myUnicodeEncoding.GetString(tHash)
+            NewInfo.strIdentifier = myUnicodeEncoding.GetString(tHash)
 
         Else
 
-            NewInfo.strPath = ""
+            NewInfo.strIdentifier = ""
 
         End If
 
-        NewInfo.lngExifSize = CacheBuffer(Offset + 32) + CacheBuffer(Offset + 33) * 256 + CacheBuffer(Offset + 34) * (256 * 256) + (CacheBuffer(Offset + 35) And 127) * (256 * 256 * 256)
+        NewInfo.lngDataSize = CacheBuffer(Offset + 32) + CacheBuffer(Offset + 33) * 256 + CacheBuffer(Offset + 34) * (256 * 256) + (CacheBuffer(Offset + 35) And 127) * (256 * 256 * 256)
 
-        NewInfo.lngIPTCSize = CacheBuffer(Offset + 36) + CacheBuffer(Offset + 37) * 256 + CacheBuffer(Offset + 38) * (256 * 256) + (CacheBuffer(Offset + 39) And 127) * (256 * 256 * 256)
+        NewInfo.lngReserved = CacheBuffer(Offset + 36) + CacheBuffer(Offset + 37) * 256 + CacheBuffer(Offset + 38) * (256 * 256) + (CacheBuffer(Offset + 39) And 127) * (256 * 256 * 256)
 
-        If NewInfo.lngExifSize > 0 Then
+        If NewInfo.lngDataSize > 0 Then
 
-            NewInfo.lngExifOffset = Size + Offset + 56 + tExifOffset + tIPTCOffset
+            NewInfo.lngDataOffset = Size + Offset + 56 + tExifOffset + tIPTCOffset
 
         Else
 
-            NewInfo.lngExifOffset = -1
+            NewInfo.lngDataOffset = -1
 
         End If
 
-        NewInfo.lngUpdateDateTime = CacheBuffer(Offset + 40) + (CULng(CacheBuffer(Offset + 41)) << 8) + (CULng(CacheBuffer(Offset + 42)) << 16) + (CULng(CacheBuffer(Offset + 43)) << 24) + _
+        NewInfo.lngDataChecksum = CacheBuffer(Offset + 40) + (CULng(CacheBuffer(Offset + 41)) << 8) + (CULng(CacheBuffer(Offset + 42)) << 16) + (CULng(CacheBuffer(Offset + 43)) << 24) + _
             (CULng(CacheBuffer(Offset + 44)) << 32) + (CULng(CacheBuffer(Offset + 45)) << 40) + (CULng(CacheBuffer(Offset + 46)) << 48) + (CULng(CacheBuffer(Offset + 47)) << 56)
 
-        NewInfo.lngModifiedDateTime = CacheBuffer(Offset + 48) + (CULng(CacheBuffer(Offset + 49)) << 8) + (CULng(CacheBuffer(Offset + 50)) << 16) + (CULng(CacheBuffer(Offset + 51)) << 24) + _
+        NewInfo.lngHeaderChecksum = CacheBuffer(Offset + 48) + (CULng(CacheBuffer(Offset + 49)) << 8) + (CULng(CacheBuffer(Offset + 50)) << 16) + (CULng(CacheBuffer(Offset + 51)) << 24) + _
             (CULng(CacheBuffer(Offset + 52)) << 32) + (CULng(CacheBuffer(Offset + 53)) << 40) + (CULng(CacheBuffer(Offset + 54)) << 48) + (CULng(CacheBuffer(Offset + 55)) << 56)
 
         Return True
@@ -836,30 +836,30 @@ Partial Public Class frmMain
 
     Private Sub CalculatePageCount()
 
-        If m_ReportsCount Mod gResultsPerPage = 0 Then
-            m_PageCount = CInt(m_ReportsCount / gResultsPerPage)
+        If IndexEntryCount Mod gResultsPerPage = 0 Then
+            m_PageCount = CInt(IndexEntryCount / gResultsPerPage)
         Else
-            m_PageCount = CInt(Int(m_ReportsCount / gResultsPerPage)) + 1
+            m_PageCount = CInt(Int(IndexEntryCount / gResultsPerPage)) + 1
         End If
 
     End Sub
 
     Private Sub CalculatePageCount2()
 
-        If m_ReportsFilteredCount Mod gResultsPerPage = 0 Then
-            m_PageCount2 = CInt(m_ReportsFilteredCount / gResultsPerPage)
+        If _nSizeCacheEntries Mod gResultsPerPage = 0 Then
+            m_PageCount2 = CInt(_nSizeCacheEntries / gResultsPerPage)
         Else
-            m_PageCount2 = CInt(Int(m_ReportsFilteredCount / gResultsPerPage)) + 1
+            m_PageCount2 = CInt(Int(_nSizeCacheEntries / gResultsPerPage)) + 1
         End If
 
     End Sub
 
     Private Sub CalculatePageCount3()
 
-        If m_CacheThumbsCount Mod gResultsPerPage = 0 Then
-            m_CachePageCount = CInt(m_CacheThumbsCount / gResultsPerPage)
+        If ThumbsDbEntryCount Mod gResultsPerPage = 0 Then
+            m_CachePageCount = CInt(ThumbsDbEntryCount / gResultsPerPage)
         Else
-            m_CachePageCount = CInt(Int(m_CacheThumbsCount / gResultsPerPage)) + 1
+            m_CachePageCount = CInt(Int(ThumbsDbEntryCount / gResultsPerPage)) + 1
         End If
 
     End Sub

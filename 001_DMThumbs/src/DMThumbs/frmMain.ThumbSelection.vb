@@ -27,13 +27,13 @@ Partial Public Class frmMain
         rad96.Enabled = False
         rad256.Enabled = False
         rad1024.Enabled = False
-        ImageRes = 1
-        PictureTransformZoom()
-        PictureTransformScroll()
+        zoomValue = 1
+        SetZoomButtons()
+        ValidateFunctionButtons()
         PictureResetPanZoom()
 
         If PlaybackActive Then
-            PictureTransformPlayback()
+            ShowFileInfo()
         End If
 
         g_SelectedImageIndex = -1
@@ -46,7 +46,7 @@ Partial Public Class frmMain
         hs1.Value = 0
         vs1.Value = 0
         picBlock.Visible = False
-        SourceCacheInitialLoadActive = False
+        scrollbarsNeeded = False
         picThumb.Width = picPanel.Width
         picThumb.Height = picPanel.Height
         picThumb.Left = 0
@@ -63,13 +63,13 @@ Partial Public Class frmMain
         ListThumbs.g_LVT_ImageBytesHR = New Byte(0) {}
         ListThumbs.g_LVT_ImageBytesLRG = New Byte(0) {}
 
-        g_ZoomPercentage = New Integer(0) {}
-        g_ZoomLeft = New Integer(0) {}
-        g_ZoomTop = New Integer(0) {}
+        MasterSectorTable = New Integer(0) {}
+        MiniSectorTable = New Integer(0) {}
+        ExtMasterSectors = New Integer(0) {}
 
-        g_Export = New clsExportImage1(0) {}
+        DirectorySlots = New CompoundDirEntry(0) {}
 
-        g_FilterItems = New clsFilterItem1(0) {}
+        CatalogEntries = New CatalogRow(0) {}
 
         g_ImageBytes = New Byte(0) {}
 
@@ -79,7 +79,7 @@ Partial Public Class frmMain
         g_SelectedImageIndex = -1
         g_PrevSelectedItemIndex = -1
 
-        SelectAllResults = False
+        EntriesNumberedInTens = False
         lvwCacheThumbs.Items.Clear()
         lvwCacheDetails.Items.Clear()
 
@@ -111,7 +111,7 @@ Partial Public Class frmMain
             CacheFS = Nothing
         End If
 
-        ClearTypeIndex(g_CurrentTypeIndex1)
+        ClearReportRecord(g_OpenFileReport)
         SourceCacheShowDate = CDate("01/01/1601")
     End Sub
 
@@ -154,7 +154,7 @@ Partial Public Class frmMain
             picThumb.Visible = False
             PictureResetPanZoom()
 
-            If (FolderMatch = True) And (SourceCacheLoadState = enuSourceCache.slCacheFile) Then
+            If (p_IsCacheFile = True) And (SourceCacheLoadState = enuSourceCache.slCacheFile) Then
 
                 strTest2 = CacheFile.Replace("idx", "96")
 
@@ -195,9 +195,9 @@ Partial Public Class frmMain
                         Else
                             lblPicThumb.Visible = False
                             picThumb.Image = g_Image
-                            ImageRes = 1
-                            PictureTransformZoom()
-                            PictureTransformScroll()
+                            zoomValue = 1
+                            SetZoomButtons()
+                            ValidateFunctionButtons()
                             If lblResults.Text <> g_staText_No_results_returned Then
                                 lblResults.Text = g_staText_No_results_returned
                             End If
@@ -208,16 +208,16 @@ Partial Public Class frmMain
                             ' filetype
                             lstResults.Items.Add(g_staText_Filetype + tmpImageDetail.Filetype)
 
-                            lstResults.Items.Add(g_staText_PictureIndex + Hex(tmpImageDetail.PictureIndexHigh))
-                            lstResults.Items.Add(g_staText_PictureIndex + Hex(tmpImageDetail.PictureIndexLow))
+                            lstResults.Items.Add(g_staText_PictureIndex + Hex(tmpImageDetail.EntryDataChecksum))
+                            lstResults.Items.Add(g_staText_PictureIndex + Hex(tmpImageDetail.EntryHeaderChecksum))
                             ' parent path
-                            lstResults.Items.Add(g_staText_Path + tmpImageDetail.ParentPath)
+                            lstResults.Items.Add(g_staText_Path + tmpImageDetail.EntryIdentifier)
 
                             tmpCacheReader3.Close()
-                            strHashPrettyPrinted = HashStringPP(0, True)
+                            strHashPrettyPrinted = ReadCacheFileName(0, True)
 
-                            If ExportMetadataEnabled Then
-                                g_ExportMetadata.ImportStringDateNew = g_CurrentTypeIndex1.MetaDatatypeDate
+                            If ReportStoreAvailable Then
+                                g_ExportMetadata.SourceFile = g_OpenFileReport.MetaSourceFileName
                                 Dim lngTmp As Long = CLng(CacheFileIndex(g_SelectedImageIndex).MSTimestamp.dwLowDateTime) + CLng(CacheFileIndex(g_SelectedImageIndex).MSTimestamp.dwHighDateTime) * 256L * 256L * 256L * 256L
                                 ' Convert ticks to date
                                 g_ExportMetadata.ImportDateLong = Date.FromFileTime(lngTmp)
@@ -225,8 +225,8 @@ Partial Public Class frmMain
 
                                 g_ExportMetadata.ImportCacheFileIndex = Hex(CacheFileIndex(g_SelectedImageIndex).itemIndex)
 
-                                If Not (tmpImageDetail.ParentPath = Nothing) Then
-                                    g_ExportMetadata.ImportPath = tmpImageDetail.ParentPath
+                                If Not (tmpImageDetail.EntryIdentifier = Nothing) Then
+                                    g_ExportMetadata.ImportPath = tmpImageDetail.EntryIdentifier
                                 Else : g_ExportMetadata.ImportPath = ""
                                 End If
 
@@ -246,9 +246,9 @@ Partial Public Class frmMain
 
                                 g_ExportMetadata.ImportThumbOffset = tmpImageDetail.ThumbOffset
 
-                                g_ExportMetadata.PictureIndexHigh = Hex(tmpImageDetail.PictureIndexHigh)
-                                g_ExportMetadata.PictureIndexLow = Hex(tmpImageDetail.PictureIndexLow)
-                                g_ExportMetadata.ImportHashData = strHashPrettyPrinted
+                                g_ExportMetadata.DataChecksum = Hex(tmpImageDetail.EntryDataChecksum)
+                                g_ExportMetadata.HeaderChecksum = Hex(tmpImageDetail.EntryHeaderChecksum)
+                                g_ExportMetadata.ThumbFileName = strHashPrettyPrinted
                             End If
 
                         End If
@@ -263,7 +263,7 @@ Partial Public Class frmMain
                     Exit Sub
                 End If
                 tmpCacheReader3.Close()
-            ElseIf FolderMatch = True Then
+            ElseIf p_IsCacheFile = True Then
                 g_Image = ThumbRead("", CacheFileItems(g_SelectedImageIndex).ThumbOffset, CacheFileItems(g_SelectedImageIndex).ThumbSize, CacheFS)
                 If g_Image Is Nothing Then
                     If lblResults.Text <> g_staText_No_results_returned Then
@@ -275,9 +275,9 @@ Partial Public Class frmMain
                 Else
                     lblPicThumb.Visible = False
                     picThumb.Image = g_Image
-                    ImageRes = 1
-                    PictureTransformZoom()
-                    PictureTransformScroll()
+                    zoomValue = 1
+                    SetZoomButtons()
+                    ValidateFunctionButtons()
                     If lblResults.Text <> g_staText_No_results_returned Then
                         lblResults.Text = g_staText_No_results_returned
                     End If
@@ -286,10 +286,10 @@ Partial Public Class frmMain
                     ' filetype
                     lstResults.Items.Add(g_staText_Filetype + CacheFileItems(g_SelectedImageIndex).Filetype)
 
-                    lstResults.Items.Add(g_staText_PictureIndex + Hex(CacheFileItems(g_SelectedImageIndex).PictureIndexHigh))
-                    lstResults.Items.Add(g_staText_PictureIndex + Hex(CacheFileItems(g_SelectedImageIndex).PictureIndexLow))
+                    lstResults.Items.Add(g_staText_PictureIndex + Hex(CacheFileItems(g_SelectedImageIndex).EntryDataChecksum))
+                    lstResults.Items.Add(g_staText_PictureIndex + Hex(CacheFileItems(g_SelectedImageIndex).EntryHeaderChecksum))
 
-                    strHashPrettyPrinted = HashStringPP(0, True)
+                    strHashPrettyPrinted = ReadCacheFileName(0, True)
                 End If
             End If
             UpDateThumbPos()
@@ -363,13 +363,13 @@ Partial Public Class frmMain
             PlaybackActive = False
             Timer1.Enabled = True
             PictureImageInit()
-            If ExportMetadataEnabled Then
+            If ReportStoreAvailable Then
                 ClearImageDetail(g_ExportMetadata)
             End If
-            ThumbSelectDetailsClick()
+            ClearSelectedCacheThumbs()
         Else
 
-            tmpSelectedItemIndex = ThumbSelect()
+            tmpSelectedItemIndex = getGlobalSelectedIndex()
 
             If tmpSelectedItemIndex >= g_SelectedImageIndex And g_SelectedImageIndex <> -1 And lvwCacheThumbs.SelectedItems.Count > 1 Then
                 Me.Cursor = Cursors.Default
@@ -378,8 +378,8 @@ Partial Public Class frmMain
                 g_SelectedImageIndex = tmpSelectedItemIndex
             End If
 
-            PictureSelectInit()
-            If Not (FolderMatch = True) Then
+            ShowCurrentCacheThumbProps()
+            If Not (p_IsCacheFile = True) Then
                 If (CStr(lvwCacheThumbs.SelectedItems(0).Tag) = "NEED") Then
                     lblPicThumb.Text = g_staText_Image_is_being_loaded
                 Else
@@ -391,7 +391,7 @@ Partial Public Class frmMain
                         End If
                         lstResults.Items.Clear()
                         PictureImageInit()
-                        If ExportMetadataEnabled Then
+                        If ReportStoreAvailable Then
                             ClearImageDetail(g_ExportMetadata)
                         End If
                         Me.Cursor = Cursors.Default
@@ -399,11 +399,11 @@ Partial Public Class frmMain
                     Else
                         lblPicThumb.Visible = False
                         picThumb.Image = g_Image
-                        ImageRes = 1
+                        zoomValue = 1
                     End If
                 End If
-                PictureTransformZoom()
-                PictureTransformScroll()
+                SetZoomButtons()
+                ValidateFunctionButtons()
 
                 If lblResults.Text <> g_staText_No_results_returned Then
                     lblResults.Text = g_staText_No_results_returned
@@ -440,8 +440,8 @@ Partial Public Class frmMain
             End If
 
 
-            If ExportMetadataEnabled Then
-                g_ExportMetadata.ImportStringDateNew = g_CurrentTypeIndex1.MetaDatatypeDate
+            If ReportStoreAvailable Then
+                g_ExportMetadata.SourceFile = g_OpenFileReport.MetaSourceFileName
 
                 If SourceCacheLoadState = enuSourceCache.slCacheFile Then
                     Dim tmpHeader As Byte() = New Byte(1023) {}
@@ -623,8 +623,8 @@ Partial Public Class frmMain
                         tmpCacheReader3.Close()
                     End If
 
-                    If tmpImageDetail.ParentPath <> Nothing Then
-                        g_ExportMetadata.ImportPath = tmpImageDetail.ParentPath
+                    If tmpImageDetail.EntryIdentifier <> Nothing Then
+                        g_ExportMetadata.ImportPath = tmpImageDetail.EntryIdentifier
                     Else : g_ExportMetadata.ImportPath = ""
                     End If
 
@@ -645,8 +645,8 @@ Partial Public Class frmMain
 
                     g_ExportMetadata.ImportThumbOffset = tmpImageDetail.ThumbOffset
 
-                    g_ExportMetadata.PictureIndexHigh = Hex(tmpImageDetail.PictureIndexHigh)
-                    g_ExportMetadata.PictureIndexLow = Hex(tmpImageDetail.PictureIndexLow)
+                    g_ExportMetadata.DataChecksum = Hex(tmpImageDetail.EntryDataChecksum)
+                    g_ExportMetadata.HeaderChecksum = Hex(tmpImageDetail.EntryHeaderChecksum)
 
                 ElseIf SourceCacheLoadState = enuSourceCache.slImageFiles Then
 
@@ -670,18 +670,18 @@ Partial Public Class frmMain
                         g_ExportMetadata.ImportPictureChunkBytes = g_ImageBytes
                     End If
 
-                    g_ExportMetadata.PictureIndexHigh = ""
-                    g_ExportMetadata.PictureIndexLow = ""
+                    g_ExportMetadata.DataChecksum = ""
+                    g_ExportMetadata.HeaderChecksum = ""
                     g_ExportMetadata.ImportThumbOffset = 0
                 Else
                     g_ExportMetadata.ImportDateLong = Nothing
                     g_ExportMetadata.ImportDateValue = 0
                     g_ExportMetadata.ImportCacheFileIndex = Hex(CacheFileItems(g_SelectedImageIndex).itemIndex)
-                    g_ExportMetadata.ImportPath = CacheFileItems(g_SelectedImageIndex).ParentPath
+                    g_ExportMetadata.ImportPath = CacheFileItems(g_SelectedImageIndex).EntryIdentifier
                     g_ExportMetadata.ImportFileType = CacheFileItems(g_SelectedImageIndex).Filetype
                     g_ExportMetadata.ImportThumbOffset = CacheFileItems(g_SelectedImageIndex).ThumbOffset
-                    g_ExportMetadata.PictureIndexHigh = Hex(CacheFileItems(g_SelectedImageIndex).PictureIndexHigh)
-                    g_ExportMetadata.PictureIndexLow = Hex(CacheFileItems(g_SelectedImageIndex).PictureIndexLow)
+                    g_ExportMetadata.DataChecksum = Hex(CacheFileItems(g_SelectedImageIndex).EntryDataChecksum)
+                    g_ExportMetadata.HeaderChecksum = Hex(CacheFileItems(g_SelectedImageIndex).EntryHeaderChecksum)
 
                     If (g_Image Is Nothing) Then
                         g_ExportMetadata.ImportPictureChunkWidth = 0
@@ -693,7 +693,7 @@ Partial Public Class frmMain
                         g_ExportMetadata.ImportPictureChunkBytes = g_ImageBytes
                     End If
 
-                    g_ExportMetadata.ImportHashData = HashStringPP(0, False)
+                    g_ExportMetadata.ThumbFileName = ReadCacheFileName(0, False)
                 End If
             End If
         End If
@@ -701,17 +701,17 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub PictureTransformZoom()
+    Private Sub SetZoomButtons()
         If (g_Image Is Nothing) Then
             btnZoomIn.Enabled = False
             btnZoomOut.Enabled = False
             Return
         End If
 
-        If ImageRes <= 0.25 Then
+        If zoomValue <= 0.25 Then
             btnZoomOut.Enabled = False
             btnZoomIn.Enabled = True
-        ElseIf ImageRes >= 3 Then
+        ElseIf zoomValue >= 3 Then
             btnZoomOut.Enabled = True
             btnZoomIn.Enabled = False
         Else
@@ -722,16 +722,16 @@ Partial Public Class frmMain
 
     Private Sub PictureTransformPan()
         If (g_Image Is Nothing) Then
-            PictureTransformZoom()
-            PictureTransformScroll()
+            SetZoomButtons()
+            ValidateFunctionButtons()
             Return
         End If
 
         ' adjust image in box according to the zoom level and the preset pan left, top values
         Dim gr As Graphics
         Dim imy As Integer
-        Dim imX As Integer = CInt(g_Image.Width * ImageRes)
-        imy = CInt(g_Image.Height * ImageRes)
+        Dim imX As Integer = CInt(g_Image.Width * zoomValue)
+        imy = CInt(g_Image.Height * zoomValue)
         If imX = picPanel.Width Then
             imX = picPanel.Width - 1
         End If

@@ -37,13 +37,13 @@ Partial Public Class frmMain
 
         If siCacheFile Is Nothing Then Return Nothing
 
-        ' Entries at or past lMaxCacheIndex are stored in whole lThumbSize blocks. Smaller ones
+        ' Entries at or past lMiniStreamCutoff are stored in whole lSectorSize blocks. Smaller ones
         ' are stored in mini blocks.
-        If siImageInfo(iIndex).lSeekVal >= gCacheHeader.lMaxCacheIndex Then
-            GetCacheIndex(siImageInfo(iIndex).lSeekIndex, False, ImageIndex)
-            ' Block n starts at lThumbSize*n + 512. For example, with 512-byte blocks, block 3 is
+        If DirectorySlots(iIndex).lStreamSize >= gCacheHeader.lMiniStreamCutoff Then
+            FollowSectorChain(DirectorySlots(iIndex).lStartSector, False, ImageIndex)
+            ' Block n starts at lSectorSize*n + 512. For example, with 512-byte blocks, block 3 is
             ' at 2048.
-            iOffset = (gCacheHeader.lThumbSize * siImageInfo(iIndex).lSeekIndex) + 512
+            iOffset = (gCacheHeader.lSectorSize * DirectorySlots(iIndex).lStartSector) + 512
             iHeaderLen = 12
             lSeek = iOffset + 12 - iHeaderLen
             ' At most 65536 header bytes are read. iSize is the upper index, so iSize+1 bytes are
@@ -81,14 +81,14 @@ Partial Public Class frmMain
                 ' This is ceiling division over whole blocks. For example, a 1000-byte thumbnail
                 ' plus its 28-byte header is 1028 bytes, which with 512-byte blocks needs 3
                 ' blocks.
-                If lEnd Mod gCacheHeader.lThumbSize Then
-                    iBlocks = Int(lEnd / gCacheHeader.lThumbSize) + 1
+                If lEnd Mod gCacheHeader.lSectorSize Then
+                    iBlocks = Int(lEnd / gCacheHeader.lSectorSize) + 1
                 Else
-                    iBlocks = lEnd / gCacheHeader.lThumbSize
+                    iBlocks = lEnd / gCacheHeader.lSectorSize
                 End If
                 ' The first block holds the 28 header bytes, so it gives 28 fewer payload bytes
                 ' than a full block.
-                iRemain = gCacheHeader.lThumbSize - 28
+                iRemain = gCacheHeader.lSectorSize - 28
                 iStart = 0
                 ReDim gJPGHeader.AllData(iThumbLen - 1)
                 lEnd = iThumbLen
@@ -98,9 +98,9 @@ Partial Public Class frmMain
                         Return Nothing
                     End If
                     If i > 0 Then
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512
                     Else
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512 + 28
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512 + 28
                     End If
 
                     If Not ReadCacheData(iOffset, gJPGHeader.AllData, iStart, iRemain) Then
@@ -112,7 +112,7 @@ Partial Public Class frmMain
                     ' Middle blocks are read in full, and the block after them gets whatever
                     ' length is left.
                     If i + 1 < iBlocks - 1 Then
-                        iRemain = gCacheHeader.lThumbSize
+                        iRemain = gCacheHeader.lSectorSize
                     ElseIf i + 1 = iBlocks - 1 Then
                         iRemain = lEnd
                     End If
@@ -136,12 +136,12 @@ Partial Public Class frmMain
                 iThumbLen = xHeader(iHeaderLen - 4) + (xHeader(iHeaderLen - 3) * &H100) _
                           + (xHeader(iHeaderLen - 2) * &H10000)
                 lEnd = iThumbLen + 12
-                If lEnd Mod gCacheHeader.lThumbSize Then
-                    iBlocks = Int(lEnd / gCacheHeader.lThumbSize) + 1
+                If lEnd Mod gCacheHeader.lSectorSize Then
+                    iBlocks = Int(lEnd / gCacheHeader.lSectorSize) + 1
                 Else
-                    iBlocks = lEnd / gCacheHeader.lThumbSize
+                    iBlocks = lEnd / gCacheHeader.lSectorSize
                 End If
-                iRemain = gCacheHeader.lThumbSize - 12
+                iRemain = gCacheHeader.lSectorSize - 12
                 iStart = 0
                 ReDim gJPGHeader.AllData(iThumbLen - 1)
                 lEnd = iThumbLen
@@ -151,9 +151,9 @@ Partial Public Class frmMain
                         Return Nothing
                     End If
                     If i > 0 Then
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512
                     Else
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512 + 12
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512 + 12
                     End If
 
                     If Not ReadCacheData(iOffset, gJPGHeader.AllData, iStart, iRemain) Then
@@ -163,7 +163,7 @@ Partial Public Class frmMain
                     iStart = iStart + iRemain
                     lEnd = lEnd - iRemain
                     If i + 1 < iBlocks - 1 Then
-                        iRemain = gCacheHeader.lThumbSize
+                        iRemain = gCacheHeader.lSectorSize
                     ElseIf i + 1 = iBlocks - 1 Then
                         iRemain = lEnd
                     End If
@@ -179,9 +179,9 @@ Partial Public Class frmMain
 
                     Return Nothing
                 End Try
-                ' BMPInfo keeps the raw bytes before the shared buffer is cut back.
-                ReDim BMPInfo(gJPGHeader.AllData.Length - 1)
-                Array.Copy(gJPGHeader.AllData, BMPInfo, gJPGHeader.AllData.Length)
+                ' g_ImageBytes keeps the raw bytes before the shared buffer is cut back.
+                ReDim g_ImageBytes(gJPGHeader.AllData.Length - 1)
+                Array.Copy(gJPGHeader.AllData, g_ImageBytes, gJPGHeader.AllData.Length)
                 ReDim gJPGHeader.AllData(0)
 
                 If thisImage Is Nothing Then
@@ -191,7 +191,7 @@ Partial Public Class frmMain
 
                 Return thisImage
 
-            ElseIf xHeader(iHeaderLen - 12) = 24 And bCompressBMPS Then
+            ElseIf xHeader(iHeaderLen - 12) = 24 And EntriesNumberedInTens Then
                 'We have a DIB header
                 gJPGHeader.lImageWidth = xHeader(iHeaderLen) + (xHeader(iHeaderLen + 1) * &H100)
                 gJPGHeader.lImageHeight = xHeader(iHeaderLen + 4) + (xHeader(iHeaderLen + 5) * &H100)
@@ -222,12 +222,12 @@ Partial Public Class frmMain
                 'lEnd will now contain the position of the end of the bmp data stream, relative
                 'to this location in the cache.
                 lEnd = iBits + 28
-                If lEnd Mod gCacheHeader.lThumbSize Then
-                    iBlocks = Int(lEnd / gCacheHeader.lThumbSize) + 1
+                If lEnd Mod gCacheHeader.lSectorSize Then
+                    iBlocks = Int(lEnd / gCacheHeader.lSectorSize) + 1
                 Else
-                    iBlocks = lEnd / gCacheHeader.lThumbSize
+                    iBlocks = lEnd / gCacheHeader.lSectorSize
                 End If
-                iRemain = gCacheHeader.lThumbSize - 28
+                iRemain = gCacheHeader.lSectorSize - 28
                 iStart = 0
                 ' In the four-byte case, b takes the raw bytes and PicData.AllData is sized for
                 ' the three-byte result.
@@ -245,9 +245,9 @@ Partial Public Class frmMain
                         Return Nothing
                     End If
                     If i > 0 Then
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512
                     Else
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512 + 28
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512 + 28
                     End If
 
                     If bRotate90 = False Then
@@ -264,7 +264,7 @@ Partial Public Class frmMain
                     iStart = iStart + iRemain
                     lEnd = lEnd - iRemain
                     If i + 1 < iBlocks - 1 Then
-                        iRemain = gCacheHeader.lThumbSize
+                        iRemain = gCacheHeader.lSectorSize
                     ElseIf i + 1 = iBlocks - 1 Then
                         iRemain = lEnd
                     End If
@@ -316,9 +316,9 @@ Partial Public Class frmMain
                 bmpBytes(28) = 24
                 Call LongToBytes(UBound(PicData.AllData) + 1, bmpBytes(37), bmpBytes(36), bmpBytes(35), bmpBytes(34))
                 Array.Copy(PicData.AllData, 0, bmpBytes, 54, UBound(PicData.AllData) + 1)
-                ' BMPInfo keeps the complete BMP file bytes.
-                ReDim BMPInfo(bmpBytes.Length - 1)
-                Array.Copy(bmpBytes, BMPInfo, bmpBytes.Length)
+                ' g_ImageBytes keeps the complete BMP file bytes.
+                ReDim g_ImageBytes(bmpBytes.Length - 1)
+                Array.Copy(bmpBytes, g_ImageBytes, bmpBytes.Length)
                 Dim ms As New MemoryStream(bmpBytes)
                 Try
                     thisImage = Image.FromStream(ms)
@@ -358,19 +358,19 @@ Partial Public Class frmMain
                     ' Any failure while storing the date is ignored so the thumbnail is still
                     ' returned.
                     Try
-                        siMainImages(gTvwValue).dLastWrite = dModTime
+                        siMainImages(g_SelectedImageIndex).dLastWrite = dModTime
                     Catch
                     End Try
                 End If
 
                 ' The first block carries the 24 header bytes ahead of the image data.
                 lEnd = iThumbLen + 24
-                If lEnd Mod gCacheHeader.lThumbSize Then
-                    iBlocks = Int(lEnd / gCacheHeader.lThumbSize) + 1
+                If lEnd Mod gCacheHeader.lSectorSize Then
+                    iBlocks = Int(lEnd / gCacheHeader.lSectorSize) + 1
                 Else
-                    iBlocks = lEnd / gCacheHeader.lThumbSize
+                    iBlocks = lEnd / gCacheHeader.lSectorSize
                 End If
-                iRemain = gCacheHeader.lThumbSize - 24
+                iRemain = gCacheHeader.lSectorSize - 24
                 iStart = 0
                 ReDim gJPGHeader.AllData(iThumbLen - 1)
                 lEnd = iThumbLen
@@ -382,9 +382,9 @@ Partial Public Class frmMain
                         Return Nothing
                     End If
                     If i > 0 Then
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512
                     Else
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512 + 24
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512 + 24
                     End If
                     If Not ReadCacheData(iOffset, gJPGHeader.AllData, iStart, iRemain) Then
                         ShowCacheError()
@@ -393,7 +393,7 @@ Partial Public Class frmMain
                     iStart = iStart + iRemain
                     lEnd = lEnd - iRemain
                     If i + 1 < iBlocks - 1 Then
-                        iRemain = gCacheHeader.lThumbSize
+                        iRemain = gCacheHeader.lSectorSize
                     ElseIf i + 1 = iBlocks - 1 Then
                         iRemain = lEnd
                     End If
@@ -407,8 +407,8 @@ Partial Public Class frmMain
 
                     Return Nothing
                 End Try
-                ReDim BMPInfo(gJPGHeader.AllData.Length - 1)
-                Array.Copy(gJPGHeader.AllData, BMPInfo, gJPGHeader.AllData.Length)
+                ReDim g_ImageBytes(gJPGHeader.AllData.Length - 1)
+                Array.Copy(gJPGHeader.AllData, g_ImageBytes, gJPGHeader.AllData.Length)
                 'Free the JPEG data stream
                 ReDim gJPGHeader.AllData(0)
 
@@ -431,17 +431,17 @@ Partial Public Class frmMain
                 End If
                 If dModTime.Year > 1970 Then
                     Try
-                        siMainImages(gTvwValue).dLastWrite = dModTime
+                        siMainImages(g_SelectedImageIndex).dLastWrite = dModTime
                     Catch
                     End Try
                 End If
                 lEnd = iThumbLen + 24
-                If lEnd Mod gCacheHeader.lThumbSize Then
-                    iBlocks = Int(lEnd / gCacheHeader.lThumbSize) + 1
+                If lEnd Mod gCacheHeader.lSectorSize Then
+                    iBlocks = Int(lEnd / gCacheHeader.lSectorSize) + 1
                 Else
-                    iBlocks = lEnd / gCacheHeader.lThumbSize
+                    iBlocks = lEnd / gCacheHeader.lSectorSize
                 End If
-                iRemain = gCacheHeader.lThumbSize - 24
+                iRemain = gCacheHeader.lSectorSize - 24
                 iStart = 0
                 ReDim gJPGHeader.AllData(iThumbLen - 1)
                 lEnd = iThumbLen
@@ -451,9 +451,9 @@ Partial Public Class frmMain
                         Return Nothing
                     End If
                     If i > 0 Then
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512
                     Else
-                        iOffset = (gCacheHeader.lThumbSize * ImageIndex(i)) + 512 + 24
+                        iOffset = (gCacheHeader.lSectorSize * ImageIndex(i)) + 512 + 24
                     End If
                     If Not ReadCacheData(iOffset, gJPGHeader.AllData, iStart, iRemain) Then
                         ShowCacheError()
@@ -462,7 +462,7 @@ Partial Public Class frmMain
                     iStart = iStart + iRemain
                     lEnd = lEnd - iRemain
                     If i + 1 < iBlocks - 1 Then
-                        iRemain = gCacheHeader.lThumbSize
+                        iRemain = gCacheHeader.lSectorSize
                     ElseIf i + 1 = iBlocks - 1 Then
                         iRemain = lEnd
                     End If
@@ -476,8 +476,8 @@ Partial Public Class frmMain
 
                     Return Nothing
                 End Try
-                ReDim BMPInfo(gJPGHeader.AllData.Length - 1)
-                Array.Copy(gJPGHeader.AllData, BMPInfo, gJPGHeader.AllData.Length)
+                ReDim g_ImageBytes(gJPGHeader.AllData.Length - 1)
+                Array.Copy(gJPGHeader.AllData, g_ImageBytes, gJPGHeader.AllData.Length)
                 'Free the png data stream
                 ReDim gJPGHeader.AllData(0)
                 If thisImage Is Nothing Then
@@ -488,12 +488,12 @@ Partial Public Class frmMain
             Else
                 Return Nothing
             End If
-        Else   'lSeekVal < lMaxCacheIndex
+        Else   'lStreamSize < lMiniStreamCutoff
             ' Here the entry lives in mini blocks. SmallIndex is its mini-block chain, and
             ' ImageIndex is the big-block chain that holds all the mini blocks, taken from entry
             ' 0.
-            GetCacheIndex(siImageInfo(iIndex).lSeekIndex, True, SmallIndex)
-            GetCacheIndex(siImageInfo(0).lSeekIndex, False, ImageIndex)
+            FollowSectorChain(DirectorySlots(iIndex).lStartSector, True, SmallIndex)
+            FollowSectorChain(DirectorySlots(0).lStartSector, False, ImageIndex)
             iLastBlock = UBound(SmallIndex)
             If iLastBlock < 0 Then
                 ShowCacheError()
@@ -503,13 +503,13 @@ Partial Public Class frmMain
             ' stream. For example, with 64-byte mini blocks and 512-byte blocks, mini block 10 is
             ' at byte 640. That is big block 1, at offset 128 within it.
             iSizeChange = SmallIndex(0) * gCacheHeader.lMiniBlockSize
-            iBlockNum = Int(iSizeChange / gCacheHeader.lThumbSize)
+            iBlockNum = Int(iSizeChange / gCacheHeader.lSectorSize)
             If iBlockNum < 0 OrElse iBlockNum > UBound(ImageIndex) Then
                 ShowCacheError()
                 Return Nothing
             End If
             iBlock = ImageIndex(iBlockNum)
-            iOffset = (gCacheHeader.lThumbSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lThumbSize)
+            iOffset = (gCacheHeader.lSectorSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lSectorSize)
             iHeaderLen = 12
             lSeek = iOffset + 12 - iHeaderLen
             If siCacheFile.Length < lSeek + 65536 Then
@@ -542,13 +542,13 @@ Partial Public Class frmMain
                 For i = 0 To iLastBlock
                     If i > 0 Then
                         iSizeChange = SmallIndex(i) * gCacheHeader.lMiniBlockSize
-                        iBlockNum = Int(iSizeChange / gCacheHeader.lThumbSize)
+                        iBlockNum = Int(iSizeChange / gCacheHeader.lSectorSize)
                         If iBlockNum < 0 OrElse iBlockNum > UBound(ImageIndex) Then
                             ShowCacheError()
                             Return Nothing
                         End If
                         iBlock = ImageIndex(iBlockNum)
-                        iOffset = (gCacheHeader.lThumbSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lThumbSize)
+                        iOffset = (gCacheHeader.lSectorSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lSectorSize)
                     Else
                         ' Only the first mini block carries the 28-byte entry header, so its
                         ' payload starts 28 bytes in.
@@ -590,13 +590,13 @@ Partial Public Class frmMain
                 For i = 0 To iLastBlock
                     If i > 0 Then
                         iSizeChange = SmallIndex(i) * gCacheHeader.lMiniBlockSize
-                        iBlockNum = Int(iSizeChange / gCacheHeader.lThumbSize)
+                        iBlockNum = Int(iSizeChange / gCacheHeader.lSectorSize)
                         If iBlockNum < 0 OrElse iBlockNum > UBound(ImageIndex) Then
                             ShowCacheError()
                             Return Nothing
                         End If
                         iBlock = ImageIndex(iBlockNum)
-                        iOffset = (gCacheHeader.lThumbSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lThumbSize)
+                        iOffset = (gCacheHeader.lSectorSize * iBlock) + 512 + iSizeChange - (iBlockNum * gCacheHeader.lSectorSize)
                     Else
                         iOffset = iOffset + 12
                     End If
@@ -620,8 +620,8 @@ Partial Public Class frmMain
 
                     Return Nothing
                 End Try
-                ReDim BMPInfo(gJPGHeader.AllData.Length - 1)
-                Array.Copy(gJPGHeader.AllData, BMPInfo, gJPGHeader.AllData.Length)
+                ReDim g_ImageBytes(gJPGHeader.AllData.Length - 1)
+                Array.Copy(gJPGHeader.AllData, g_ImageBytes, gJPGHeader.AllData.Length)
                 ReDim gJPGHeader.AllData(0)
                 If thisImage Is Nothing Then
                     ShowCacheError()

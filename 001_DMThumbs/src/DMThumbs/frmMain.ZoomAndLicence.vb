@@ -7,6 +7,11 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Dim zoomValue As Double
+    ''' <summary>
+    ''' True while the last update found the image larger than the panel and left picThumb in
+    ''' AutoSize mode. False once it was reset to fill the panel. The first oversized update after
+    ''' False centres the view.
+    ''' </summary>
     Dim scrollbarsNeeded As Boolean
     Dim licenseCheckActive As Boolean
 
@@ -297,10 +302,10 @@ Partial Public Class frmMain
             zoomValue += 0.25
         End If
 
-        HorizontalZoom()
+        SetZoomButtons()
 
         'fire the prog event to show the prog bar
-        Call ProgressBar1()
+        Call PictureTransformPan()
 
     End Sub
 
@@ -312,10 +317,10 @@ Partial Public Class frmMain
             zoomValue -= 0.25
         End If
 
-        HorizontalZoom()
+        SetZoomButtons()
 
         'fire the prog event to show the prog bar
-        Call ProgressBar1()
+        Call PictureTransformPan()
 
     End Sub
 
@@ -343,7 +348,7 @@ Partial Public Class frmMain
             'dispose of width and height
             Call ResetWandH()
 
-            If OpenedFile And (ThumbType = CacheFileType.VistaIndex) Then
+            If p_IsCacheFile And (ThumbType = CacheFileType.VistaIndex) Then
 
                 ThumbFile = OpenFilePath.Replace("idx", "32")
 
@@ -414,8 +419,8 @@ Partial Public Class frmMain
                             zoomValue = 1
 
                             'resize the zoom thumb and set the allign
-                            Call HorizontalZoom()
-                            Call CreateXAndYIsolation()
+                            Call SetZoomButtons()
+                            Call ValidateFunctionButtons()
 
                             'setup the results
                             If lblResults.Text <> DecodeString("") Then
@@ -433,10 +438,10 @@ Partial Public Class frmMain
                             fsThumbCache.Close()
 
                             'the pic thumb
-                            szTmp = GetNextFreeFileName(0, True)
+                            szTmp = ReadCacheFileName(0, True)
 
                             'add it if we are exporting
-                            If ExportData Then
+                            If ReportStoreAvailable Then
 
                                 'add it if it is present ...
                                 SDBObj.EntryType = SdbEntryType.Vista
@@ -493,7 +498,7 @@ Partial Public Class frmMain
                 'close the file
                 fsThumbCache.Close()
 
-            ElseIf OpenedFile Then
+            ElseIf p_IsCacheFile Then
                 'get the image data
                 PreviewImage = ReturnImage("", SdbIndex(SelectedEntry).DataOffset, _
                     SdbIndex(SelectedEntry).DataSize, FSVista)
@@ -520,8 +525,8 @@ Partial Public Class frmMain
                 zoomValue = 1
 
                 'resize the zoom thumb and set the allign
-                Call HorizontalZoom()
-                Call CreateXAndYIsolation()
+                Call SetZoomButtons()
+                Call ValidateFunctionButtons()
 
                 'setup the results
                 If lblResults.Text <> DecodeString("") Then
@@ -534,7 +539,7 @@ Partial Public Class frmMain
                 lstResults.Items.Add(DecodeString("") & Hex(SdbIndex(SelectedEntry).HeaderChecksum))
 
                 'the pic thumb
-                szTmp = GetNextFreeFileName(0, True)
+                szTmp = ReadCacheFileName(0, True)
 
             End If
 

@@ -3,12 +3,12 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
 
-    Private Sub frmMainImages()
-        ' Without a source there is nothing to scale, so frmClear and ThumbDraw run and no bitmap
+    Private Sub DrawZoomedBitmap()
+        ' Without a source there is nothing to scale, so SetZoomButtons and ValidateFunctionButtons run and no bitmap
         ' is made.
         If biThumb.gSourceImg Is Nothing Then
-            frmClear()
-            ThumbDraw()
+            SetZoomButtons()
+            ValidateFunctionButtons()
             Exit Sub
         End If
 
@@ -128,8 +128,8 @@ Partial Public Class frmMain
             vs1.Maximum = picThumb.Image.Height
             vs1.LargeChange = picPanel.Height - 18
             hs1.LargeChange = picPanel.Width - 18
-            If blLastZoom <> True Then
-                blLastZoom = True
+            If scrollbarsNeeded <> True Then
+                scrollbarsNeeded = True
                 picThumb.SizeMode = PictureBoxSizeMode.AutoSize
                 hs1.Value = 0
                 vs1.Value = 0
@@ -198,8 +198,8 @@ Partial Public Class frmMain
             picBlock.Visible = False
             hs1.Maximum = picThumb.Image.Width
             hs1.LargeChange = picPanel.Width
-            If blLastZoom <> True Then
-                blLastZoom = True
+            If scrollbarsNeeded <> True Then
+                scrollbarsNeeded = True
                 hs1.Value = 0
                 picThumb.SizeMode = PictureBoxSizeMode.AutoSize
                 ' Centres vertically in the area above hs1. A 300-pixel image in a 418-pixel panel
@@ -249,8 +249,8 @@ Partial Public Class frmMain
             picBlock.Visible = False
             vs1.Maximum = picThumb.Image.Height
             vs1.LargeChange = picPanel.Height
-            If blLastZoom <> True Then
-                blLastZoom = True
+            If scrollbarsNeeded <> True Then
+                scrollbarsNeeded = True
                 vs1.Value = 0
                 picThumb.SizeMode = PictureBoxSizeMode.AutoSize
                 locY = picPanel.Width - 18 - picThumb.Image.Width
@@ -295,8 +295,8 @@ Partial Public Class frmMain
         Else
             ' Runs only on the first update after the image stops overflowing. Later calls that
             ' still fit change nothing.
-            If blLastZoom = True Then
-                blLastZoom = False
+            If scrollbarsNeeded = True Then
+                scrollbarsNeeded = False
                 picThumb.Width = picPanel.Width
                 picThumb.Height = picPanel.Height
                 picThumb.Left = 0
