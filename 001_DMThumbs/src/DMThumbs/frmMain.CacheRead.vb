@@ -339,21 +339,21 @@ Partial Public Class frmMain
                 If gFileReport.LibSourceFileName <> "" Then
                     If Not (btnCreateReport.Enabled) Then
                         Dim bTemp As Boolean
-                        Dim cdb As New clsDatabase
+                        Dim store As New clsDatabase
                         Dim sTestPath As String
                         Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
 
                         sTestPath = GetReversedStoreKey()
                         sTestPath = ReverseString(sTestPath)
 
-                        bTemp = cdb.bOpenMDBconnect(sTestPath)
+                        bTemp = store.bOpenMDBconnect(sTestPath)
                         If bTemp Then
-                            bTemp = cdb.FindThumbInReport(Hex(_SizeCacheEntries(iRowCtr).Hash), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
+                            bTemp = store.FindThumbInReport(Hex(_SizeCacheEntries(iRowCtr).Hash), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
                             If bTemp Then
                                 lvi.ForeColor = Color.Red
                             End If
                         End If
-                        cdb.CloseMDBFile()
+                        store.CloseMDBFile()
                     End If
                 End If
                 Img.Dispose()
@@ -427,21 +427,21 @@ Partial Public Class frmMain
                         If gFileReport.LibSourceFileName <> "" Then
                             If Not (btnCreateReport.Enabled) Then
                                 Dim bTemp As Boolean
-                                Dim cdb As New clsDatabase
+                                Dim store As New clsDatabase
                                 Dim sTestPath As String
                                 Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
 
                                 sTestPath = GetReversedStoreKey()
                                 sTestPath = ReverseString(sTestPath)
 
-                                bTemp = cdb.bOpenMDBconnect(sTestPath)
+                                bTemp = store.bOpenMDBconnect(sTestPath)
                                 If bTemp Then
-                                    bTemp = cdb.FindThumbInReport(CStr(iRowCtr), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
+                                    bTemp = store.FindThumbInReport(CStr(iRowCtr), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
                                     If bTemp Then
                                         lvi.ForeColor = Color.Red
                                     End If
                                 End If
-                                cdb.CloseMDBFile()
+                                store.CloseMDBFile()
                             End If
                         End If
                         Img.Dispose()

@@ -217,14 +217,14 @@ Namespace DMThumbs
 
                             'Try to reinsert the qpw file here - part of the retrieval process as well
                             If AppGlobals.SearchFreespace = True Then
-                                Dim EF As Integer = 0
+                                Dim unnamedCount As Integer = 0
                                 Dim ArrayObj() As String
                                 ReDim ArrayObj(0)
 
                                 For ex As Integer = 0 To DBFilename.Length - 1
                                     If DBFilename(ex) = Nothing Then
-                                        EF = EF + 1
-                                        If EF > 1 Then
+                                        unnamedCount = unnamedCount + 1
+                                        If unnamedCount > 1 Then
                                             ReDim Preserve ArrayObj(ArrayObj.Length)
                                             ArrayObj(ArrayObj.Length - 1) = objArray(ex)
 
@@ -234,7 +234,7 @@ Namespace DMThumbs
                                     End If
                                 Next
 
-                                If EF > 0 Then
+                                If unnamedCount > 0 Then
                                     DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                     DialogWithProgressBar2.gspb.Value = 0
 
@@ -612,14 +612,14 @@ Namespace DMThumbs
 
                                     'Try to reinsert the qpw file here - part of the retrieval process as well
                                     If AppGlobals.SearchFreespace = True Then
-                                        Dim EF As Integer = 0
+                                        Dim unnamedCount As Integer = 0
                                         Dim ArrayObj() As String
                                         ReDim ArrayObj(0)
 
                                         For ex As Integer = 0 To DBFilename.Length - 1
                                             If DBFilename(ex) = Nothing Then
-                                                EF = EF + 1
-                                                If EF > 1 Then
+                                                unnamedCount = unnamedCount + 1
+                                                If unnamedCount > 1 Then
                                                     ReDim Preserve ArrayObj(ArrayObj.Length)
                                                     ArrayObj(ArrayObj.Length - 1) = objArray(ex)
 
@@ -629,7 +629,7 @@ Namespace DMThumbs
                                             End If
                                         Next
 
-                                        If EF > 0 Then
+                                        If unnamedCount > 0 Then
                                             DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                             DialogWithProgressBar2.gspb.Value = 0
 
@@ -1014,14 +1014,14 @@ Namespace DMThumbs
 
                                 'Try to reinsert the qpw file here - part of the retrieval process as well
                                 If AppGlobals.SearchFreespace = True Then
-                                    Dim EF As Integer = 0
+                                    Dim unnamedCount As Integer = 0
                                     Dim ArrayObj() As String
                                     ReDim ArrayObj(0)
 
                                     For ex As Integer = 0 To DBFilename.Length - 1
                                         If DBFilename(ex) = Nothing Then
-                                            EF = EF + 1
-                                            If EF > 1 Then
+                                            unnamedCount = unnamedCount + 1
+                                            If unnamedCount > 1 Then
                                                 ReDim Preserve ArrayObj(ArrayObj.Length)
                                                 ArrayObj(ArrayObj.Length - 1) = objArray(ex)
 
@@ -1031,7 +1031,7 @@ Namespace DMThumbs
                                         End If
                                     Next
 
-                                    If EF > 0 Then
+                                    If unnamedCount > 0 Then
                                         DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("")
                                         DialogWithProgressBar2.gspb.Value = 0
 

@@ -22,13 +22,13 @@ Partial Public Class frmMain
         Dim varRes As Boolean
         Dim report As frmProgress
         Dim dbFile As String
-        Dim ANS As String = ""
+        Dim targetFolder As String = ""
         Dim strPicName As String
         With folderB
             .RootFolder = System.Environment.SpecialFolder.MyDocuments
             .Description = AppCore.DecodeStr("!4<65GOI7I?>NVBLJCES]ISWa[P^WMONQWUlX\`Zi")
             If .ShowDialog = Windows.Forms.DialogResult.OK Then
-                ANS = .SelectedPath
+                targetFolder = .SelectedPath
             Else
                 Exit Sub
             End If
@@ -37,7 +37,7 @@ Partial Public Class frmMain
         report = New frmProgress
         strPicName = ""
         strPicName = AppCore.WorkingDir & AppCore.DecodeStr("o-""0)z! #)'""PPSVQ-,")
-        dbFile = ANS & AppCore.DecodeStr("o-""0)z! #)'""PPSVQ-,")
+        dbFile = targetFolder & AppCore.DecodeStr("o-""0)z! #)'""PPSVQ-,")
         With report
             .GeneralUse = True
             .StartPosition = FormStartPosition.CenterScreen
@@ -65,7 +65,7 @@ Partial Public Class frmMain
                 End If
             End If
             strPicName = AppCore.WorkingDir & AppCore.DecodeStr("n,!/(y z""(&!PTVO+*")
-            dbFile = ANS & AppCore.DecodeStr("n,!/(y z""(&!PTVO+*")
+            dbFile = targetFolder & AppCore.DecodeStr("n,!/(y z""(&!PTVO+*")
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
@@ -86,7 +86,7 @@ Partial Public Class frmMain
                 End If
             End If
             strPicName = AppCore.WorkingDir & AppCore.DecodeStr("m+ .'xzy!'% VTM)(")
-            dbFile = ANS & AppCore.DecodeStr("m+ .'xzy!'% VTM)(")
+            dbFile = targetFolder & AppCore.DecodeStr("m+ .'xzy!'% VTM)(")
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
@@ -107,7 +107,7 @@ Partial Public Class frmMain
                 End If
             End If
             strPicName = AppCore.WorkingDir & AppCore.DecodeStr("m+ .'xzy!'% PPM)(")
-            dbFile = ANS & AppCore.DecodeStr("m+ .'xzy!'% PPM)(")
+            dbFile = targetFolder & AppCore.DecodeStr("m+ .'xzy!'% PPM)(")
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("[-/9*0*?9.<5+-,/53.^^[76")
                 .Refresh()
@@ -128,7 +128,7 @@ Partial Public Class frmMain
                 End If
             End If
             strPicName = AppCore.WorkingDir & AppCore.DecodeStr("")
-            dbFile = ANS & AppCore.DecodeStr("")
+            dbFile = targetFolder & AppCore.DecodeStr("")
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
@@ -149,7 +149,7 @@ Partial Public Class frmMain
                 End If
             End If
             strPicName = My.Computer.FileSystem.SpecialDirectories.ProgramFiles.Substring(0, 1) & AppCore.DecodeStr("")
-            dbFile = ANS & AppCore.DecodeStr("h)w""t%.+Bzzy")
+            dbFile = targetFolder & AppCore.DecodeStr("h)w""t%.+Bzzy")
             If My.Computer.FileSystem.FileExists(strPicName) Then
                 .printLabel.Text = AppCore.DecodeStr("")
                 .Refresh()
@@ -575,21 +575,21 @@ Partial Public Class frmMain
             Return Nothing
         End If
         Dim bytes() As Byte
-        Dim IX As Integer
-        Dim ibl As Integer
+        Dim index As Integer
+        Dim inputLength As Integer
         If a_fillByte = True Then
-            ibl = strInput.Length
-            ReDim bytes(((2 * ibl) - 1))
-            For IX = 0 To bytes.Length - 1
-                If IX Mod 2 = 0 Then
-                    bytes(IX) = Asc(strInput.Substring((IX \ 2), 1))
+            inputLength = strInput.Length
+            ReDim bytes(((2 * inputLength) - 1))
+            For index = 0 To bytes.Length - 1
+                If index Mod 2 = 0 Then
+                    bytes(index) = Asc(strInput.Substring((index \ 2), 1))
                 End If
             Next
         Else
-            ibl = strInput.Length
-            ReDim bytes(ibl - 1)
-            For IX = 0 To bytes.Length - 1
-                bytes(IX) = Asc(strInput.Substring(IX, 1))
+            inputLength = strInput.Length
+            ReDim bytes(inputLength - 1)
+            For index = 0 To bytes.Length - 1
+                bytes(index) = Asc(strInput.Substring(index, 1))
             Next
         End If
         Return bytes

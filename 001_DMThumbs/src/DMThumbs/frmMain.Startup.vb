@@ -172,7 +172,7 @@ Partial Public Class frmMain
     Private Sub LoadReportsInBackground()
         ' Purpose: Background thread that may import thumbnails from an earlier database and then loads the list of reports
 
-        Dim asr() As ReportStore.ReportListItem
+        Dim reportList() As ReportStore.ReportListItem
         Dim lngReportNewKey As Integer
         Dim LastPageNo As Integer
         Dim prr As Boolean
@@ -212,7 +212,7 @@ Partial Public Class frmMain
                     checkImport = True
                 End If
 
-                Dim ghi As Boolean = False
+                Dim earlierStoreFound As Boolean = False
                 Dim pgHistDbName As String = ""
                 Dim root As String = AppGlobals.AppDataFolder.Substring(0, AppGlobals.AppDataFolder.Length - 1)
                 Dim tempFileName_DBTransit As String
@@ -221,20 +221,20 @@ Partial Public Class frmMain
                 tempFileName_DBTransit = root & AppGlobals.DecodeText("")
 
                 If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
-                    ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                    earlierStoreFound = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                 Else
                     tempFileName_DBTransit = root & AppGlobals.DecodeText("")
                     If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
-                        ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                        earlierStoreFound = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                     Else
                         tempFileName_DBTransit = root & AppGlobals.DecodeText("")
                         If My.Computer.FileSystem.FileExists(tempFileName_DBTransit) Then
-                            ghi = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
+                            earlierStoreFound = True : pgHistDbName = tempFileName_DBTransit.Substring(0, tempFileName_DBTransit.Length - 13)
                         End If
                     End If
                 End If
 
-                If ghi = True And checkImport = True Then
+                If earlierStoreFound = True And checkImport = True Then
 
                     Dim dbTemp As New ReportStore
                     ' Retrieve the current user's documents folder path and store in variable
@@ -338,32 +338,30 @@ Partial Public Class frmMain
                                                     Dim arrThumbKeyHost(0) As Integer
                                                     prr = dbTemp.GetReportThumbIds(oldKey, arrThumbKeyHost)
                                                     If prr = True Then
-                                                        Dim xrf As New ReportStore.ReportThumb
-                                                        Dim tk As String
+                                                        Dim reportThumb As New ReportStore.ReportThumb
                                                         Dim tempFilePath As String
                                                         Dim tempCopyToPath As String
 
                                                         For lastRecordNo = 0 To arrThumbKeyHost.Length - 1
-                                                            ClearThumbInfo(xrf)
+                                                            ClearThumbInfo(reportThumb)
                                                             If arrThumbKeyHost(lastRecordNo) > 0 Then
-                                                                tk = ""
-                                                                prr = dbTemp.GetReportThumb(arrThumbKeyHost(lastRecordNo), rp.ThumbsInStore, True, xrf)
+                                                                prr = dbTemp.GetReportThumb(arrThumbKeyHost(lastRecordNo), rp.ThumbsInStore, True, reportThumb)
 
                                                                 If prr = True Then
                                                                     Dim performIfFileThumbsCopy As Boolean = False
                                                                     tempFilePath = ""
                                                                     tempCopyToPath = ""
-                                                                    If rp.ThumbsInStore = False AndAlso xrf.ImageFileName <> "" Then
-                                                                        tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & xrf.ImageFileName
+                                                                    If rp.ThumbsInStore = False AndAlso reportThumb.ImageFileName <> "" Then
+                                                                        tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & reportThumb.ImageFileName
                                                                         If My.Computer.FileSystem.FileExists(tempFilePath) = True Then
                                                                             performIfFileThumbsCopy = True
                                                                         End If
                                                                     End If
-                                                                    xrf.OwnerReportId = rp.Id
+                                                                    reportThumb.OwnerReportId = rp.Id
                                                                     ' Save the retrieved thumbnail in the new database
-                                                                    prr = hi1.AddThumbToReport(xrf, rp)
+                                                                    prr = hi1.AddThumbToReport(reportThumb, rp)
                                                                     If performIfFileThumbsCopy = True Then
-                                                                        tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & xrf.ImageFileName
+                                                                        tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & reportThumb.ImageFileName
                                                                         If My.Computer.FileSystem.DirectoryExists(AppGlobals.AppDataFolder & "\Thumbs") = False Then
                                                                             My.Computer.FileSystem.CreateDirectory(AppGlobals.AppDataFolder & "\Thumbs")
                                                                             My.Application.DoEvents()
@@ -467,7 +465,7 @@ Partial Public Class frmMain
                     AppGlobals.ShowGenericError()
                 End If
             Else
-                prr = hi1.GetReportList(asr)
+                prr = hi1.GetReportList(reportList)
                 If prr = False Then
                     ReportStoreAvailable = False
                     ClearReportsTab()
@@ -476,12 +474,12 @@ Partial Public Class frmMain
                     Else
                         AppGlobals.ShowGenericError()
                     End If
-                ElseIf asr IsNot Nothing AndAlso asr.Length <> 0 Then
+                ElseIf reportList IsNot Nothing AndAlso reportList.Length <> 0 Then
                     If Me.lvwReports.InvokeRequired Then
                         Dim updater As New ReportsCallback(AddressOf AddReportsToList)
-                        Me.lvwReports.Invoke(updater, New Object() {asr})
+                        Me.lvwReports.Invoke(updater, New Object() {reportList})
                     Else
-                        AddReportsToList(asr)
+                        AddReportsToList(reportList)
                     End If
                 End If
             End If
@@ -500,8 +498,8 @@ Partial Public Class frmMain
         hi1 = Nothing
 
         If Me.lvwReports.InvokeRequired Then
-            Dim e1 As New VoidCallback(AddressOf UpdateReportButtons)
-            Me.lvwReports.Invoke(e1)
+            Dim updateButtons As New VoidCallback(AddressOf UpdateReportButtons)
+            Me.lvwReports.Invoke(updateButtons)
         Else
             UpdateReportButtons()
         End If

@@ -44,7 +44,7 @@ Partial Public Class frmMain
         Dim m_Buffer() As Byte
 
         Dim j As Integer
-        Dim jx As Integer
+        Dim byteIndex As Integer
         Dim pCount As Integer
 
         Dim BuffSize As Integer
@@ -290,9 +290,9 @@ Partial Public Class frmMain
                     System.Array.Copy(bytThumb, bytMVIData, bytThumb.Length)
                     For j = info.Height - 1 To 0 Step -1
                         OBni = info.Height - 1 - j
-                        For jx = 0 To info.Width * 3 - 1
-                            bytThumb(OBni * w4 + jx) = bytMVIData(j * w4 + jx)
-                        Next jx
+                        For byteIndex = 0 To info.Width * 3 - 1
+                            bytThumb(OBni * w4 + byteIndex) = bytMVIData(j * w4 + byteIndex)
+                        Next byteIndex
                     Next
                 End If
 

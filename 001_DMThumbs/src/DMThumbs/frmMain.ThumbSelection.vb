@@ -729,16 +729,16 @@ Partial Public Class frmMain
 
         ' adjust image in box according to the zoom level and the preset pan left, top values
         Dim gr As Graphics
-        Dim imy As Integer
+        Dim imY As Integer
         Dim imX As Integer = CInt(g_Image.Width * zoomValue)
-        imy = CInt(g_Image.Height * zoomValue)
+        imY = CInt(g_Image.Height * zoomValue)
         If imX = picPanel.Width Then
             imX = picPanel.Width - 1
         End If
-        If imy = picPanel.Height Then
-            imy = picPanel.Height - 1
+        If imY = picPanel.Height Then
+            imY = picPanel.Height - 1
         End If
-        Dim bm As New Bitmap(imX, imy)
+        Dim bm As New Bitmap(imX, imY)
         gr = Graphics.FromImage(bm)
         gr.DrawImage(g_Image, 0, 0, bm.Width, bm.Height)
         gr.Dispose()
