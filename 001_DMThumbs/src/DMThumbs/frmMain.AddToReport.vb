@@ -78,15 +78,15 @@ Partial Public Class frmMain
 
         cleanFilename = True
 
-        Dim LoopTo As Integer
-        LoopTo = (PageNumber - 1) * 15
+        Dim pageStartIndex As Integer
+        pageStartIndex = (PageNumber - 1) * 15
 
         For Each li In lvwCacheThumbs.SelectedItems
             If li.ForeColor.Name = "WindowText" Or li.ForeColor = Color.Black Then
                 If cleanFilename Then
                     ok2add = DirInfo.AddFileToReport(selectedFile)
                 Else
-                    ok2add = funclist_getSelectedFile(LoopTo + li.Index, jj, thumbTMP)
+                    ok2add = funclist_getSelectedFile(pageStartIndex + li.Index, jj, thumbTMP)
                     If ok2add Then
                         ok2add = DirInfo.AddFileToReport(thumbTMP)
                     End If

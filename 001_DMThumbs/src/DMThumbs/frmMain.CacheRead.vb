@@ -279,8 +279,8 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Function RdCacheThumbInfo(ByVal atq As Integer) As Boolean
-        Dim ntThumbResultSq As Integer
+    Private Function RdCacheThumbInfo(ByVal pageNo As Integer) As Boolean
+        Dim ntSelectedIndex As Integer
         Dim iRowCtr As Integer
 
         If _SizeCacheEntries(0).Hash = 0 Then
@@ -290,12 +290,12 @@ Partial Public Class frmMain
         lvwCacheThumbs.LargeImageList = IL1
 
 
-        If atq > _MaxThumbsPageNumber Then atq = _MaxThumbsPageNumber
+        If pageNo > _MaxThumbsPageNumber Then pageNo = _MaxThumbsPageNumber
         Dim IndexFrom As Integer
         Dim IndexTo As Integer
-        IndexFrom = ((atq - 1) * ThumbsPerPage)
+        IndexFrom = ((pageNo - 1) * ThumbsPerPage)
         IndexTo = IndexFrom + ThumbsPerPage - 1
-        If atq = _MaxThumbsPageNumber Then
+        If pageNo = _MaxThumbsPageNumber Then
             If _nSizeCacheEntries Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + _nSizeCacheEntries Mod ThumbsPerPage - 1
         End If
 
@@ -341,14 +341,14 @@ Partial Public Class frmMain
                         Dim bTemp As Boolean
                         Dim store As New clsDatabase
                         Dim sTestPath As String
-                        Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
+                        Dim thumbLookup As clsDatabase.ThumbLookupResult = Nothing
 
                         sTestPath = GetReversedStoreKey()
                         sTestPath = ReverseString(sTestPath)
 
                         bTemp = store.bOpenMDBconnect(sTestPath)
                         If bTemp Then
-                            bTemp = store.FindThumbInReport(Hex(_SizeCacheEntries(iRowCtr).Hash), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
+                            bTemp = store.FindThumbInReport(Hex(_SizeCacheEntries(iRowCtr).Hash), 0, gFileReport.MatchReportId, nTempnum, False, thumbLookup)
                             If bTemp Then
                                 lvi.ForeColor = Color.Red
                             End If
@@ -370,29 +370,29 @@ Partial Public Class frmMain
             End If
         Next iRowCtr
         If LastSelectedIndex <> -1 Then
-            ntThumbResultSq = getCacheSelectedIndex()
-            If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
-                lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
+            ntSelectedIndex = getCacheSelectedIndex()
+            If (Not (ntSelectedIndex = -1) And ntSelectedIndex < lvwCacheThumbs.Items.Count) Then
+                lvwCacheThumbs.Items(ntSelectedIndex).Selected = True
                 lvwCacheThumbs.Select()
             End If
         End If
         Return True
     End Function
 
-    Private Function FillThumbsDbPage(ByVal atq As Integer) As Boolean
-        Dim ntThumbResultSq As Integer
+    Private Function FillThumbsDbPage(ByVal pageNo As Integer) As Boolean
+        Dim ntSelectedIndex As Integer
         Dim iRowCtr As Integer
 
         ClrThumbLV()
         lvwCacheThumbs.LargeImageList = IL1
 
 
-        If atq > m_CachePageCount Then atq = m_CachePageCount
+        If pageNo > m_CachePageCount Then pageNo = m_CachePageCount
         Dim IndexFrom As Integer
         Dim IndexTo As Integer
-        IndexFrom = ((atq - 1) * ThumbsPerPage)
+        IndexFrom = ((pageNo - 1) * ThumbsPerPage)
         IndexTo = IndexFrom + ThumbsPerPage - 1
-        If atq = m_CachePageCount Then
+        If pageNo = m_CachePageCount Then
             If ThumbsDbEntryCount Mod ThumbsPerPage <> 0 Then IndexTo = IndexFrom + ThumbsDbEntryCount Mod ThumbsPerPage - 1
         End If
 
@@ -403,7 +403,7 @@ Partial Public Class frmMain
         _ntNoThumb = 5
         For iRowCtr = IndexFrom To IndexTo
             If _AllThumbsDbRows(iRowCtr).DataSize > 0 Then
-                If Not (gRegistered) And (atq > 1 Or iRowCtr > _ntNoThumb) Then
+                If Not (gRegistered) And (pageNo > 1 Or iRowCtr > _ntNoThumb) Then
                     lvi = New ListViewItem
                     lvi.Text = _AllThumbsDbRows(iRowCtr).sNameInTag
                     lvi.ImageKey = DecodeText("rjkk")
@@ -429,14 +429,14 @@ Partial Public Class frmMain
                                 Dim bTemp As Boolean
                                 Dim store As New clsDatabase
                                 Dim sTestPath As String
-                                Dim tempArt As clsDatabase.ThumbLookupResult = Nothing
+                                Dim thumbLookup As clsDatabase.ThumbLookupResult = Nothing
 
                                 sTestPath = GetReversedStoreKey()
                                 sTestPath = ReverseString(sTestPath)
 
                                 bTemp = store.bOpenMDBconnect(sTestPath)
                                 If bTemp Then
-                                    bTemp = store.FindThumbInReport(CStr(iRowCtr), 0, gFileReport.MatchReportId, nTempnum, False, tempArt)
+                                    bTemp = store.FindThumbInReport(CStr(iRowCtr), 0, gFileReport.MatchReportId, nTempnum, False, thumbLookup)
                                     If bTemp Then
                                         lvi.ForeColor = Color.Red
                                     End If
@@ -459,14 +459,14 @@ Partial Public Class frmMain
                     _ntNoThumb = _ntNoThumb + 1
                 End If
             End If
-            If _StreamCacheFile.Length > 7340032 AndAlso (gRegistered Or Not (gRegistered) And atq = 1 And iRowCtr <= _ntNoThumb) Then
+            If _StreamCacheFile.Length > 7340032 AndAlso (gRegistered Or Not (gRegistered) And pageNo = 1 And iRowCtr <= _ntNoThumb) Then
                 lvwCacheThumbs.Refresh()
             End If
         Next iRowCtr
         If LastSelectedIndex <> -1 Then
-            ntThumbResultSq = getCacheSelectedIndex()
-            If (Not (ntThumbResultSq = -1) And ntThumbResultSq < lvwCacheThumbs.Items.Count) Then
-                lvwCacheThumbs.Items(ntThumbResultSq).Selected = True
+            ntSelectedIndex = getCacheSelectedIndex()
+            If (Not (ntSelectedIndex = -1) And ntSelectedIndex < lvwCacheThumbs.Items.Count) Then
+                lvwCacheThumbs.Items(ntSelectedIndex).Selected = True
                 lvwCacheThumbs.Select()
             End If
         End If

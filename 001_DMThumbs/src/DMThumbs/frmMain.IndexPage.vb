@@ -696,7 +696,7 @@ Partial Public Class frmMain
                         fsr.Close()
 
                         If CStr(lvwCacheThumbs.SelectedItems(0).Tag) = "NO" Then
-                            Dim picPic As String = ReadCacheFileName(0, True)
+                            Dim cacheFileName As String = ReadCacheFileName(0, True)
                         End If
                         Exit Sub
 
@@ -708,7 +708,7 @@ Partial Public Class frmMain
                 lstResults.Items.Add("Longitude: " & Hex(patDatabaseThumbs(gMainFormSelectedIndex).lHeaderChecksum))
 
                 If CStr(lvwCacheThumbs.SelectedItems(0).Tag) = "NO" Then
-                    Dim picPic As String = ReadCacheFileName(0, True)
+                    Dim cacheFileName As String = ReadCacheFileName(0, True)
                 End If
                 Exit Sub
             End If

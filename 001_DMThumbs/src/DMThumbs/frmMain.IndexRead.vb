@@ -242,15 +242,15 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Function FindEntryIndex(ByVal atv As Integer) As Integer
-        If atv = -1 Then Return -1
+    Private Function FindEntryIndex(ByVal thumbPos As Integer) As Integer
+        If thumbPos = -1 Then Return -1
         Dim retried As Boolean
         Dim index As Integer
         Dim upper As Integer = UBound(AppGlobals.DirectoryEntries)
 
         Do
             For index = 0 To upper
-                If Val(AppGlobals.DirectoryEntries(index).EntryName) = atv Then
+                If Val(AppGlobals.DirectoryEntries(index).EntryName) = thumbPos Then
                     Return index
                 End If
             Next
@@ -320,12 +320,12 @@ Partial Public Class frmMain
 
     End Sub
 
-    Public Function FindCatalogEntryIndex(ByVal atv As Integer) As Integer
+    Public Function FindCatalogEntryIndex(ByVal thumbPos As Integer) As Integer
         If AppGlobals.CatalogEntryCount = 0 Then Return -1
         Dim index As Integer
 
         For index = 0 To UBound(AppGlobals.CatalogEntries)
-            If Val(AppGlobals.CatalogEntries(index).ItemNumber) = atv Then
+            If Val(AppGlobals.CatalogEntries(index).ItemNumber) = thumbPos Then
                 Return index
             End If
         Next

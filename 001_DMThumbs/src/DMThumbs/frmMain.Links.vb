@@ -60,8 +60,8 @@ Partial Public Class frmMain
     Private Sub ShowCacheStats()
         ShowFileInfo()
     End Sub
-    Private Function FindIndex(ByVal atv As Integer) As Integer
-        Return FindEntryIndex(atv)
+    Private Function FindIndex(ByVal thumbPos As Integer) As Integer
+        Return FindEntryIndex(thumbPos)
     End Function
     Private Sub initCacheThumbs()
         ClrThumbLV()

@@ -45,12 +45,12 @@ Namespace DMThumbs
 
                     Dim Ayol As Boolean = False
 
-                    Dim mgr As ReportStore = New ReportStore
+                    Dim reportsDb As ReportStore = New ReportStore
                     Dim FilenameOnly As String
-                    Dim dbn As String = GetReversedStoreKey()
-                    dbn = ReverseString(dbn)
+                    Dim storeKey As String = GetReversedStoreKey()
+                    storeKey = ReverseString(storeKey)
 
-                    Ayol = mgr.OpenStore(dbn)
+                    Ayol = reportsDb.OpenStore(storeKey)
                     If Ayol = False Then
                         AppGlobals.ShowGenericError()
                         ClearReportsTab()
@@ -59,27 +59,27 @@ Namespace DMThumbs
                     End If
 
                     'GET THE 0 - TH RECORD FROM THE Generals table
-                    Dim structG As ReportStore.MappingHeader
-                    Ayol = mgr.FindMappingHeader(CurrentFileHash, 0, True, structG)
-                    Dim szmsg, szmsg1 As String
+                    Dim mapHeader As ReportStore.MappingHeader
+                    Ayol = reportsDb.FindMappingHeader(CurrentFileHash, 0, True, mapHeader)
+                    Dim szmsg, szTitle As String
                     Dim response As MsgBoxResult
-                    Dim Ans As AppGlobals.DialogOutcome
+                    Dim dialogAnswer As AppGlobals.DialogOutcome
 
                     If Ayol = True Then
                         '=============================================================
                         'Format the message for this action and show the user
-                        szmsg1 = AppGlobals.DecodeText("Quys/]r'(yy")
-                        szmsg = AppGlobals.DecodeText("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(structG.EntryCount) + AppGlobals.DecodeText(")oy%$wt(?") + vbCrLf + vbCrLf & _
+                        szTitle = AppGlobals.DecodeText("Quys/]r'(yy")
+                        szmsg = AppGlobals.DecodeText("#8:EN:>B<SA;NW>JQEBF\_GKLVdWL\]SSkR`Wo]Wjs") + CStr(mapHeader.EntryCount) + AppGlobals.DecodeText(")oy%$wt(?") + vbCrLf + vbCrLf & _
                                 AppGlobals.DecodeText("")
 
                         If AppGlobals.UseCustomDialogs = False Then
-                            response = MsgBox(szmsg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, szmsg1)   ' Define title.
+                            response = MsgBox(szmsg, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, szTitle)   ' Define title.
                             If response = MsgBoxResult.No Then    ' User chose No.
                                 Exit Sub
                             End If
                         Else
-                            Ans = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", szmsg1, szmsg, AppGlobals.DialogButtons.YesOrNo, AppGlobals.DialogIcon.Question)
-                            If Ans = AppGlobals.DialogOutcome.No Then
+                            dialogAnswer = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", szTitle, szmsg, AppGlobals.DialogButtons.YesOrNo, AppGlobals.DialogIcon.Question)
+                            If dialogAnswer = AppGlobals.DialogOutcome.No Then
                                 Exit Sub
                             End If
 
@@ -87,10 +87,10 @@ Namespace DMThumbs
                         '=============================================================
 
                         'Update the record
-                        Ayol = mgr.DeleteMappingHeader(structG.HeaderId)
+                        Ayol = reportsDb.DeleteMappingHeader(mapHeader.HeaderId)
                     End If
 
-                    mgr.CloseStore()
+                    reportsDb.CloseStore()
 
                     FilenameOnly = My.Computer.FileSystem.SpecialDirectories.ProgramFiles.Substring(0, 1) + AppGlobals.IndexedText(2, "")
                     MapDatabasePath = FilenameOnly + AppGlobals.DecodeText("")
@@ -142,7 +142,7 @@ Namespace DMThumbs
                             DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                             DialogWithProgressBar2.gspb.Value = 0
 
-                            Dim gfrm As SearchIndexReader = New SearchIndexReader
+                            Dim indexReader As SearchIndexReader = New SearchIndexReader
 
                             Dim objArray() As String   '  OF CLASS h
                             If FileKind = OpenFileKind.CacheIndex Then
@@ -187,17 +187,17 @@ Namespace DMThumbs
                             DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                             DialogWithProgressBar2.gspb.Value = 0
 
-                            gfrm.Open(DeskewImportedFromDBTable)
+                            indexReader.Open(DeskewImportedFromDBTable)
 
                             Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
-                            gfrm.GetData(TempFilename, DialogWithProgressBar2)
+                            indexReader.GetData(TempFilename, DialogWithProgressBar2)
                             If (DialogWithProgressBar2.CancelledOp = True) Then
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
 
                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                     Try
-                                        gfrm.Close()
+                                        indexReader.Close()
                                         My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                     Catch ex As Exception
 
@@ -241,14 +241,14 @@ Namespace DMThumbs
                                     TempFilename = New String(ArrayObj.Length - 1) {}
                                     Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                    gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
+                                    indexReader.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                     If (DialogWithProgressBar2.CancelledOp = True) Then
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
 
                                         Try
-                                            gfrm.Close()
+                                            indexReader.Close()
                                             My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                         Catch ex As Exception
 
@@ -273,7 +273,7 @@ Namespace DMThumbs
                                 End If
 
                             End If
-                            gfrm.Close()
+                            indexReader.Close()
 
                             'Now delete the temp working file so things work again the very next time
                             If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -308,15 +308,15 @@ Namespace DMThumbs
                             End If
 
                             'Open up the database for reading and writing
-                            dbn = GetReversedStoreKey()
-                            dbn = ReverseString(dbn)
-                            mgr = New ReportStore
+                            storeKey = GetReversedStoreKey()
+                            storeKey = ReverseString(storeKey)
+                            reportsDb = New ReportStore
 
-                            Ayol = mgr.OpenStore(dbn)
+                            Ayol = reportsDb.OpenStore(storeKey)
                             If Ayol = False Then
                                 'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
-                                    Ayol = mgr.CreateStore(dbn)
+                                If reportsDb.InternalError = ReportStore.StoreStatus.NoStore Then
+                                    Ayol = reportsDb.CreateStore(storeKey)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
                                         ClearReportsTab()
@@ -325,7 +325,7 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.Dispose()
                                         Exit Sub
                                     End If
-                                    Ayol = mgr.OpenStore(dbn)
+                                    Ayol = reportsDb.OpenStore(storeKey)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
                                         ClearReportsTab()
@@ -347,7 +347,7 @@ Namespace DMThumbs
                             '#########################################################################################
                             Dim glast As Integer
 
-                            glast = mgr.GetLastMappingHeaderId()
+                            glast = reportsDb.GetLastMappingHeaderId()
                             If glast < 0 Then
                                 AppGlobals.ShowGenericError()
                                 ClearReportsTab()
@@ -355,7 +355,7 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
                                 Try
-                                    mgr.CloseStore()
+                                    reportsDb.CloseStore()
                                 Catch ex As Exception
 
                                 End Try
@@ -363,12 +363,12 @@ Namespace DMThumbs
                             End If
                             glast += 1
 
-                            structG.MapDate = Now
-                            structG.MapOADate = structG.MapDate.ToOADate()
-                            structG.HeaderId = glast
-                            structG.EntryCount = indx       'write the number of documents processed as an item count.
-                            structG.CacheFileHash = CurrentFileHash
-                            Ayol = mgr.AddMappingHeader(structG)
+                            mapHeader.MapDate = Now
+                            mapHeader.MapOADate = mapHeader.MapDate.ToOADate()
+                            mapHeader.HeaderId = glast
+                            mapHeader.EntryCount = indx       'write the number of documents processed as an item count.
+                            mapHeader.CacheFileHash = CurrentFileHash
+                            Ayol = reportsDb.AddMappingHeader(mapHeader)
                             If Ayol = False Then
                                 AppGlobals.ShowGenericError()
                                 ClearReportsTab()
@@ -377,7 +377,7 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.Dispose()
 
                                 Try
-                                    mgr.CloseStore()
+                                    reportsDb.CloseStore()
                                 Catch ex As Exception
 
                                 End Try
@@ -385,11 +385,11 @@ Namespace DMThumbs
                             End If
 
                             If indx > 0 Then
-                                Dim gene As ReportStore.MappingRow
+                                Dim mapRow As ReportStore.MappingRow
 
-                                gene.ParentHeaderId = structG.HeaderId       'from the generals entry
+                                mapRow.ParentHeaderId = mapHeader.HeaderId       'from the generals entry
 
-                                glast = mgr.GetLastMappingRowId()
+                                glast = reportsDb.GetLastMappingRowId()
                                 If glast < 0 Then
                                     AppGlobals.ShowGenericError()
                                     ClearReportsTab()
@@ -397,7 +397,7 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
                                     Try
-                                        mgr.CloseStore()
+                                        reportsDb.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -415,26 +415,26 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.gspb.Value = eu
                                     DialogWithProgressBar2.BringToFront()
                                     glast += 1
-                                    gene.RowId = glast
-                                    gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
-                                    gene.EntryKey = StorageArray2(eu).EntryKey
+                                    mapRow.RowId = glast
+                                    mapRow.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                    mapRow.EntryKey = StorageArray2(eu).EntryKey
 
-                                    Ayol = mgr.AddMappingRow(gene)
+                                    Ayol = reportsDb.AddMappingRow(mapRow)
                                 Next
 
                                 '====================================================================
                                 'Now Read the items back
-                                Dim Bookrec As ReportStore.ReportHeader
+                                Dim fileReport As ReportStore.ReportHeader
 
-                                ClearReportInfo(Bookrec)
-                                Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
+                                ClearReportInfo(fileReport)
+                                Ayol = reportsDb.FindReport(CurrentFileHash, 0, True, fileReport)
 
                                 If Ayol = True Then
-                                    Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
-                                    If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
+                                    Ayol = reportsDb.ApplyFileMappings(fileReport, mapHeader.HeaderId, StorageArray2)
+                                    If AppGlobals.ActiveReport.Id = fileReport.Id Then     'searching for the procedure.ini book type code.
 
                                         dgv1.Rows.Clear()
-                                        Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
+                                        Ayol = reportsDb.FillReportGrid(fileReport.Id, False, dgv1)
 
                                     End If
                                 End If
@@ -445,14 +445,14 @@ Namespace DMThumbs
                             DialogWithProgressBar2.Close()
                             DialogWithProgressBar2.Dispose()
 
-                            Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                            Dim resultMessage As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
                             If AppGlobals.UseCustomDialogs = False Then
-                                MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
+                                MsgBox(resultMessage, MsgBoxStyle.Information, "DM Thumbs")
                             Else
-                                Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
+                                Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), resultMessage, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                             End If
 
-                            mgr.CloseStore()
+                            reportsDb.CloseStore()
 
                             If lvwCacheThumbs.SelectedItems.Count > 0 Then
                                 'clear the selected items list
@@ -537,7 +537,7 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                                     DialogWithProgressBar2.gspb.Value = 0
 
-                                    Dim gfrm As SearchIndexReader = New SearchIndexReader
+                                    Dim indexReader As SearchIndexReader = New SearchIndexReader
 
                                     Dim objArray() As String   '  OF CLASS h
                                     If FileKind = OpenFileKind.CacheIndex Then
@@ -582,17 +582,17 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                                     DialogWithProgressBar2.gspb.Value = 0
 
-                                    gfrm.Open(DeskewImportedFromDBTable)
+                                    indexReader.Open(DeskewImportedFromDBTable)
 
                                     Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
-                                    gfrm.GetData(TempFilename, DialogWithProgressBar2)
+                                    indexReader.GetData(TempFilename, DialogWithProgressBar2)
                                     If (DialogWithProgressBar2.CancelledOp = True) Then
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
 
                                         If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                             Try
-                                                gfrm.Close()
+                                                indexReader.Close()
                                                 My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                             Catch ex As Exception
 
@@ -636,7 +636,7 @@ Namespace DMThumbs
                                             TempFilename = New String(ArrayObj.Length - 1) {}
                                             Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                            gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
+                                            indexReader.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                             If (DialogWithProgressBar2.CancelledOp = True) Then
                                                 DialogWithProgressBar2.Close()
@@ -644,7 +644,7 @@ Namespace DMThumbs
 
                                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                                     Try
-                                                        gfrm.Close()
+                                                        indexReader.Close()
                                                         My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                                     Catch ex As Exception
 
@@ -670,7 +670,7 @@ Namespace DMThumbs
                                         End If
 
                                     End If
-                                    gfrm.Close()
+                                    indexReader.Close()
 
                                     'Now delete the temp working file so things work again the very next time
                                     If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -705,15 +705,15 @@ Namespace DMThumbs
                                     End If
 
                                     'Open up the database for reading and writing
-                                    dbn = GetReversedStoreKey()
-                                    dbn = ReverseString(dbn)
-                                    mgr = New ReportStore
+                                    storeKey = GetReversedStoreKey()
+                                    storeKey = ReverseString(storeKey)
+                                    reportsDb = New ReportStore
 
-                                    Ayol = mgr.OpenStore(dbn)
+                                    Ayol = reportsDb.OpenStore(storeKey)
                                     If Ayol = False Then
                                         'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                        If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
-                                            Ayol = mgr.CreateStore(dbn)
+                                        If reportsDb.InternalError = ReportStore.StoreStatus.NoStore Then
+                                            Ayol = reportsDb.CreateStore(storeKey)
                                             If Ayol = False Then
                                                 AppGlobals.ShowGenericError()
                                                 ClearReportsTab()
@@ -722,7 +722,7 @@ Namespace DMThumbs
                                                 DialogWithProgressBar2.Dispose()
                                                 Exit Sub
                                             End If
-                                            Ayol = mgr.OpenStore(dbn)
+                                            Ayol = reportsDb.OpenStore(storeKey)
                                             If Ayol = False Then
                                                 AppGlobals.ShowGenericError()
                                                 ClearReportsTab()
@@ -744,7 +744,7 @@ Namespace DMThumbs
                                     '#########################################################################################
                                     Dim glast As Integer
 
-                                    glast = mgr.GetLastMappingHeaderId()
+                                    glast = reportsDb.GetLastMappingHeaderId()
                                     If glast < 0 Then
                                         AppGlobals.ShowGenericError()
                                         ClearReportsTab()
@@ -752,7 +752,7 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Try
-                                            mgr.CloseStore()
+                                            reportsDb.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -760,12 +760,12 @@ Namespace DMThumbs
                                     End If
                                     glast += 1
 
-                                    structG.MapDate = Now
-                                    structG.MapOADate = structG.MapDate.ToOADate()
-                                    structG.HeaderId = glast
-                                    structG.EntryCount = indx       'write the number of documents processed as an item count.
-                                    structG.CacheFileHash = CurrentFileHash
-                                    Ayol = mgr.AddMappingHeader(structG)
+                                    mapHeader.MapDate = Now
+                                    mapHeader.MapOADate = mapHeader.MapDate.ToOADate()
+                                    mapHeader.HeaderId = glast
+                                    mapHeader.EntryCount = indx       'write the number of documents processed as an item count.
+                                    mapHeader.CacheFileHash = CurrentFileHash
+                                    Ayol = reportsDb.AddMappingHeader(mapHeader)
                                     If Ayol = False Then
                                         AppGlobals.ShowGenericError()
                                         ClearReportsTab()
@@ -774,7 +774,7 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.Dispose()
 
                                         Try
-                                            mgr.CloseStore()
+                                            reportsDb.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -782,11 +782,11 @@ Namespace DMThumbs
                                     End If
 
                                     If indx > 0 Then
-                                        Dim gene As ReportStore.MappingRow
+                                        Dim mapRow As ReportStore.MappingRow
 
-                                        gene.ParentHeaderId = structG.HeaderId       'from the generals entry
+                                        mapRow.ParentHeaderId = mapHeader.HeaderId       'from the generals entry
 
-                                        glast = mgr.GetLastMappingRowId()
+                                        glast = reportsDb.GetLastMappingRowId()
                                         If glast < 0 Then
                                             AppGlobals.ShowGenericError()
                                             ClearReportsTab()
@@ -794,7 +794,7 @@ Namespace DMThumbs
                                             DialogWithProgressBar2.Close()
                                             DialogWithProgressBar2.Dispose()
                                             Try
-                                                mgr.CloseStore()
+                                                reportsDb.CloseStore()
                                             Catch ex As Exception
 
                                             End Try
@@ -812,26 +812,26 @@ Namespace DMThumbs
                                             DialogWithProgressBar2.gspb.Value = eu
                                             DialogWithProgressBar2.BringToFront()
                                             glast += 1
-                                            gene.RowId = glast
-                                            gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
-                                            gene.EntryKey = StorageArray2(eu).EntryKey
+                                            mapRow.RowId = glast
+                                            mapRow.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                            mapRow.EntryKey = StorageArray2(eu).EntryKey
 
-                                            Ayol = mgr.AddMappingRow(gene)
+                                            Ayol = reportsDb.AddMappingRow(mapRow)
                                         Next
 
                                         '====================================================================
                                         'Now Read the items back
-                                        Dim Bookrec As ReportStore.ReportHeader
+                                        Dim fileReport As ReportStore.ReportHeader
 
-                                        ClearReportInfo(Bookrec)
-                                        Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
+                                        ClearReportInfo(fileReport)
+                                        Ayol = reportsDb.FindReport(CurrentFileHash, 0, True, fileReport)
 
                                         If Ayol = True Then
-                                            Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
-                                            If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
+                                            Ayol = reportsDb.ApplyFileMappings(fileReport, mapHeader.HeaderId, StorageArray2)
+                                            If AppGlobals.ActiveReport.Id = fileReport.Id Then     'searching for the procedure.ini book type code.
 
                                                 dgv1.Rows.Clear()
-                                                Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
+                                                Ayol = reportsDb.FillReportGrid(fileReport.Id, False, dgv1)
 
                                             End If
                                         End If
@@ -842,14 +842,14 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
 
-                                    Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                                    Dim resultMessage As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
                                     If AppGlobals.UseCustomDialogs = False Then
-                                        MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
+                                        MsgBox(resultMessage, MsgBoxStyle.Information, "DM Thumbs")
                                     Else
-                                        Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
+                                        Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), resultMessage, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                     End If
 
-                                    mgr.CloseStore()
+                                    reportsDb.CloseStore()
 
                                 End If
 
@@ -939,7 +939,7 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.printLabel.Text = AppGlobals.DecodeText("`)w &,&;b+/)@s,.<STU")
                                 DialogWithProgressBar2.gspb.Value = 0
 
-                                Dim gfrm As SearchIndexReader = New SearchIndexReader
+                                Dim indexReader As SearchIndexReader = New SearchIndexReader
 
                                 Dim objArray() As String   '  OF CLASS h
                                 If FileKind = OpenFileKind.CacheIndex Then
@@ -984,17 +984,17 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.printLabel.Text = AppGlobals.IndexedText(4, "")
                                 DialogWithProgressBar2.gspb.Value = 0
 
-                                gfrm.Open(DeskewImportedFromDBTable)
+                                indexReader.Open(DeskewImportedFromDBTable)
 
                                 Array.Copy(objArray, 0, TempFilename, 0, objArray.Length)
-                                gfrm.GetData(TempFilename, DialogWithProgressBar2)
+                                indexReader.GetData(TempFilename, DialogWithProgressBar2)
                                 If (DialogWithProgressBar2.CancelledOp = True) Then
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
 
                                     If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                         Try
-                                            gfrm.Close()
+                                            indexReader.Close()
                                             My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                         Catch ex As Exception
 
@@ -1038,7 +1038,7 @@ Namespace DMThumbs
                                         TempFilename = New String(ArrayObj.Length - 1) {}
                                         Array.Copy(ArrayObj, 0, TempFilename, 0, ArrayObj.Length)
 
-                                        gfrm.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
+                                        indexReader.GetDataFromFreeSpace(TempFilename, DialogWithProgressBar2)
 
                                         If (DialogWithProgressBar2.CancelledOp = True) Then
                                             DialogWithProgressBar2.Close()
@@ -1046,7 +1046,7 @@ Namespace DMThumbs
 
                                             If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
                                                 Try
-                                                    gfrm.Close()
+                                                    indexReader.Close()
                                                     My.Computer.FileSystem.DeleteFile(DeskewImportedFromDBTable)
                                                 Catch ex As Exception
 
@@ -1072,7 +1072,7 @@ Namespace DMThumbs
                                     End If
 
                                 End If
-                                gfrm.Close()
+                                indexReader.Close()
 
                                 'Now delete the temp working file so things work again the very next time
                                 If My.Computer.FileSystem.FileExists(DeskewImportedFromDBTable) Then
@@ -1107,15 +1107,15 @@ Namespace DMThumbs
                                 End If
 
                                 'Open up the database for reading and writing
-                                dbn = GetReversedStoreKey()
-                                dbn = ReverseString(dbn)
-                                mgr = New ReportStore
+                                storeKey = GetReversedStoreKey()
+                                storeKey = ReverseString(storeKey)
+                                reportsDb = New ReportStore
 
-                                Ayol = mgr.OpenStore(dbn)
+                                Ayol = reportsDb.OpenStore(storeKey)
                                 If Ayol = False Then
                                     'SEE FORM LOAD BEHAVIORS ON HOW WE GET HERE
-                                    If mgr.InternalError = ReportStore.StoreStatus.NoStore Then
-                                        Ayol = mgr.CreateStore(dbn)
+                                    If reportsDb.InternalError = ReportStore.StoreStatus.NoStore Then
+                                        Ayol = reportsDb.CreateStore(storeKey)
                                         If Ayol = False Then
                                             AppGlobals.ShowGenericError()
                                             ClearReportsTab()
@@ -1124,7 +1124,7 @@ Namespace DMThumbs
                                             DialogWithProgressBar2.Dispose()
                                             Exit Sub
                                         End If
-                                        Ayol = mgr.OpenStore(dbn)
+                                        Ayol = reportsDb.OpenStore(storeKey)
                                         If Ayol = False Then
                                             AppGlobals.ShowGenericError()
                                             ClearReportsTab()
@@ -1146,7 +1146,7 @@ Namespace DMThumbs
                                 '#########################################################################################
                                 Dim glast As Integer
 
-                                glast = mgr.GetLastMappingHeaderId()
+                                glast = reportsDb.GetLastMappingHeaderId()
                                 If glast < 0 Then
                                     AppGlobals.ShowGenericError()
                                     ClearReportsTab()
@@ -1154,7 +1154,7 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.Close()
                                     DialogWithProgressBar2.Dispose()
                                     Try
-                                        mgr.CloseStore()
+                                        reportsDb.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -1162,12 +1162,12 @@ Namespace DMThumbs
                                 End If
                                 glast += 1
 
-                                structG.MapDate = Now
-                                structG.MapOADate = structG.MapDate.ToOADate()
-                                structG.HeaderId = glast
-                                structG.EntryCount = indx       'write the number of documents processed as an item count.
-                                structG.CacheFileHash = CurrentFileHash
-                                Ayol = mgr.AddMappingHeader(structG)
+                                mapHeader.MapDate = Now
+                                mapHeader.MapOADate = mapHeader.MapDate.ToOADate()
+                                mapHeader.HeaderId = glast
+                                mapHeader.EntryCount = indx       'write the number of documents processed as an item count.
+                                mapHeader.CacheFileHash = CurrentFileHash
+                                Ayol = reportsDb.AddMappingHeader(mapHeader)
                                 If Ayol = False Then
                                     AppGlobals.ShowGenericError()
                                     ClearReportsTab()
@@ -1176,7 +1176,7 @@ Namespace DMThumbs
                                     DialogWithProgressBar2.Dispose()
 
                                     Try
-                                        mgr.CloseStore()
+                                        reportsDb.CloseStore()
                                     Catch ex As Exception
 
                                     End Try
@@ -1184,11 +1184,11 @@ Namespace DMThumbs
                                 End If
 
                                 If indx > 0 Then
-                                    Dim gene As ReportStore.MappingRow
+                                    Dim mapRow As ReportStore.MappingRow
 
-                                    gene.ParentHeaderId = structG.HeaderId       'from the generals entry
+                                    mapRow.ParentHeaderId = mapHeader.HeaderId       'from the generals entry
 
-                                    glast = mgr.GetLastMappingRowId()
+                                    glast = reportsDb.GetLastMappingRowId()
                                     If glast < 0 Then
                                         AppGlobals.ShowGenericError()
                                         ClearReportsTab()
@@ -1196,7 +1196,7 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.Close()
                                         DialogWithProgressBar2.Dispose()
                                         Try
-                                            mgr.CloseStore()
+                                            reportsDb.CloseStore()
                                         Catch ex As Exception
 
                                         End Try
@@ -1214,26 +1214,26 @@ Namespace DMThumbs
                                         DialogWithProgressBar2.gspb.Value = eu
                                         DialogWithProgressBar2.BringToFront()
                                         glast += 1
-                                        gene.RowId = glast
-                                        gene.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
-                                        gene.EntryKey = StorageArray2(eu).EntryKey
+                                        mapRow.RowId = glast
+                                        mapRow.MappedFileName = StorageArray2(eu).MappedFileName     'The DB filename
+                                        mapRow.EntryKey = StorageArray2(eu).EntryKey
 
-                                        Ayol = mgr.AddMappingRow(gene)
+                                        Ayol = reportsDb.AddMappingRow(mapRow)
                                     Next
 
                                     '====================================================================
                                     'Now Read the items back
-                                    Dim Bookrec As ReportStore.ReportHeader
+                                    Dim fileReport As ReportStore.ReportHeader
 
-                                    ClearReportInfo(Bookrec)
-                                    Ayol = mgr.FindReport(CurrentFileHash, 0, True, Bookrec)
+                                    ClearReportInfo(fileReport)
+                                    Ayol = reportsDb.FindReport(CurrentFileHash, 0, True, fileReport)
 
                                     If Ayol = True Then
-                                        Ayol = mgr.ApplyFileMappings(Bookrec, structG.HeaderId, StorageArray2)
-                                        If AppGlobals.ActiveReport.Id = Bookrec.Id Then     'searching for the procedure.ini book type code.
+                                        Ayol = reportsDb.ApplyFileMappings(fileReport, mapHeader.HeaderId, StorageArray2)
+                                        If AppGlobals.ActiveReport.Id = fileReport.Id Then     'searching for the procedure.ini book type code.
 
                                             dgv1.Rows.Clear()
-                                            Ayol = mgr.FillReportGrid(Bookrec.Id, False, dgv1)
+                                            Ayol = reportsDb.FillReportGrid(fileReport.Id, False, dgv1)
 
                                         End If
                                     End If
@@ -1244,14 +1244,14 @@ Namespace DMThumbs
                                 DialogWithProgressBar2.Close()
                                 DialogWithProgressBar2.Dispose()
 
-                                Dim msgx As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
+                                Dim resultMessage As String = AppGlobals.IndexedText(8, "") + vbCrLf + vbCrLf + CStr(indx) + AppGlobals.IndexedText(8, "")
                                 If AppGlobals.UseCustomDialogs = False Then
-                                    MsgBox(msgx, MsgBoxStyle.Information, "DM Thumbs")
+                                    MsgBox(resultMessage, MsgBoxStyle.Information, "DM Thumbs")
                                 Else
-                                    Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), msgx, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
+                                    Dim DoneAns As AppGlobals.DialogOutcome = AppGlobals.ShowTaskDialog(Me.Handle, "DM Thumbs", AppGlobals.IndexedText(8, ""), resultMessage, AppGlobals.DialogButtons.OkOnly, AppGlobals.DialogIcon.Information)
                                 End If
 
-                                mgr.CloseStore()
+                                reportsDb.CloseStore()
 
                             End If
 

@@ -493,8 +493,8 @@ Partial Public Class frmMain
         p_ThumbLoadYes = False
     End Sub
 
-    Private Sub AddResultLine(ByVal atr As String)
-        Me.lstResults.Items.Add(atr)
+    Private Sub AddResultLine(ByVal lineText As String)
+        Me.lstResults.Items.Add(lineText)
     End Sub
     Private Sub Draw_lvwCacheThumbsColor()
         Dim x As Integer

@@ -178,7 +178,7 @@ Partial Public Class frmMain
         Dim prr As Boolean
         Dim RegistryKey_Name_Page As Microsoft.Win32.RegistryKey
 
-        Dim hi1 As New ReportStore
+        Dim reportsDb As New ReportStore
 
         prr = False
         Dim RegistryKey_Name_Thumbs As Microsoft.Win32.RegistryKey
@@ -273,15 +273,15 @@ Partial Public Class frmMain
 
                                 ' If the reports database does not exist, then create it
                                 If My.Computer.FileSystem.FileExists(KeyName) = False Then
-                                    prr = hi1.CreateStore(documentsPath)
+                                    prr = reportsDb.CreateStore(documentsPath)
                                     If prr = False Then
                                         ' Failed to create new Reports database
                                         transitConversionOK = False
                                     Else
                                         transitConversionOK = True
 
-                                        prr = hi1.OpenStore(documentsPath)
-                                        lngReportNewKey = hi1.GetLastReportId() + 1
+                                        prr = reportsDb.OpenStore(documentsPath)
+                                        lngReportNewKey = reportsDb.GetLastReportId() + 1
                                         If prr = False Then
                                             ' Failed to connect to the new Reports database
                                             transitConversionOK = False
@@ -291,12 +291,12 @@ Partial Public Class frmMain
                                 Else
                                     transitConversionOK = True
                                     ' Attempt to connect to the Reports database
-                                    prr = hi1.OpenStore(documentsPath)
+                                    prr = reportsDb.OpenStore(documentsPath)
                                     If prr = False Then
                                         transitConversionOK = False
                                     Else
                                         ' Database is now open for connection
-                                        lngReportNewKey = hi1.GetLastReportId() + 1
+                                        lngReportNewKey = reportsDb.GetLastReportId() + 1
                                     End If
 
                                 End If
@@ -304,7 +304,7 @@ Partial Public Class frmMain
                                 If transitConversionOK = True Then
                                     Dim thcounter As Integer
                                     Dim maxCount As Integer = thCount
-                                    Dim rp As New ReportStore.ReportHeader
+                                    Dim importedReport As New ReportStore.ReportHeader
                                     Dim lastRecordNo As Integer
                                     Dim progressForm As New ProgressDialog()
 
@@ -324,13 +324,13 @@ Partial Public Class frmMain
                                             progressForm.BringToFront()
                                             progressForm.Refresh()
 
-                                            ClearReportInfo(rp)
-                                            prr = dbTemp.GetReportAt(thcounter, True, rp)
+                                            ClearReportInfo(importedReport)
+                                            prr = dbTemp.GetReportAt(thcounter, True, importedReport)
                                             ' Store the retrieved record in the current database with a new key value
                                             If prr = True Then
-                                                Dim oldKey As Integer = rp.Id
-                                                rp.Id = lngReportNewKey
-                                                prr = hi1.AddReport(rp)
+                                                Dim oldKey As Integer = importedReport.Id
+                                                importedReport.Id = lngReportNewKey
+                                                prr = reportsDb.AddReport(importedReport)
                                                 If prr = True Then
                                                     lngReportNewKey += 1
 
@@ -345,21 +345,21 @@ Partial Public Class frmMain
                                                         For lastRecordNo = 0 To arrThumbKeyHost.Length - 1
                                                             ClearThumbInfo(reportThumb)
                                                             If arrThumbKeyHost(lastRecordNo) > 0 Then
-                                                                prr = dbTemp.GetReportThumb(arrThumbKeyHost(lastRecordNo), rp.ThumbsInStore, True, reportThumb)
+                                                                prr = dbTemp.GetReportThumb(arrThumbKeyHost(lastRecordNo), importedReport.ThumbsInStore, True, reportThumb)
 
                                                                 If prr = True Then
                                                                     Dim performIfFileThumbsCopy As Boolean = False
                                                                     tempFilePath = ""
                                                                     tempCopyToPath = ""
-                                                                    If rp.ThumbsInStore = False AndAlso reportThumb.ImageFileName <> "" Then
+                                                                    If importedReport.ThumbsInStore = False AndAlso reportThumb.ImageFileName <> "" Then
                                                                         tempFilePath = pgHistDbName & AppGlobals.DecodeText("") & reportThumb.ImageFileName
                                                                         If My.Computer.FileSystem.FileExists(tempFilePath) = True Then
                                                                             performIfFileThumbsCopy = True
                                                                         End If
                                                                     End If
-                                                                    reportThumb.OwnerReportId = rp.Id
+                                                                    reportThumb.OwnerReportId = importedReport.Id
                                                                     ' Save the retrieved thumbnail in the new database
-                                                                    prr = hi1.AddThumbToReport(reportThumb, rp)
+                                                                    prr = reportsDb.AddThumbToReport(reportThumb, importedReport)
                                                                     If performIfFileThumbsCopy = True Then
                                                                         tempCopyToPath = AppGlobals.AppDataFolder & AppGlobals.DecodeText("") & reportThumb.ImageFileName
                                                                         If My.Computer.FileSystem.DirectoryExists(AppGlobals.AppDataFolder & "\Thumbs") = False Then
@@ -386,9 +386,9 @@ Partial Public Class frmMain
                                         progressForm.Dispose()
 
                                         ' Flush the new reports
-                                        hi1.CloseStore()
+                                        reportsDb.CloseStore()
                                         ' Instantiate a new DB instance
-                                        hi1 = New ReportStore
+                                        reportsDb = New ReportStore
                                     Catch
                                         Try
                                             progressForm.Close()
@@ -396,9 +396,9 @@ Partial Public Class frmMain
                                         Catch ex As Exception
                                         End Try
 
-                                        hi1.CloseStore()
+                                        reportsDb.CloseStore()
                                         ' Instantiate a new DB instance
-                                        hi1 = New ReportStore
+                                        reportsDb = New ReportStore
                                         AppGlobals.ShowGenericError()
                                     End Try
                                 End If
@@ -435,12 +435,12 @@ Partial Public Class frmMain
             My.Application.DoEvents()
 
             ' Create the reports database
-            prr = hi1.CreateStore(documentsPath)
+            prr = reportsDb.CreateStore(documentsPath)
             If prr = False Then
                 ReportStoreAvailable = False
                 ClearReportsTab()
-                If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
-                    AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
+                If reportsDb.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
+                    AppGlobals.ShowStoreException(reportsDb.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                 Else
                     AppGlobals.ShowGenericError()
                 End If
@@ -451,13 +451,13 @@ Partial Public Class frmMain
             ReportStoreBusy = True
 
             ' Attempt to create a connection to the reports table
-            prr = hi1.OpenStore(documentsPath)
+            prr = reportsDb.OpenStore(documentsPath)
             If prr = False Then
                 ReportStoreAvailable = False
                 ClearReportsTab()
-                If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
+                If reportsDb.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
                     Try
-                        AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
+                        AppGlobals.ShowStoreException(reportsDb.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Catch
                         AppGlobals.ShowGenericError()
                     End Try
@@ -465,12 +465,12 @@ Partial Public Class frmMain
                     AppGlobals.ShowGenericError()
                 End If
             Else
-                prr = hi1.GetReportList(reportList)
+                prr = reportsDb.GetReportList(reportList)
                 If prr = False Then
                     ReportStoreAvailable = False
                     ClearReportsTab()
-                    If hi1.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
-                        AppGlobals.ShowStoreException(hi1.InternalException, Me.Handle, AppGlobals.DecodeText(""))
+                    If reportsDb.InternalError = ReportStore.StoreStatus.ExceptionCaught Then
+                        AppGlobals.ShowStoreException(reportsDb.InternalException, Me.Handle, AppGlobals.DecodeText(""))
                     Else
                         AppGlobals.ShowGenericError()
                     End If
@@ -494,8 +494,8 @@ Partial Public Class frmMain
         End If
 
 
-        If hi1.IsOpen = True Then hi1.CloseStore()
-        hi1 = Nothing
+        If reportsDb.IsOpen = True Then reportsDb.CloseStore()
+        reportsDb = Nothing
 
         If Me.lvwReports.InvokeRequired Then
             Dim updateButtons As New VoidCallback(AddressOf UpdateReportButtons)

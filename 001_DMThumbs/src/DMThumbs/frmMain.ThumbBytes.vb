@@ -321,8 +321,8 @@ Partial Public Class frmMain
                 ReDim OutputBuffer(bytBMP.Length - 1)
                 System.Array.Copy(bytBMP, OutputBuffer, bytBMP.Length)
 
-                Dim mst As MemoryStream = New MemoryStream(bytBMP)
-                Dim bmpThumb As Image = Image.FromStream(mst)
+                Dim bmpStream As MemoryStream = New MemoryStream(bytBMP)
+                Dim bmpThumb As Image = Image.FromStream(bmpStream)
 
                 ReDim info.CImage(0)
                 ReDim bytThumb(0)

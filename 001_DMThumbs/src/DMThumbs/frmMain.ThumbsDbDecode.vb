@@ -18,7 +18,7 @@ Partial Public Class frmMain
 
         Dim ImageIndex() As Integer, SmallIndex() As Integer
         Dim thisImage As Image
-        Dim cm As Byte, iRemain As Integer, iOffset As Integer, bRotate90 As Boolean = False
+        Dim tempByte As Byte, iRemain As Integer, iOffset As Integer, bRotate90 As Boolean = False
         Dim i As Integer, iIndex As Integer, lSeek As Integer, lEnd As Integer, xHeader() As Byte, iSize As Integer
         Dim x As Integer, iSizeChange As Integer, iBlockSize As Integer
         Dim iBlock As Integer, iBlockNum As Integer, iPos As Integer, iLastBlock As Integer
@@ -273,9 +273,9 @@ Partial Public Class frmMain
 
                     'We need to swap R & B values
                     For i = 0 To UBound(PicData.AllData) - 2 Step 3
-                        cm = PicData.AllData(i)
+                        tempByte = PicData.AllData(i)
                         PicData.AllData(i) = PicData.AllData(i + 2)
-                        PicData.AllData(i + 2) = cm
+                        PicData.AllData(i + 2) = tempByte
                     Next i
                 Else
                     'Transpose columns and rows
